@@ -1,0 +1,77 @@
+# Sourced by test.sh and start.sh: installs what is missing and starts the services.
+# PG_PORT (15432), TDS_PORT (14330) and PAC_PORT (8089) may be set to run a second copy.
+set -e
+RAIZ=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
+PG_PORT=${PG_PORT:-15432}
+TDS_PORT=${TDS_PORT:-14330}
+PAC_PORT=${PAC_PORT:-8089}
+PGBIN=/usr/lib/postgresql/15/bin
+VAR="$RAIZ/.var"
+mkdir -p "$VAR"
+
+instalar() {
+  local faltan=""
+  command -v mono >/dev/null || faltan="$faltan mono-devel"
+  command -v xvfb-run >/dev/null || faltan="$faltan xvfb"
+  [ -x "$PGBIN/initdb" ] || faltan="$faltan postgresql"
+  command -v xauth >/dev/null || faltan="$faltan xauth"
+  if [ -n "$faltan" ]; then
+    apt-get update -qq
+    DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $faltan >/dev/null
+  fi
+}
+
+iniciar_postgres() {
+  local datos="$VAR/pgdata"
+  if [ ! -s "$datos/PG_VERSION" ]; then
+    mkdir -p "$datos"; chown postgres "$datos"
+    su postgres -c "$PGBIN/initdb -D '$datos' -A trust -E UTF8 --locale=C.UTF-8" >/dev/null
+  fi
+  chown -R postgres "$datos"
+  if ! su postgres -c "$PGBIN/pg_ctl -D '$datos' status" >/dev/null 2>&1; then
+    su postgres -c "$PGBIN/pg_ctl -D '$datos' -o '-p $PG_PORT -k /tmp -c listen_addresses=127.0.0.1' -l '$VAR/postgres.log' -w start" >/dev/null
+  fi
+}
+
+# Creates the database from db/schema.sql and db/seed.sql (again when $1 is "nueva").
+cargar_base() {
+  local psql="psql -h 127.0.0.1 -p $PG_PORT -U postgres -q -v ON_ERROR_STOP=1"
+  if [ "$1" = nueva ]; then $psql -d postgres -c "DROP DATABASE IF EXISTS torrevio WITH (FORCE)" >/dev/null; fi
+  if ! $psql -d postgres -tAc "SELECT 1 FROM pg_database WHERE datname='torrevio'" | grep -q 1; then
+    $psql -d postgres -c "CREATE DATABASE torrevio" >/dev/null
+    $psql -d postgres -c "ALTER DATABASE torrevio SET search_path = dbo, public" >/dev/null
+    $psql -d torrevio -f "$RAIZ/db/schema.sql" >/dev/null
+    $psql -d torrevio -f "$RAIZ/db/seed.sql" >/dev/null
+  fi
+}
+
+# Builds and starts a .NET stand-in of stubs/ in the background: $1 folder, $2 port, $3 program.
+iniciar_standin() {
+  local carpeta="$RAIZ/stubs/$1"
+  dotnet build "$carpeta" -v q -nologo >"$VAR/$1.build.log" 2>&1 || { cat "$VAR/$1.build.log"; return 1; }
+  if [ -f "$VAR/$1.pid" ]; then kill "$(cat "$VAR/$1.pid")" 2>/dev/null || true; fi
+  dotnet "$carpeta/bin/Debug/net10.0/$3.dll" "$2" >"$VAR/$1.log" 2>&1 &
+  echo $! >"$VAR/$1.pid"
+  for i in $(seq 1 100); do
+    (exec 3<>/dev/tcp/127.0.0.1/$2) 2>/dev/null && return 0
+    sleep 0.2
+  done
+  echo "$1 no arrancó en el puerto $2"; cat "$VAR/$1.log"; return 1
+}
+
+iniciar_servicios() {
+  instalar
+  iniciar_postgres
+  cargar_base "$1"
+  export PG_CNN="Host=127.0.0.1;Port=$PG_PORT;Username=postgres;Database=torrevio;Pooling=false"
+  [ -d "$RAIZ/stubs/SqlServer" ] && iniciar_standin SqlServer "$TDS_PORT" SqlServer
+  [ -d "$RAIZ/stubs/Pac" ] && PAC_DATA="$VAR/pac" iniciar_standin Pac "$PAC_PORT" Pac
+  export TORREVIO_CNN="Server=127.0.0.1,$TDS_PORT;Database=torrevio;User Id=sa;Password=torrevio;Encrypt=false"
+  export MONO_IOMAP=all
+}
+
+detener_servicios() {
+  for s in SqlServer Pac; do
+    if [ -f "$VAR/$s.pid" ]; then kill "$(cat "$VAR/$s.pid")" 2>/dev/null || true; rm -f "$VAR/$s.pid"; fi
+  done
+}
