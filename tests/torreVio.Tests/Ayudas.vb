@@ -51,11 +51,11 @@ Public Module Ayudas
     ''' Answers the next form of type T that the screen shows as a dialog: once it is visible,
     ''' Accion fills it and closes it (usually by clicking its button).
     ''' </summary>
-    Public Sub AlAbrir(Of T As Form)(ByVal Accion As Action(Of T))
+    Public Sub AlAbrir(Of T As Form)(ByVal Accion As Action(Of T), Optional ByVal Tipo As String = Nothing)
         Dim Reloj As New Timer With {.Interval = 50}
         AddHandler Reloj.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms
-                                       If TypeOf f Is T AndAlso f.Visible Then
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+                                       If TypeOf f Is T AndAlso f.Visible AndAlso (Tipo Is Nothing OrElse f.GetType.Name = Tipo) Then
                                            Reloj.Stop()
                                            Reloj.Dispose()
                                            Accion(DirectCast(f, T))
@@ -64,6 +64,17 @@ Public Module Ayudas
                                    Next
                                End Sub
         Reloj.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Answers the next open or save file dialog with Ruta, as a user types it and clicks the button.
+    ''' </summary>
+    Public Sub AlPedirArchivo(ByVal Ruta As String)
+        AlAbrir(Of Form)(Sub(d)
+                             Dim Controles = d.Controls.Cast(Of Control)()
+                             Controles.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = Ruta
+                             Controles.OfType(Of Button).First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()
+                         End Sub, "DialogForm")
     End Sub
 
     ''' <summary>Lets pending window messages run (Load, Shown, timers).</summary>
