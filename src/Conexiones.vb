@@ -19,4 +19,25 @@ Public Module Conexiones
         End If
         Return cnnServer
     End Function
+
+    ''' <summary>
+    ''' The QR code of a text (the CFDI verification chain) as an image.
+    ''' </summary>
+    Public Function GeneraQR(ByVal Texto As String) As Image
+        Using Generador As New QRCoder.QRCodeGenerator
+            Using Codigo As New QRCoder.PngByteQRCode(Generador.CreateQrCode(Texto, QRCoder.QRCodeGenerator.ECCLevel.Q))
+                Return Image.FromStream(New IO.MemoryStream(Codigo.GetGraphic(4)))
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' An image's bytes as PNG, for the reports' image columns and PDFs.
+    ''' </summary>
+    Public Function ImageToByteArray(ByVal Imagen As Image) As Byte()
+        Using ms As New IO.MemoryStream
+            Imagen.Save(ms, Imaging.ImageFormat.Png)
+            Return ms.ToArray
+        End Using
+    End Function
 End Module
