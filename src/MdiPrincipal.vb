@@ -34,7 +34,7 @@ Public Class MdiPrincipal
     End Sub
 
     Private Sub mnuCalculoComisiones_Click(sender As Object, e As EventArgs) Handles mnuCalculoComisiones.Click
-        'AbrirPantalla(New frmComisiones) ' issue 11
+        AbrirPantalla(New frmComisiones)
     End Sub
 
     Private Sub mnuConciliacionManual_Click(sender As Object, e As EventArgs) Handles mnuConciliacionManual.Click
