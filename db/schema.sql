@@ -1,0 +1,506 @@
+-- torreVio database (PostgreSQL 15), reached through the SQL Server stand-in (stubs/SqlServer).
+-- dbo tables are unqualified (search_path = dbo, public); rbt.* and com.* are qualified.
+CREATE SCHEMA dbo; CREATE SCHEMA rbt; CREATE SCHEMA com; SET search_path = dbo, public;
+
+-- ---------------------------------------------------------------------------------------------
+-- Helper functions that give T-SQL names their meaning
+-- ---------------------------------------------------------------------------------------------
+CREATE FUNCTION len(s text) RETURNS int LANGUAGE sql IMMUTABLE
+  AS $$ SELECT length(rtrim(s, ' ')) $$;
+
+CREATE FUNCTION replicate(s text, n int) RETURNS text LANGUAGE sql IMMUTABLE
+  AS $$ SELECT CASE WHEN n < 0 THEN NULL ELSE repeat(s, n) END $$;
+
+CREATE FUNCTION getdate() RETURNS timestamp LANGUAGE sql STABLE
+  AS $$ SELECT localtimestamp $$;
+
+CREATE FUNCTION year(d timestamp) RETURNS int LANGUAGE sql IMMUTABLE
+  AS $$ SELECT extract(year FROM d)::int $$;
+CREATE FUNCTION month(d timestamp) RETURNS int LANGUAGE sql IMMUTABLE
+  AS $$ SELECT extract(month FROM d)::int $$;
+CREATE FUNCTION day(d timestamp) RETURNS int LANGUAGE sql IMMUTABLE
+  AS $$ SELECT extract(day FROM d)::int $$;
+
+-- Counts the boundaries crossed, as SQL Server does (31 Dec -> 1 Jan is one year).
+CREATE FUNCTION datediff(parte text, inicio timestamp, fin timestamp) RETURNS int LANGUAGE plpgsql IMMUTABLE AS $$
+BEGIN
+  CASE lower(parte)
+    WHEN 'year', 'yy', 'yyyy' THEN
+      RETURN extract(year FROM fin)::int - extract(year FROM inicio)::int;
+    WHEN 'month', 'mm', 'm' THEN
+      RETURN (extract(year FROM fin)::int - extract(year FROM inicio)::int) * 12
+           + extract(month FROM fin)::int - extract(month FROM inicio)::int;
+    WHEN 'day', 'dd', 'd' THEN
+      RETURN fin::date - inicio::date;
+    WHEN 'hour', 'hh' THEN
+      RETURN (extract(epoch FROM date_trunc('hour', fin) - date_trunc('hour', inicio)) / 3600)::int;
+    WHEN 'minute', 'mi', 'n' THEN
+      RETURN (extract(epoch FROM date_trunc('minute', fin) - date_trunc('minute', inicio)) / 60)::int;
+    WHEN 'second', 'ss', 's' THEN
+      RETURN extract(epoch FROM date_trunc('second', fin) - date_trunc('second', inicio))::int;
+    ELSE
+      RAISE EXCEPTION 'datediff: parte de fecha no reconocida %', parte;
+  END CASE;
+END $$;
+
+CREATE FUNCTION dateadd(parte text, n int, d timestamp) RETURNS timestamp LANGUAGE plpgsql IMMUTABLE AS $$
+BEGIN
+  CASE lower(parte)
+    WHEN 'year', 'yy', 'yyyy' THEN RETURN d + make_interval(years => n);
+    WHEN 'month', 'mm', 'm' THEN RETURN d + make_interval(months => n);
+    WHEN 'day', 'dd', 'd' THEN RETURN d + make_interval(days => n);
+    WHEN 'hour', 'hh' THEN RETURN d + make_interval(hours => n);
+    WHEN 'minute', 'mi', 'n' THEN RETURN d + make_interval(mins => n);
+    WHEN 'second', 'ss', 's' THEN RETURN d + make_interval(secs => n);
+    ELSE RAISE EXCEPTION 'dateadd: parte de fecha no reconocida %', parte;
+  END CASE;
+END $$;
+
+CREATE FUNCTION isnull(valor anycompatible, sustituto anycompatible) RETURNS anycompatible LANGUAGE sql IMMUTABLE
+  AS $$ SELECT coalesce(valor, sustituto) $$;
+
+CREATE FUNCTION charindex(buscar text, en text) RETURNS int LANGUAGE sql IMMUTABLE
+  AS $$ SELECT strpos(en, buscar) $$;
+
+-- 'a' + 'b' concatenates as in T-SQL (varchar reaches it through its implicit cast to text).
+CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
+
+-- ---------------------------------------------------------------------------------------------
+-- Session, catalogs and permissions: start (MdiPrincipal, NetVariables) and every screen's combos
+-- ---------------------------------------------------------------------------------------------
+CREATE TABLE Empresas (
+  Id_Empresa    varchar(15) PRIMARY KEY,
+  Nombre        varchar(150) NOT NULL DEFAULT '',
+  RFC           varchar(13) NOT NULL DEFAULT '',
+  RegimenFiscal varchar(3) NOT NULL DEFAULT '',
+  CodigoPostal  varchar(5) NOT NULL DEFAULT '',
+  Direccion     varchar(250) NOT NULL DEFAULT '',
+  Telefono      varchar(30) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE Usuarios (
+  Id_Usuario varchar(25) PRIMARY KEY,
+  Nombre     varchar(100) NOT NULL DEFAULT '',
+  TipoPerfil varchar(20) NOT NULL DEFAULT '',
+  Grupo      varchar(20) NOT NULL DEFAULT '',
+  Mail       varchar(100) NOT NULL DEFAULT '',
+  Password   varchar(100) NOT NULL DEFAULT '',
+  Id_Empresa varchar(15) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE PermisosUsuarios (
+  Id_Usuario varchar(25),
+  Permiso    varchar(60),
+  PRIMARY KEY (Id_Usuario, Permiso)
+);
+
+-- PubParametro(Parametro, _, Llave1, Llave2, Llave3, …) / PubParametroAuto(Parametro, Llave1, Llave2, Llave3, Modulo, Descripcion, Defecto)
+CREATE TABLE Parametros (
+  Parametro   varchar(50),
+  Llave1      varchar(30) NOT NULL DEFAULT '',
+  Llave2      varchar(30) NOT NULL DEFAULT '',
+  Llave3      varchar(30) NOT NULL DEFAULT '',
+  Modulo      varchar(30) NOT NULL DEFAULT '',
+  Descripcion varchar(200) NOT NULL DEFAULT '',
+  Valor       varchar(500) NOT NULL DEFAULT '',
+  PRIMARY KEY (Parametro, Llave1, Llave2, Llave3)
+);
+
+-- USO_CFDI_PAGO, FORMAPAGO, MONEDA, TIPO_RELACION_CFDI_PAGO (pubRellenarCboCatalogos)
+CREATE TABLE Catalogos (
+  Catalogo    varchar(40),
+  Clave       varchar(10),
+  Descripcion varchar(150) NOT NULL DEFAULT '',
+  PRIMARY KEY (Catalogo, Clave)
+);
+
+CREATE TABLE Sucursales (
+  Id_Sucursal varchar(10) PRIMARY KEY,
+  Id_Empresa  varchar(15) NOT NULL DEFAULT '',
+  Nombre      varchar(100) NOT NULL DEFAULT '',
+  Tipo        varchar(20) NOT NULL DEFAULT 'CLIENTES',
+  Estatus     varchar(10) NOT NULL DEFAULT 'ACTIVO'
+);
+
+-- ---------------------------------------------------------------------------------------------
+-- Banks and accounts: frmRegistroCobranza, frmRegistroCompensasion, frmConciliacionManual, frmMovConciliados
+-- ---------------------------------------------------------------------------------------------
+CREATE TABLE Bancos (
+  Id_Banco varchar(10) PRIMARY KEY,
+  Nombre   varchar(100) NOT NULL DEFAULT '',
+  RFC      varchar(13) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE CtaBancos (
+  Id_Cuenta    int PRIMARY KEY,
+  Id_Empresa   varchar(15) NOT NULL DEFAULT '',
+  Id_Sucursal  varchar(10) NOT NULL DEFAULT '',
+  Id_Banco     varchar(10) NOT NULL DEFAULT '',
+  Cuenta       varchar(30) NOT NULL DEFAULT '',
+  Nombre       varchar(100) NOT NULL DEFAULT '',
+  Moneda       varchar(3) NOT NULL DEFAULT 'MXN',
+  Id_CuentaCtb varchar(30) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE GruposCtas (
+  Id_Usuario varchar(25),
+  Id_Cuenta  int,
+  PRIMARY KEY (Id_Usuario, Id_Cuenta)
+);
+
+-- ---------------------------------------------------------------------------------------------
+-- Customers, invoices and their statement: frmRegistroCobranza, frmRegistroCompensasion, rebates
+-- ---------------------------------------------------------------------------------------------
+CREATE TABLE Clientes (
+  Id_Cliente    varchar(15) PRIMARY KEY,
+  Id_Sucursal   varchar(10) NOT NULL DEFAULT '',
+  Nombre        varchar(150) NOT NULL DEFAULT '',
+  RFC           varchar(13) NOT NULL DEFAULT '',
+  Estatus       varchar(10) NOT NULL DEFAULT 'ACTIVO',
+  c_FormaPago   varchar(2) NOT NULL DEFAULT '99',
+  c_MetodoPago  varchar(3) NOT NULL DEFAULT 'PPD',
+  RegimenFiscal varchar(3) NOT NULL DEFAULT '',
+  CodigoPostal  varchar(5) NOT NULL DEFAULT '',
+  Direccion     varchar(250) NOT NULL DEFAULT '',
+  Colonia       varchar(100) NOT NULL DEFAULT '',
+  Ciudad        varchar(100) NOT NULL DEFAULT '',
+  Estado        varchar(50) NOT NULL DEFAULT '',
+  Pais          varchar(50) NOT NULL DEFAULT 'MEXICO'
+);
+
+CREATE TABLE Facturas (
+  Movimiento  varchar(20) PRIMARY KEY,
+  Id_Empresa  varchar(15) NOT NULL DEFAULT '',
+  Id_Sucursal varchar(10) NOT NULL DEFAULT '',
+  Folio       varchar(20) NOT NULL DEFAULT '',
+  Fecha       timestamp NOT NULL DEFAULT localtimestamp,
+  Id_Cliente  varchar(15) NOT NULL DEFAULT '',
+  NomFac      varchar(150) NOT NULL DEFAULT '',
+  Total       numeric(18,2) NOT NULL DEFAULT 0
+);
+
+-- Signed-invoice pictures kept in blob storage (frmAbcRebates)
+CREATE TABLE Facturas_Evidencias (
+  Movimiento  varchar(20) NOT NULL,
+  RutaArchivo varchar(500),
+  Fum         timestamp NOT NULL DEFAULT localtimestamp
+);
+
+-- Payments (SERIE 'TESO'), compensations (SERIE 'COMP') and the documents they apply to
+CREATE TABLE CLI_EdoCta (
+  Cve_Documento      varchar(20) PRIMARY KEY,
+  Id_Empresa         varchar(15) NOT NULL DEFAULT '',
+  Serie              varchar(10) NOT NULL DEFAULT '',
+  Id_Sucursal        varchar(10) NOT NULL DEFAULT '',
+  Id_Cliente         varchar(15) NOT NULL DEFAULT '',
+  TipoDoc            varchar(20) NOT NULL DEFAULT '',
+  Fecha              timestamp NOT NULL DEFAULT localtimestamp,
+  FechaPoliza        timestamp DEFAULT localtimestamp,
+  FechaVence         timestamp,
+  FechaPago          timestamp,
+  sEstatus           varchar(10) NOT NULL DEFAULT 'CAPTURA',
+  Concepto           varchar(250) DEFAULT '',
+  Moneda             varchar(20) DEFAULT 'PESOS',
+  c_Moneda           varchar(3) DEFAULT 'MXN',
+  TCambio            numeric(18,4) NOT NULL DEFAULT 1,
+  Total              numeric(18,2) NOT NULL DEFAULT 0,
+  Total_MN           numeric(18,2) DEFAULT 0,
+  Total_Ext          numeric(18,2) DEFAULT 0,
+  IVA                numeric(18,2) DEFAULT 0,
+  Saldo              numeric(18,2) DEFAULT 0,
+  TipoCartera        varchar(20) DEFAULT '',
+  Apl_Contable       varchar(50) DEFAULT '',
+  Poliza             varchar(20) DEFAULT '',
+  PolizaCancelacion  varchar(20) DEFAULT '',
+  Referencia         varchar(100) DEFAULT '',
+  c_FormaPago        varchar(2) DEFAULT '99',
+  MetodoPago         varchar(3) DEFAULT '',
+  c_UsoCFDI          varchar(4) DEFAULT '',
+  c_ClaveProdServ    varchar(10) DEFAULT '',
+  c_ClaveUnidad      varchar(10) DEFAULT '',
+  NoCtaPago          varchar(50) DEFAULT '',
+  BancoOrigen        varchar(100) DEFAULT '',
+  RfcBancoOrigen     varchar(13) DEFAULT '',
+  Operacion          varchar(100) DEFAULT '',
+  ChkPagoDls         int DEFAULT 0,
+  Id_CuentaBancos    int,
+  -- compensación filters on s.id_cuenta, everything else on id_cuentabancos: one value
+  Id_Cuenta          int GENERATED ALWAYS AS (Id_CuentaBancos) STORED,
+  CFDI_UUID          varchar(40) DEFAULT '',
+  CFDI_Canc_Acuse    text DEFAULT '',
+  c_ClaveCancelacion varchar(2) DEFAULT '',
+  RazonCancelacion   varchar(250) DEFAULT '',
+  TempAccion         varchar(20) DEFAULT '',
+  TempAutorizado     varchar(20) DEFAULT '',
+  Id_Usuario         varchar(25) DEFAULT '',
+  Fum                timestamp NOT NULL DEFAULT localtimestamp
+);
+
+-- Applications of a payment (cve_aplico) to a document (cve_documento); estatus 1 ACTUALIZAD, 0 CANCELADO
+CREATE TABLE CliAplicacion (
+  Cve_Movimiento   varchar(20),
+  Numero           int,
+  Id_Empresa       varchar(15) NOT NULL DEFAULT '',
+  Cve_Documento    varchar(20) NOT NULL,
+  Cve_Aplico       varchar(20) NOT NULL,
+  Fecha_Documento  timestamp,
+  Fecha_Aplicacion timestamp NOT NULL DEFAULT localtimestamp,
+  Parcialidad      int NOT NULL DEFAULT 1,
+  Cargo            numeric(18,2) NOT NULL DEFAULT 0,
+  Abono            numeric(18,2) NOT NULL DEFAULT 0,
+  Estatus          int NOT NULL DEFAULT 1,
+  Id_Usuario       varchar(25) NOT NULL DEFAULT '',
+  Fum              timestamp NOT NULL DEFAULT localtimestamp,
+  PRIMARY KEY (Cve_Movimiento, Numero)
+);
+
+-- Related CFDI: UUID is the uuid of Cve_Documento, UUID_Rel the uuid of Cve_Documento_Rel
+CREATE TABLE CLI_CFDI_Relacionados (
+  Cve_Documento     varchar(20),
+  Cve_Documento_Rel varchar(20),
+  UUID              varchar(40) NOT NULL DEFAULT '',
+  UUID_Rel          varchar(40) NOT NULL DEFAULT '',
+  c_TipoRelacion    varchar(2) NOT NULL DEFAULT '04',
+  Estatus           int NOT NULL DEFAULT 1,
+  PRIMARY KEY (Cve_Documento, Cve_Documento_Rel)
+);
+
+-- ---------------------------------------------------------------------------------------------
+-- Accounting vouchers: frmRegistroCobranza, frmRegistroCompensasion (voucher grid and report)
+-- ---------------------------------------------------------------------------------------------
+CREATE TABLE CuentasCtb (
+  Id_Empresa   varchar(15),
+  Id_CuentaCtb varchar(30),
+  Nombre       varchar(150) NOT NULL DEFAULT '',
+  PRIMARY KEY (Id_Empresa, Id_CuentaCtb)
+);
+
+CREATE TABLE Series (
+  Id_Empresa varchar(15),
+  Serie      varchar(10),
+  Nombre     varchar(100) NOT NULL DEFAULT '',
+  PRIMARY KEY (Id_Empresa, Serie)
+);
+
+CREATE TABLE Polizas (
+  Id_Empresa       varchar(15),
+  Poliza           varchar(20),
+  Serie            varchar(10) NOT NULL DEFAULT '',
+  Numero           int NOT NULL DEFAULT 0,
+  Fecha            timestamp NOT NULL DEFAULT localtimestamp,
+  FechaCap         timestamp NOT NULL DEFAULT localtimestamp,
+  Estatus          varchar(10) NOT NULL DEFAULT 'ACTUALIZAD',
+  NomCheque        varchar(150) NOT NULL DEFAULT '',
+  ImpCheque        numeric(18,2) NOT NULL DEFAULT 0,
+  Cifra            numeric(18,2) NOT NULL DEFAULT 0,
+  Concepto         varchar(250) NOT NULL DEFAULT '',
+  Referencia       varchar(100) NOT NULL DEFAULT '',
+  AutoNumSuc       varchar(20) NOT NULL DEFAULT '',
+  Folio_Aclaracion varchar(30) NOT NULL DEFAULT '',
+  Usuario          varchar(25) NOT NULL DEFAULT '',
+  PRIMARY KEY (Id_Empresa, Poliza)
+);
+
+-- read through PD.*: fecha, serie, numero and poliza come from here in the report
+CREATE TABLE PolizasDet (
+  Id_Empresa   varchar(15),
+  Poliza       varchar(20),
+  Renglon      int,
+  Id_Sucursal  varchar(10) NOT NULL DEFAULT '',
+  Fecha        timestamp NOT NULL DEFAULT localtimestamp,
+  Serie        varchar(10) NOT NULL DEFAULT '',
+  Numero       int NOT NULL DEFAULT 0,
+  Id_CuentaCtb varchar(30) NOT NULL DEFAULT '',
+  Concepto     varchar(250) NOT NULL DEFAULT '',
+  Referencia   varchar(100) NOT NULL DEFAULT '',
+  Debe         numeric(18,2) NOT NULL DEFAULT 0,
+  Haber        numeric(18,2) NOT NULL DEFAULT 0,
+  PRIMARY KEY (Id_Empresa, Poliza, Renglon)
+);
+
+-- Voucher of a document still in CAPTURA (read with Select *, so nomcuenta lives here)
+CREATE TABLE PolizasCapturaDet (
+  Poliza       varchar(20),
+  Renglon      int,
+  Id_Empresa   varchar(15) NOT NULL DEFAULT '',
+  Id_Sucursal  varchar(10) NOT NULL DEFAULT '',
+  Id_CuentaCtb varchar(30) NOT NULL DEFAULT '',
+  NomCuenta    varchar(150) NOT NULL DEFAULT '',
+  Concepto     varchar(250) NOT NULL DEFAULT '',
+  Referencia   varchar(100) NOT NULL DEFAULT '',
+  Debe         numeric(18,2) NOT NULL DEFAULT 0,
+  Haber        numeric(18,2) NOT NULL DEFAULT 0,
+  PRIMARY KEY (Poliza, Renglon)
+);
+
+-- ---------------------------------------------------------------------------------------------
+-- Bank conciliation (books and bank statement): frmConciliacionManual, frmMovConciliados
+-- ---------------------------------------------------------------------------------------------
+CREATE TABLE TesMovLibros (
+  Id_Empresa           varchar(15) NOT NULL DEFAULT '',
+  Id_Cuenta            int,
+  Movimiento           varchar(20),
+  AutoNumSuc           varchar(20) DEFAULT '',
+  Fecha                timestamp NOT NULL DEFAULT localtimestamp,
+  Periodo              varchar(6) DEFAULT '',
+  Clave                varchar(20) DEFAULT '',
+  Sistema              varchar(20) DEFAULT '',
+  Referencia           varchar(100) DEFAULT '',
+  Cargo                numeric(18,2) NOT NULL DEFAULT 0,
+  Abono                numeric(18,2) NOT NULL DEFAULT 0,
+  Saldo                numeric(18,2) DEFAULT 0,
+  Concepto             varchar(250) DEFAULT '',
+  Nombre               varchar(150) DEFAULT '',
+  Periodo_Conc         varchar(6) DEFAULT '',
+  Folio_Conc           varchar(20) NOT NULL DEFAULT '-',
+  Fecha_Conc           timestamp,
+  Poliza               varchar(20) DEFAULT '',
+  Fecha_Poliza         timestamp,
+  Folio_Aclaracion     varchar(30) DEFAULT '',
+  Fecha_Banco          timestamp,
+  Fum_Conciliacion     timestamp,
+  Usuario_Conciliacion varchar(25) DEFAULT '',
+  Tipo_Conciliacion    varchar(20) DEFAULT '',
+  Id_Usuario           varchar(25) DEFAULT '',
+  Fum                  timestamp NOT NULL DEFAULT localtimestamp,
+  PRIMARY KEY (Id_Cuenta, Movimiento)
+);
+
+CREATE TABLE TesMovBancos (
+  Id_Empresa           varchar(15) NOT NULL DEFAULT '',
+  Id_Cuenta            int,
+  Movimiento           varchar(20),
+  AutoNumSuc           varchar(20) DEFAULT '',
+  Fecha                timestamp NOT NULL DEFAULT localtimestamp,
+  Periodo              varchar(6) DEFAULT '',
+  Clave                varchar(20) DEFAULT '',
+  Sistema              varchar(20) DEFAULT '',
+  Referencia           varchar(100) DEFAULT '',
+  Cargo                numeric(18,2) NOT NULL DEFAULT 0,
+  Abono                numeric(18,2) NOT NULL DEFAULT 0,
+  Saldo                numeric(18,2) DEFAULT 0,
+  Concepto             varchar(250) DEFAULT '',
+  Nombre               varchar(150) DEFAULT '',
+  Periodo_Conc         varchar(6) DEFAULT '',
+  Folio_Conc           varchar(20) NOT NULL DEFAULT '-',
+  Fecha_Conc           timestamp,
+  Poliza               varchar(20) DEFAULT '',
+  Fecha_Poliza         timestamp,
+  Folio_Aclaracion     varchar(30) DEFAULT '',
+  Fum_Conciliacion     timestamp,
+  Usuario_Conciliacion varchar(25) DEFAULT '',
+  Tipo_Conciliacion    varchar(20) DEFAULT '',
+  Id_Usuario           varchar(25) DEFAULT '',
+  Fum                  timestamp NOT NULL DEFAULT localtimestamp,
+  PRIMARY KEY (Id_Cuenta, Movimiento)
+);
+
+-- ---------------------------------------------------------------------------------------------
+-- Rebates: frmAbcRebates, frmPolizasRebates
+-- ---------------------------------------------------------------------------------------------
+CREATE TABLE rbt.RbtRebates (
+  NumeroContrato varchar(25) PRIMARY KEY,
+  Id_Empresa     varchar(15) NOT NULL DEFAULT '',
+  NombreContrato varchar(150) NOT NULL DEFAULT '',
+  TipoRebate     varchar(30) NOT NULL DEFAULT '',
+  FechaInicio    timestamp NOT NULL,
+  FechaFin       timestamp NOT NULL,
+  Estatus        varchar(15) NOT NULL DEFAULT 'CAPTURA',
+  Id_Usuario     varchar(25) NOT NULL DEFAULT '',
+  Nota           int,
+  Poliza         varchar(20) DEFAULT '',
+  CPoliza        varchar(20) DEFAULT '',
+  PolizaNCR      varchar(20) DEFAULT '',
+  Fum            timestamp NOT NULL DEFAULT localtimestamp
+);
+
+CREATE TABLE rbt.RbtRebatesDet (
+  NumeroContrato     varchar(25) NOT NULL,
+  Articulo_Proveedor varchar(30) NOT NULL DEFAULT '',
+  Articulo_Interno   varchar(30) NOT NULL DEFAULT '',
+  Descripcion        varchar(200) NOT NULL DEFAULT '',
+  Unidad_Proveedor   varchar(10) NOT NULL DEFAULT '',
+  Cantidad_Proveedor numeric(18,4) NOT NULL DEFAULT 0,
+  Unidad_Interno     varchar(10) NOT NULL DEFAULT '',
+  Cantidad_Interno   numeric(18,4) NOT NULL DEFAULT 0,
+  Rebate             numeric(18,4) NOT NULL DEFAULT 0
+);
+
+-- EstableceSqlAplicaRebate reads rbt.RebatesDet (articulo = internal article of RbtRebatesDet)
+CREATE VIEW rbt.RebatesDet AS
+  SELECT NumeroContrato, Articulo_Interno AS Articulo, Articulo_Proveedor, Descripcion,
+         Unidad_Proveedor, Cantidad_Proveedor, Unidad_Interno, Cantidad_Interno, Rebate
+  FROM rbt.RbtRebatesDet;
+
+CREATE TABLE rbt.RbtConfiguracionRebate (
+  NumeroContrato varchar(25) NOT NULL,
+  Id_Sucursal    varchar(10) NOT NULL DEFAULT '',
+  Id_Cliente     varchar(15) NOT NULL DEFAULT '',
+  Nombre         varchar(150) NOT NULL DEFAULT ''
+);
+
+CREATE TABLE rbt.RbtAutorizacionesRebate (
+  NumeroContrato      varchar(25) NOT NULL,
+  UsuarioAutoriza     varchar(25) NOT NULL DEFAULT '',
+  Autoriza            varchar(100) NOT NULL DEFAULT '',
+  FechaSolcitud       timestamp NOT NULL DEFAULT localtimestamp,
+  EstatusAutorizacion varchar(15) NOT NULL DEFAULT 'AUTORIZADO'
+);
+
+-- Invoice lines of a contract and what is still to apply
+CREATE TABLE rbt.RbtAplicaRebate (
+  NumeroContrato   varchar(25) NOT NULL,
+  Factura          varchar(20) NOT NULL,
+  Articulo         varchar(30) NOT NULL DEFAULT '',
+  CantidadFactura  numeric(18,4) NOT NULL DEFAULT 0,
+  CantidadAplica   numeric(18,4) NOT NULL DEFAULT 0,
+  CantidadRestante numeric(18,4) NOT NULL DEFAULT 0
+);
+
+-- Claimed lines per invoice and period (yyyyMM); FacturaFirmada holds the signed invoice's picture
+CREATE TABLE rbt.RbtRebateReclamado (
+  NumeroContrato     varchar(25) NOT NULL,
+  Factura            varchar(20) NOT NULL,
+  Periodo            varchar(6) NOT NULL DEFAULT '',
+  Articulo_Proveedor varchar(30) NOT NULL DEFAULT '',
+  Articulo_Interno   varchar(30) NOT NULL DEFAULT '',
+  Descripcion        varchar(200) NOT NULL DEFAULT '',
+  Dscto              numeric(18,4) NOT NULL DEFAULT 0,
+  Dscto_Interno      numeric(18,4) NOT NULL DEFAULT 0,
+  Cantidad_Interno   numeric(18,4) NOT NULL DEFAULT 0,
+  Facturado          numeric(18,4) NOT NULL DEFAULT 0,
+  Reclamado          numeric(18,4) NOT NULL DEFAULT 0,
+  Importe            numeric(18,2) NOT NULL DEFAULT 0,
+  IVA                numeric(18,2) NOT NULL DEFAULT 0,
+  Total              numeric(18,2) NOT NULL DEFAULT 0,
+  FacturaFirmada     bytea,
+  Fum                timestamp NOT NULL DEFAULT localtimestamp
+);
+
+-- Supplier credit notes (NCR) imported per contract
+CREATE TABLE rbt.RbtNotasRebate (
+  NumeroContrato varchar(25) NOT NULL,
+  Nota           varchar(30) NOT NULL DEFAULT '',
+  CFDI_UUID      varchar(40) NOT NULL DEFAULT '',
+  Id_Empresa     varchar(15) NOT NULL DEFAULT '',
+  Xml            text,
+  Id_Usuario     varchar(25) NOT NULL DEFAULT '',
+  Fum            timestamp NOT NULL DEFAULT localtimestamp
+);
+
+-- == issue 5 conciliación ==
+
+-- == issue 6 cobranza ==
+
+-- == issue 7 reportes, timbrado y correo ==
+
+-- == issue 8 compensación ==
+
+-- == issue 9 rebates ==
+
+-- == issue 10 pólizas de rebate ==
+
+-- == issue 11 comisiones ==
+
+-- == issue 12 carta porte ==
+
