@@ -501,6 +501,43 @@ CREATE TABLE rbt.RbtNotasRebate (
 -- == issue 10 pólizas de rebate ==
 
 -- == issue 11 comisiones ==
+-- frmComisiones: the salesperson of each invoice, salespeople with their region (NORTE, OCCIDENTE,
+-- GENERAL), the invoice lines the commission reads (article, litres, sale and cost), the three
+-- factor tables, the litre objectives and the lists of what earns no commission.
+ALTER TABLE Facturas ADD COLUMN Id_Vendedor varchar(15) NOT NULL DEFAULT '';
+CREATE TABLE com.Vendedores (
+  Id_Vendedor varchar(15) PRIMARY KEY,
+  Nombre      varchar(150) NOT NULL DEFAULT '',
+  Region      varchar(20) NOT NULL DEFAULT 'GENERAL'
+);
+CREATE TABLE com.FacturasDet (
+  Movimiento  varchar(20) NOT NULL,
+  Renglon     int NOT NULL,
+  Articulo    varchar(30) NOT NULL,
+  Descripcion varchar(150) NOT NULL DEFAULT '',
+  Litros      numeric(18,4) NOT NULL DEFAULT 0,
+  Importe     numeric(18,2) NOT NULL DEFAULT 0,
+  Costo       numeric(18,2) NOT NULL DEFAULT 0,
+  PRIMARY KEY (Movimiento, Renglon)
+);
+CREATE TABLE com.MargBruto (Ubta numeric(9,2) NOT NULL, Factor numeric(9,4) NOT NULL, Escala varchar(20) NOT NULL DEFAULT '');
+CREATE TABLE com.EscVolVendido (Volumen numeric(9,2) NOT NULL, Factor numeric(9,4) NOT NULL);
+CREATE TABLE com.DiasCartera (Cartera varchar(20) NOT NULL DEFAULT '', Dias int NOT NULL, Factor numeric(9,4) NOT NULL);
+CREATE TABLE com.ObjetivosVendedor (
+  Empresa     varchar(15) NOT NULL DEFAULT '',
+  Id_Region   varchar(20) NOT NULL DEFAULT '',
+  Id_Vendedor varchar(15) NOT NULL,
+  Vendedor    varchar(150) NOT NULL DEFAULT '',
+  Ejercicio   int NOT NULL,
+  Periodo     int NOT NULL,
+  Litros      numeric(18,2) NOT NULL DEFAULT 0,
+  UsuarioAlta varchar(25) NOT NULL DEFAULT '',
+  FechaAlta   timestamp NOT NULL DEFAULT localtimestamp,
+  PRIMARY KEY (Ejercicio, Periodo, Id_Vendedor)
+);
+CREATE TABLE com.VendedoresSCOM (Id_Vendedor varchar(15) PRIMARY KEY, Nombre varchar(150) NOT NULL DEFAULT '', UsuarioAlta varchar(25) NOT NULL DEFAULT '', FechaAlta timestamp NOT NULL DEFAULT localtimestamp);
+CREATE TABLE com.ClientesSCOM (Id_Cliente varchar(15) PRIMARY KEY, Nombre varchar(150) NOT NULL DEFAULT '', UsuarioAlta varchar(25) NOT NULL DEFAULT '', FechaAlta timestamp NOT NULL DEFAULT localtimestamp);
+CREATE TABLE com.ArticulosSCOM (Articulo varchar(30) PRIMARY KEY, Nombre varchar(150) NOT NULL DEFAULT '', UsuarioAlta varchar(25) NOT NULL DEFAULT '', FechaAlta timestamp NOT NULL DEFAULT localtimestamp);
 
 -- == issue 12 carta porte ==
 
