@@ -265,7 +265,11 @@ Public Class ConsultasComisiones
 
     Private Sub Mostrar(ByVal Grid As DataGridView, ByVal Calculo As Func(Of DataTable), ByVal Titulo As String)
         Try
+            ' Mono's grid fails sizing AllCells columns while they are being bound: size them after.
+            Dim Modo = Grid.AutoSizeColumnsMode
+            Grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.None
             Grid.DataSource = Calculo()
+            Grid.AutoSizeColumnsMode = Modo
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Error ( " & Titulo & " )")
         End Try

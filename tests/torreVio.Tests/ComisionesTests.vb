@@ -196,12 +196,12 @@ Public Class ComisionesTests
         Recalcular(f)
         Assert.Equal({"COMC1", "COMC2", "COMC2"}, Columna(f.DGTest, "Id_Cliente"))
         Assert.Equal({"4", "1", "1"}, Columna(f.DGTest, "Pagos"))
-        Assert.Equal({45.84D, 1.2D, 5D}, f.DGTest.Rows.Cast(Of DataGridViewRow).Select(Function(r) CDec(r.Cells("Comision").Value)))
+        Assert.Equal({"45.84", "1.20", "5.00"}, Columna(f.DGTest, "Comision"))
 
         Llamar(f, "CambioTab", 2)
         Recalcular(f)
         Assert.Equal({"V1", "V2"}, Columna(f.dgv_comision_resumen, "Id_Vendedor"))
-        Assert.Equal({47.04D, 5D}, f.dgv_comision_resumen.Rows.Cast(Of DataGridViewRow).Select(Function(r) CDec(r.Cells("Comision").Value)))
+        Assert.Equal({"47.04", "5.00"}, Columna(f.dgv_comision_resumen, "Comision"))
 
         Dim Salida = Path.Combine(Path.GetTempPath(), "torreVio_" & Guid.NewGuid().ToString("N") & ".xlsx")
         RespuestasArchivo.Enqueue(Salida)
