@@ -92,29 +92,29 @@ Public Class ConsultasComisiones
     ''' The factor of a value in a table ordered ascending by its bound (Ubta, Volumen): the row
     ''' with the highest bound at or below it. Nothing when the value is below the first bound.
     ''' </summary>
-    Friend Shared Function FilaDesde(ByVal Tabla As DataTable, ByVal Valor As Decimal) As DataRow
+    Private Shared Function FilaDesde(ByVal Tabla As DataTable, ByVal Valor As Decimal) As DataRow
         Return Tabla.Rows.Cast(Of DataRow).LastOrDefault(Function(f) CDec(f(0)) <= Valor)
     End Function
 
     ''' <summary>
     ''' The days row: the one with the lowest Dias at or above the days. Nothing past the last.
     ''' </summary>
-    Friend Shared Function FilaHasta(ByVal Tabla As DataTable, ByVal Dias As Integer) As DataRow
+    Private Shared Function FilaHasta(ByVal Tabla As DataTable, ByVal Dias As Integer) As DataRow
         Return Tabla.Rows.Cast(Of DataRow).FirstOrDefault(Function(f) CInt(f(0)) >= Dias)
     End Function
 #End Region
 
 #Region "Objetivos"
     Private Function Desde(ByVal Ejercicio As Integer, ByVal Periodo As Integer) As Date
-        Return New Date(Math.Max(Ejercicio, 1), Math.Min(Math.Max(Periodo, 1), 12), 1)
+        Return New Date(Ejercicio, Periodo, 1)
     End Function
 
-    ''' <summary>Litres of the invoices dated in the month, by salesperson.</summary>
+    ''' <summary>Litres of the company's invoices dated in the month, by salesperson.</summary>
     Private Function LitrosVendidos(ByVal Ejercicio As Integer, ByVal Periodo As Integer) As Dictionary(Of String, Decimal)
         Dim Litros As New Dictionary(Of String, Decimal)
         For Each r As DataRow In Consulta("SELECT F.Id_Vendedor, sum(D.Litros) FROM Facturas F JOIN com.FacturasDet D ON D.Movimiento = F.Movimiento " &
-                                          "WHERE F.Fecha >= @Desde AND F.Fecha < @Hasta GROUP BY F.Id_Vendedor",
-                                          "@Desde", Desde(Ejercicio, Periodo), "@Hasta", Desde(Ejercicio, Periodo).AddMonths(1)).Rows
+                                          "WHERE F.Id_Empresa = @Empresa AND F.Fecha >= @Desde AND F.Fecha < @Hasta GROUP BY F.Id_Vendedor",
+                                          "@Empresa", Glb_Id_Empresa, "@Desde", Desde(Ejercicio, Periodo), "@Hasta", Desde(Ejercicio, Periodo).AddMonths(1)).Rows
             If Not IsDBNull(r(0)) Then Litros(Trim(r(0))) = CDec(r(1))
         Next
         Return Litros
@@ -126,7 +126,7 @@ Public Class ConsultasComisiones
                         "@Ejercicio", Ejercicio, "@Periodo", Periodo)
     End Function
 
-    Friend Shared Function Alcance(ByVal Real As Decimal, ByVal Objetivo As Decimal) As Decimal
+    Private Shared Function Alcance(ByVal Real As Decimal, ByVal Objetivo As Decimal) As Decimal
         If Objetivo <= 0 Then Return 0
         Return Math.Round(Real / Objetivo * 100, 2)
     End Function
