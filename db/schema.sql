@@ -499,6 +499,37 @@ CREATE TABLE rbt.RbtNotasRebate (
 -- == issue 9 rebates ==
 
 -- == issue 10 pólizas de rebate ==
+-- Total of an imported credit note (the CFDI's Total)
+ALTER TABLE rbt.RbtNotasRebate ADD COLUMN Total numeric(18,2) NOT NULL DEFAULT 0;
+
+-- rbt.Registrar_XML_NCR (called by name, see stubs/SqlServer): registers the supplier's credit
+-- note CFDI for a contract: its UUID (TimbreFiscalDigital), Serie+Folio as the note, its Total and
+-- the XML. iError 1: the UUID is already registered; 2: the XML has no stamp (UUID).
+CREATE FUNCTION rbt.Registrar_XML_NCR(id_empresa text, sxml text, numerocontrato text, id_usuario text,
+                                      OUT ierror int, OUT msg text) LANGUAGE plpgsql AS $$
+DECLARE
+  x xml := xmlparse(DOCUMENT sxml);
+  vUUID text := upper((xpath('//*[local-name()="TimbreFiscalDigital"]/@UUID', x))[1]::text);
+  vNota text := coalesce((xpath('/*/@Serie', x))[1]::text, '') || coalesce((xpath('/*/@Folio', x))[1]::text, '');
+  vTotal numeric := coalesce((xpath('/*/@Total', x))[1]::text, '0')::numeric;
+BEGIN
+  ierror := 0; msg := '';
+  IF vUUID IS NULL THEN
+    ierror := 2; msg := 'El XML de la nota ' || vNota || ' no esta timbrado (no tiene UUID)';
+  ELSIF EXISTS (SELECT 1 FROM rbt.RbtNotasRebate N WHERE upper(N.CFDI_UUID) = vUUID) THEN
+    ierror := 1; msg := 'La nota de credito ' || vNota || ' con UUID ' || vUUID || ' ya esta registrada';
+  ELSE
+    INSERT INTO rbt.RbtNotasRebate (NumeroContrato, Nota, CFDI_UUID, Id_Empresa, Xml, Id_Usuario, Total)
+    VALUES (registrar_xml_ncr.numerocontrato, vNota, vUUID, registrar_xml_ncr.id_empresa, sxml, registrar_xml_ncr.id_usuario, vTotal);
+  END IF;
+END $$;
+
+-- rbt.spr_GetXML_NCR: the stored XML of a contract's credit note by its UUID (NULL when none).
+CREATE FUNCTION rbt.spr_GetXML_NCR(numerocontrato text, uuid text, OUT sxml text, OUT ierror int, OUT msg text)
+  LANGUAGE sql AS $$
+  SELECT (SELECT N.Xml FROM rbt.RbtNotasRebate N WHERE N.NumeroContrato = $1 AND upper(N.CFDI_UUID) = upper($2) LIMIT 1), 0, ''
+$$;
+
 
 -- == issue 11 comisiones ==
 

@@ -57,6 +57,16 @@ INSERT INTO Parametros (Parametro, Llave1, Modulo, Descripcion, Valor) VALUES
 -- == issue 9 rebates ==
 
 -- == issue 10 pólizas de rebate ==
+-- Accounts of the rebate provision voucher (RBT_Genera_Nota_Provision)
+INSERT INTO CuentasCtb (Id_Empresa, Id_CuentaCtb, Nombre) VALUES
+  ('1', '1150-001', 'REBATES POR COBRAR'),
+  ('1', '4150-001', 'INGRESOS POR REBATES'),
+  ('1', '2160-001', 'IVA PENDIENTE DE TRASLADAR');
+INSERT INTO Parametros (Parametro, Llave1, Modulo, Descripcion, Valor) VALUES
+  ('CTA_REBATE', 'POR_COBRAR', 'REBATES', 'Cuenta de rebates por cobrar (cargo de la provision)', '1150-001'),
+  ('CTA_REBATE', 'INGRESO', 'REBATES', 'Cuenta de ingresos por rebates (abono de la provision)', '4150-001'),
+  ('CTA_REBATE', 'IVA', 'REBATES', 'Cuenta de IVA pendiente del rebate (abono de la provision)', '2160-001');
+
 
 -- == issue 11 comisiones ==
 
