@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Controls of frmPolizasRebates (declared in its designer files and in frmPolizasRebates.3.vb):
 ''' the action bar and the three tab pages, all in SSTAB at load (ResetTABS takes them off and
-''' back). Grid columns follow the order of each Rows.Add and the names of the bound tables.
+''' back). Grid columns follow the order of each Rows.Add and the names of the bound tables; their
+''' names are spelt as FormateaGrid looks them up (Mono compares column names case-sensitively).
 ''' </summary>
 Partial Public Class frmPolizasRebates
 
@@ -54,7 +55,7 @@ Partial Public Class frmPolizasRebates
         pnlConsultas.Controls.Add(FrameConsultas) : pnlConsultas.Dock = DockStyle.Top : pnlConsultas.Height = 65
         ColRTipoRebate = Columna("ColRTipoRebate", "Tipo") : ColRNumContrato = Columna("ColRNumContrato", "Contrato")
         ColRNomContrato = Columna("ColRNomContrato", "Nombre") : ColRNumArt = Columna("ColRNumArt", "Artículos")
-        ColRImporte = Columna("ColRImporte", "Importe") : ColRIVA = Columna("ColRIVA", "IVA") : ColRTotal = Columna("ColRTotal", "Total")
+        ColRImporte = Columna("ColRImporte", "Importe") : ColRIVA = Columna("ColRIva", "IVA") : ColRTotal = Columna("ColRTotal", "Total")
         ColRFechaInicio = Columna("ColRFechaInicio", "Inicio") : ColRFechaFin = Columna("ColRFechaFin", "Fin")
         ColREstatus = Columna("ColREstatus", "Estatus") : ColRNota = Columna("ColRNota", "Nota")
         ColRPolizaPro = ColumnaBoton("ColRPolizaPro", "Póliza provisión") : ColRCPolizaPro = ColumnaBoton("ColRCPolizaPro", "Cancelación provisión")
@@ -79,7 +80,7 @@ Partial Public Class frmPolizasRebates
         ColRRArticulo = Columna("ColRRArticulo", "Artículo", "articulo")
         ColRRDescripcion = Columna("ColRRDescripcion", "Descripción", "descripcion") : ColRRDescto = Columna("ColRRDescto", "Rebate", "dscto")
         ColRRCantidad = Columna("ColRRCantidad", "Reclamado", "reclamo") : ColRRImporte = Columna("ColRRImporte", "Importe", "importe")
-        ColRRIVA = Columna("ColRRIVA", "IVA", "iva") : ColRRTotal = Columna("ColRRTotal", "Total", "total")
+        ColRRIVA = Columna("ColRRIva", "IVA", "iva") : ColRRTotal = Columna("ColRRTotal", "Total", "total")
         Rejilla(dgvResumenRebate, ColRRArticulo, ColRRDescripcion, ColRRDescto, ColRRCantidad, ColRRImporte, ColRRIVA, ColRRTotal)
         Cold_Sucursal = Columna("Cold_Sucursal", "Sucursal", "id_sucursal") : Cold_Cliente = Columna("Cold_Cliente", "Cliente", "cliente")
         Cold_Factura = Columna("Cold_Factura", "Factura", "factura") : Cold_Folio = Columna("Cold_Folio", "Folio", "folio")
@@ -90,8 +91,8 @@ Partial Public Class frmPolizasRebates
         Cold_dscto_proveedor = Columna("Cold_dscto_proveedor", "Rebate proveedor", "dscto")
         Cold_dscto_interno = Columna("Cold_dscto_interno", "Rebate interno", "dscto_interno")
         Cold_facturado = Columna("Cold_facturado", "Facturado", "facturado") : Cold_reclamado = Columna("Cold_reclamado", "Reclamado", "reclamado")
-        Cold_Importe = Columna("Cold_Importe", "Importe", "importe") : Cold_IVA = Columna("Cold_IVA", "IVA", "iva")
-        Cold_Total = Columna("Cold_Total", "Total", "total")
+        Cold_Importe = Columna("Cold_importe", "Importe", "importe") : Cold_IVA = Columna("Cold_iva", "IVA", "iva")
+        Cold_Total = Columna("Cold_total", "Total", "total")
         Rejilla(dgvDetalleRebates, Cold_Sucursal, Cold_Cliente, Cold_Factura, Cold_Folio, Cold_Fecha, Cold_articulo_proveedor, Cold_articulo_interno,
                 Cold_descripcion, Cold_dscto_proveedor, Cold_dscto_interno, Cold_facturado, Cold_reclamado, Cold_Importe, Cold_IVA, Cold_Total)
         Apila(PanelEtiquetaResumen, DockStyle.Fill, lblResumenRebate) : PanelEtiquetaResumen.Dock = DockStyle.Top : PanelEtiquetaResumen.Height = 22
