@@ -68,6 +68,19 @@ Public Class PolizasRebatesTests
         Return Archivo
     End Function
 
+    ''' <summary>
+    ''' Answers the image dialog as AlPedirArchivo does, once Mono's file view has drawn the folder's
+    ''' thumbnails (closing it while it still draws them hangs).
+    ''' </summary>
+    Private Shared Sub AlPedirImagen(ByVal Archivo As String)
+        AlAbrir(Of Form)(Sub(d)
+                             Esperar(1500)
+                             Dim Controles = d.Controls.Cast(Of Control)()
+                             Controles.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = Archivo
+                             Controles.OfType(Of Button).First(Function(b) b.Text = "Open").PerformClick()
+                         End Sub, "DialogForm")
+    End Sub
+
     <Fact>
     Public Sub ListaLosFinalizadosConSusFiltros()
         Preparar()
@@ -227,6 +240,7 @@ Public Class PolizasRebatesTests
     <Fact>
     Public Sub SubeYVeLaImagenDeLaFacturaFirmada()
         Preparar()
+        Ejecutar("DELETE FROM rbt.RbtRebateReclamado WHERE Periodo = '202303'")
         Dim Numero = Contrato("FINALIZADO", New Date(2023, 3, 1))
         Dim Norte = Reclamo(Numero, "02", New Date(2023, 3, 10), 80D)
         Dim Matriz = Reclamo(Numero, "01", New Date(2023, 3, 12), 20D)
@@ -247,7 +261,7 @@ Public Class PolizasRebatesTests
             Using b As New Bitmap(40, 30)
                 b.Save(Imagen, Imaging.ImageFormat.Png)
             End Using
-            AlPedirArchivo(Imagen)
+            AlPedirImagen(Imagen)
             Llamar(f, "dgvFacturasFirmadas_CellClick", f.dgvFacturasFirmadas, New DataGridViewCellEventArgs(f.ColSubirImg.Index, 0))
             Assert.Equal(0, f.dgvFacturasFirmadas.Rows.Count)
             Dim Guardada = DirectCast(Escalar("SELECT FacturaFirmada FROM rbt.RbtRebateReclamado WHERE Factura = @p0", Norte), Byte())
@@ -258,6 +272,7 @@ Public Class PolizasRebatesTests
             f.dgvFacturasFirmadas.CurrentCell = f.dgvFacturasFirmadas.Rows(0).Cells(0)
             Llamar(f, "dgvFacturasFirmadas_CellClick", f.dgvFacturasFirmadas, New DataGridViewCellEventArgs(f.ColVerIMG.Index, 0))
             Assert.Equal(Guardada, File.ReadAllBytes(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Factura.JPG")))
+            File.Delete(Imagen)
         End Using
     End Sub
 End Class
