@@ -18,7 +18,7 @@ Public Class MdiPrincipal
     End Sub
 
     Private Sub mnuAbcRebates_Click(sender As Object, e As EventArgs) Handles mnuAbcRebates.Click
-        'AbrirPantalla(New frmAbcRebates) ' issue 9
+        AbrirPantalla(New frmAbcRebates)
     End Sub
 
     Private Sub mnuPolizasRebates_Click(sender As Object, e As EventArgs) Handles mnuPolizasRebates.Click

@@ -67,7 +67,7 @@ Partial Public Class frmAbcRebates
                                     myImage.RotateFlip(RotateFlipType.Rotate90FlipNone) ' Rota 90 grados
                                 End If
                                 ' Convertir System.Drawing.Image a iTextSharp.text.Image
-                                Dim pdfImage As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(myImage, System.Drawing.Imaging.ImageFormat.Jpeg)
+                                Dim pdfImage As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(Conexiones.ImageToByteArray(myImage))
                                 ' Ajustar el tamaño de la imagen en el PDF
                                 pdfImage.ScaleToFit(myPdfDocFactura.PageSize.Width - 10, myPdfDocFactura.PageSize.Height - 10) ' Ajustar al tamaño del PDF
                                 pdfImage.Alignment = Element.ALIGN_MIDDLE
