@@ -1,10 +1,11 @@
 # Sourced by test.sh and start.sh: installs what is missing and starts the services.
-# PG_PORT (15432), TDS_PORT (14330) and PAC_PORT (8089) may be set to run a second copy.
+# PG_PORT (15432), TDS_PORT (14330), PAC_PORT (8089) and AZURITE_PORT (10000) may be set to run a second copy.
 set -e
 RAIZ=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
 PG_PORT=${PG_PORT:-15432}
 TDS_PORT=${TDS_PORT:-14330}
 PAC_PORT=${PAC_PORT:-8089}
+AZURITE_PORT=${AZURITE_PORT:-10000}
 PGBIN=/usr/lib/postgresql/15/bin
 VAR="$RAIZ/.var"
 mkdir -p "$VAR"
@@ -15,6 +16,7 @@ instalar() {
   command -v xvfb-run >/dev/null || faltan="$faltan xvfb"
   [ -x "$PGBIN/initdb" ] || faltan="$faltan postgresql"
   command -v xauth >/dev/null || faltan="$faltan xauth"
+  command -v npm >/dev/null || faltan="$faltan npm"
   if [ -n "$faltan" ]; then
     apt-get update -qq
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $faltan >/dev/null
@@ -59,6 +61,20 @@ iniciar_standin() {
   echo "$1 no arrancó en el puerto $2"; cat "$VAR/$1.log"; return 1
 }
 
+# Azure Blob Storage emulator (npm azurite), blob service only, in memory, on 127.0.0.1:$AZURITE_PORT.
+iniciar_azurite() {
+  local dir="$VAR/azurite"
+  [ -x "$dir/node_modules/.bin/azurite-blob" ] || npm install --prefix "$dir" --no-audit --no-fund -s azurite@3.37.0 >/dev/null
+  if [ -f "$VAR/azurite.pid" ]; then kill "$(cat "$VAR/azurite.pid")" 2>/dev/null || true; fi
+  "$dir/node_modules/.bin/azurite-blob" --blobHost 127.0.0.1 --blobPort "$AZURITE_PORT" --inMemoryPersistence --skipApiVersionCheck --silent >"$VAR/azurite.log" 2>&1 &
+  echo $! >"$VAR/azurite.pid"
+  for i in $(seq 1 100); do
+    (exec 3<>/dev/tcp/127.0.0.1/$AZURITE_PORT) 2>/dev/null && break
+    sleep 0.2
+  done
+  export TORREVIO_BLOBS="DefaultEndpointsProtocol=http;AccountName=devstoreaccount1;AccountKey=Eby8vdM02xNOcqFlqUwJPLlmEtlCDXJ1OUzFT50uSRZ6IFsuFq2UVErCz4I6tq/K1SZFPTOtr/KBHBeksoGMGw==;BlobEndpoint=http://127.0.0.1:$AZURITE_PORT/devstoreaccount1;"
+}
+
 iniciar_servicios() {
   instalar
   iniciar_postgres
@@ -66,12 +82,13 @@ iniciar_servicios() {
   export PG_CNN="Host=127.0.0.1;Port=$PG_PORT;Username=postgres;Database=torrevio;Pooling=false"
   [ -d "$RAIZ/stubs/SqlServer" ] && iniciar_standin SqlServer "$TDS_PORT" SqlServer
   [ -d "$RAIZ/stubs/Pac" ] && PAC_DATA="$VAR/pac" iniciar_standin Pac "$PAC_PORT" Pac
+  iniciar_azurite
   export TORREVIO_CNN="Server=127.0.0.1,$TDS_PORT;Database=torrevio;User Id=sa;Password=torrevio;Encrypt=false"
   export MONO_IOMAP=all
 }
 
 detener_servicios() {
-  for s in SqlServer Pac; do
+  for s in SqlServer Pac azurite; do
     if [ -f "$VAR/$s.pid" ]; then kill "$(cat "$VAR/$s.pid")" 2>/dev/null || true; rm -f "$VAR/$s.pid"; fi
   done
 }
