@@ -85,7 +85,7 @@ Partial Public Class frmAbcRebates
                 ' file.
                 myPdfDocFactura.Close()
 
-                System.Diagnostics.Process.Start(_filenameFND)
+                AbrirEnNavegador(_filenameFND)
                 miBackWorker.CancelarModal()
 
                 MsgBox("Se Genero el archivo PDF para el Rebate " + Me.NumeroContrato, MsgBoxStyle.Information, "Informacion")
@@ -146,7 +146,7 @@ Partial Public Class frmAbcRebates
                     Using Proceso As New System.Diagnostics.Process()
                         Proceso.StartInfo.FileName = tempFilePath
                         ' The file path opens through its Windows file association.
-                        Proceso.Start()
+                        AbrirEnNavegador(Proceso.StartInfo.FileName)
                     End Using
                 Else
                     ' Manejar el caso en que el blob no se encuentre o haya un error

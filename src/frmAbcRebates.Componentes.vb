@@ -2,7 +2,8 @@
 ''' Controls of frmAbcRebates (declared in its designer files and in frmAbcRebates.3.vb): the
 ''' action bar, and the four tab pages of which only the contract list starts in SSTAB
 ''' (ResetTABS parents the others). Grid columns follow the order of each Rows.Add and the
-''' names of the bound tables.
+''' names of the bound tables; their names are spelt as FormateaGrid looks them up (Mono finds a
+''' column by name case-sensitively).
 ''' </summary>
 Partial Public Class frmAbcRebates
 
@@ -117,7 +118,7 @@ Partial Public Class frmAbcRebates
         ColRRArticulo = Columna("ColRRArticulo", "Artículo", "articulo")
         ColRRDescripcion = Columna("ColRRDescripcion", "Descripción", "descripcion") : ColRRDescto = Columna("ColRRDescto", "Rebate", "dscto")
         ColRRCantidad = Columna("ColRRCantidad", "Reclamado", "reclamo") : ColRRImporte = Columna("ColRRImporte", "Importe", "importe")
-        ColRRIVA = Columna("ColRRIVA", "IVA", "iva")
+        ColRRIVA = Columna("ColRRIva", "IVA", "iva")
         ColRRTotal = Columna("ColRRTotal", "Total", "total")
         Rejilla(dgvResumenRebate, ColRRArticulo, ColRRDescripcion, ColRRDescto, ColRRCantidad, ColRRImporte, ColRRIVA, ColRRTotal)
         Cold_Sucursal = Columna("Cold_Sucursal", "Sucursal", "id_sucursal") : Cold_Cliente = Columna("Cold_Cliente", "Cliente", "cliente")
@@ -129,8 +130,8 @@ Partial Public Class frmAbcRebates
         Cold_dscto_proveedor = Columna("Cold_dscto_proveedor", "Rebate proveedor", "dscto")
         Cold_dscto_interno = Columna("Cold_dscto_interno", "Rebate interno", "dscto_interno")
         Cold_facturado = Columna("Cold_facturado", "Facturado", "facturado") : Cold_reclamado = Columna("Cold_reclamado", "Reclamado", "reclamado")
-        Cold_Importe = Columna("Cold_Importe", "Importe", "importe") : Cold_IVA = Columna("Cold_IVA", "IVA", "iva")
-        Cold_Total = Columna("Cold_Total", "Total", "total")
+        Cold_Importe = Columna("Cold_importe", "Importe", "importe") : Cold_IVA = Columna("Cold_iva", "IVA", "iva")
+        Cold_Total = Columna("Cold_total", "Total", "total")
         Rejilla(dgvDetalleRebates, Cold_Sucursal, Cold_Cliente, Cold_Factura, Cold_Folio, Cold_Fecha, Cold_articulo_proveedor, Cold_articulo_interno,
                 Cold_descripcion, Cold_dscto_proveedor, Cold_dscto_interno, Cold_facturado, Cold_reclamado, Cold_Importe, Cold_IVA, Cold_Total)
         Apila(PanelEtiquetaResumen, DockStyle.Fill, lblResumenRebate) : PanelEtiquetaResumen.Dock = DockStyle.Top : PanelEtiquetaResumen.Height = 25
