@@ -76,7 +76,7 @@ Partial Public Class frmAbcRebates
         Etiqueta(PanelNomcontrato, Panel18, Label18, lblArtNombreContrato)
         Etiqueta(PanelTPRebate, Panel21, Label19, lblArtTipoRebate)
         Etiqueta(Panel15, lblVigenciaInicio, lblVigenciaFin, Nothing)
-        Apila(PanelEtiquetas, DockStyle.Left, panelNumcontrato, Panel16, PanelNomcontrato, Panel19, PanelTPRebate, Panel22, Panel15)
+        Apila(PanelEtiquetas, DockStyle.Left, Nothing, panelNumcontrato, Panel16, PanelNomcontrato, Panel19, PanelTPRebate, Panel22, Panel15)
         PanelEtiquetas.Dock = DockStyle.Top : PanelEtiquetas.Height = 50
         Label5.Text = "Artículos" : Label1.Text = "Sucursales y clientes" : Label6.Text = "Autorizaciones"
         Colarticulo_proveedor = Columna("Colarticulo_proveedor", "Artículo proveedor") : ColIRDescripcion = Columna("ColIRDescripcion", "Descripción")
@@ -92,14 +92,14 @@ Partial Public Class frmAbcRebates
         Rejilla(dgvConfiguracionRebate, ColConfigSucursal, ColConfigCliente, ColconfigNombreCliente)
         Apila(SplitContainer1.Panel1, DockStyle.Top, dgvRebateArticulos, Label5)
         Apila(SplitContainer1.Panel2, DockStyle.Top, dgvConfiguracionRebate, Label1)
-        SplitContainer1.Orientation = Orientation.Horizontal : SplitContainer1.Dock = DockStyle.Fill
+        SplitContainer1.Orientation = Orientation.Horizontal : SplitContainer1.Dock = DockStyle.Fill : SplitContainer1.FixedPanel = FixedPanel.Panel1
         ColAutUsuario = Columna("ColAutUsuario", "Usuario") : ColAutNombre = Columna("ColAutNombre", "Autoriza")
         ColAutFechaSolcitud = Columna("ColAutFechaSolcitud", "Fecha")
         ColAutFAprobacion = Columna("ColAutFAprobacion", "Estatus")
         Rejilla(dgvAutorizaciones, ColAutUsuario, ColAutNombre, ColAutFechaSolcitud, ColAutFAprobacion)
         BtnAutorizar.Dock = DockStyle.Left : Label6.Dock = DockStyle.Left
-        Apila(Panel13, DockStyle.Left, Label6, BtnAutorizar) : Panel13.Dock = DockStyle.Top : Panel13.Height = 30
-        Apila(pnlAutorizacion, DockStyle.Top, dgvAutorizaciones, Panel13) : pnlAutorizacion.Dock = DockStyle.Bottom : pnlAutorizacion.Height = 160
+        Apila(Panel13, DockStyle.Left, Nothing, Label6, BtnAutorizar) : Panel13.Dock = DockStyle.Top : Panel13.Height = 30
+        Apila(pnlAutorizacion, DockStyle.Top, dgvAutorizaciones, Panel13) : pnlAutorizacion.Dock = DockStyle.Bottom : pnlAutorizacion.Height = 130
         Pagina(TabConfiguracion, "Contrato", SplitContainer1, pnlAutorizacion, PanelEtiquetas)
 
         ' Detail: totals, summary by article and claimed lines
@@ -108,7 +108,7 @@ Partial Public Class frmAbcRebates
         Etiqueta(PanelTotImporte, Panel29, Label17, lblTotImporteRebate)
         Etiqueta(PanelTotIVA, Panel26, Label11, lblTotIvaRebate)
         Etiqueta(PanelTotRbt, Panel34, Label23, lblTotTotalRebate)
-        Apila(PanelTotales, DockStyle.Left, PanelTotNum, Panel33, PanelTotImporte, Panel30, PanelTotIVA, Panel27, PanelTotRbt, Panel17)
+        Apila(PanelTotales, DockStyle.Left, Nothing, PanelTotNum, Panel33, PanelTotImporte, Panel30, PanelTotIVA, Panel27, PanelTotRbt, Panel17)
         PanelTotales.Dock = DockStyle.Top : PanelTotales.Height = 50
         Label7.Text = "Periodo"
         Fila(Panel1, 0, 5, Label7, CboPeriodoD, Button1) : Panel1.Size = New Size(330, 35)
@@ -139,7 +139,7 @@ Partial Public Class frmAbcRebates
         Apila(PanelTotalAgrupado, DockStyle.Top, PanelResumen, PanelEtiquetaResumen) : PanelTotalAgrupado.Dock = DockStyle.Top : PanelTotalAgrupado.Height = 200
         Apila(Panel3, DockStyle.Fill, Label14) : Panel3.Dock = DockStyle.Top : Panel3.Height = 25
         Apila(PanelDetalle, DockStyle.Fill, dgvDetalleRebates) : PanelDetalle.Dock = DockStyle.Fill
-        Apila(PaneTotallDetalle, DockStyle.Top, PanelDetalle, Panel3, Panel23) : Panel23.Height = 5 : PaneTotallDetalle.Dock = DockStyle.Fill
+        Apila(PaneTotallDetalle, DockStyle.Top, PanelDetalle, Panel23, Panel3) : Panel23.Height = 5 : PaneTotallDetalle.Dock = DockStyle.Fill
         Pagina(TabCalculo, "Detalle", PaneTotallDetalle, PanelTotalAgrupado, PanelBotonera, PanelTotales)
 
         ' Signed invoices
@@ -161,12 +161,12 @@ Partial Public Class frmAbcRebates
         Controls.Add(SSTAB)
         Controls.Add(FrameAcciones)
         Text = "Rebates"
-        ClientSize = New Size(1100, 680)
+        ClientSize = New Size(1100, 760)
         ResumeLayout(False)
     End Sub
 
     Private Function Boton(Texto As String) As Button
-        Return New Button With {.Text = Texto, .Size = New Size(95, 28)}
+        Return New Button With {.Text = Texto, .Size = New Size(Math.Max(95, TextRenderer.MeasureText(Texto, Font).Width + 20), 28)}
     End Function
 
     ' Lays controls out left to right from x, at height y.
@@ -179,10 +179,15 @@ Partial Public Class frmAbcRebates
         Next
     End Sub
 
-    ' Docks the controls in the container; the first one added is laid out last.
-    Private Sub Apila(Padre As Control, Lado As DockStyle, ParamArray Hijos() As Control)
-        For Each c In Hijos
-            If c.Dock = DockStyle.None Then c.Dock = If(c Is Hijos(0), DockStyle.Fill, Lado)
+    ' Fills the container with Relleno and docks the others to one side, in order from that side
+    ' (the control added last is docked first).
+    Private Sub Apila(Padre As Control, Lado As DockStyle, Relleno As Control, ParamArray Hijos() As Control)
+        If Relleno IsNot Nothing Then
+            Relleno.Dock = DockStyle.Fill
+            Padre.Controls.Add(Relleno)
+        End If
+        For Each c In Hijos.Reverse()
+            If c.Dock = DockStyle.None Then c.Dock = Lado
             If TypeOf c Is Label AndAlso c.Dock = DockStyle.Top Then c.Height = 22
             If TypeOf c Is Panel AndAlso c.Dock = DockStyle.Left AndAlso c.Controls.Count = 0 Then c.Width = 5
             Padre.Controls.Add(c)
@@ -206,6 +211,7 @@ Partial Public Class frmAbcRebates
 
     Private Sub Pagina(Tab As TabPage, Titulo As String, ParamArray Hijos() As Control)
         Tab.Text = Titulo
+        Tab.Size = New Size(1092, 700)
         Tab.Controls.AddRange(Hijos)
     End Sub
 
