@@ -29,7 +29,7 @@ iniciar_postgres() {
   fi
   chown -R postgres "$datos"
   if ! su postgres -c "$PGBIN/pg_ctl -D '$datos' status" >/dev/null 2>&1; then
-    su postgres -c "$PGBIN/pg_ctl -D '$datos' -o '-p $PG_PORT -k /tmp -c listen_addresses=127.0.0.1' -l '$VAR/postgres.log' -w start" >/dev/null
+    su postgres -c "$PGBIN/pg_ctl -D '$datos' -o '-p $PG_PORT -k /tmp -c listen_addresses=127.0.0.1' -l '$datos/postgres.log' -w start" >/dev/null
   fi
 }
 
