@@ -5,7 +5,7 @@ Imports Azure.Storage.Blobs
 ''' frmAbcRebates (menu Rebates) through its own handlers: list, import, open, authorize, detail,
 ''' signed invoices, delete and finalize. Contracts carry a new number per test; their articles are
 ''' P-1/A-1 (1 supplier unit per 12 internal, rebate 1.5) and P-2/A-2 (1 per 6, rebate 2.5), for
-''' branch 01 and customer C1.
+''' branch 01 and a customer of its own (numbered as the contract).
 ''' </summary>
 Public Class RebatesTests
     Private Shared Function Nuevo() As String
@@ -17,13 +17,14 @@ Public Class RebatesTests
                  "VALUES (@p0, '1', 'Aceites', 'Volumen', @p1, @p2, @p3, '1')", Num, Inicio, Fin, Estatus)
         Ejecutar("INSERT INTO rbt.RbtRebatesDet (NumeroContrato, Articulo_Proveedor, Articulo_Interno, Descripcion, Cantidad_Proveedor, Cantidad_Interno, Rebate) " &
                  "VALUES (@p0, 'P-1', 'A-1', 'Aceite', 1, 12, 1.5), (@p0, 'P-2', 'A-2', 'Grasa', 1, 6, 2.5)", Num)
-        Ejecutar("INSERT INTO rbt.RbtConfiguracionRebate (NumeroContrato, Id_Sucursal, Id_Cliente, Nombre) VALUES (@p0, '01', 'C1', 'CLIENTE UNO')", Num)
+        Ejecutar("INSERT INTO rbt.RbtConfiguracionRebate (NumeroContrato, Id_Sucursal, Id_Cliente, Nombre) VALUES (@p0, '01', @p0, 'CLIENTE UNO')", Num)
     End Sub
 
-    ' An invoice of customer C1 with one line (internal article, quantity) and its CFDI XML.
-    Private Shared Sub Factura(Mov As String, Fecha As Date, Sucursal As String, Articulo As String, Cantidad As Integer)
-        Ejecutar("INSERT INTO Facturas (Movimiento, Id_Empresa, Id_Sucursal, Folio, Fecha, Id_Cliente, NomFac, Xml) VALUES (@p0, '1', @p1, @p0, @p2, 'C1', 'CLIENTE UNO', @p3)",
-                 Mov, Sucursal, Fecha, "<Comprobante Folio=""" & Mov & """/>")
+    ' Invoice Num-i of the contract's customer with one line (internal article, quantity) and its CFDI XML.
+    Private Shared Sub Factura(Num As String, i As Integer, Fecha As Date, Sucursal As String, Articulo As String, Cantidad As Integer)
+        Dim Mov = Num & "-" & i
+        Ejecutar("INSERT INTO Facturas (Movimiento, Id_Empresa, Id_Sucursal, Folio, Fecha, Id_Cliente, NomFac, Xml) VALUES (@p0, '1', @p1, @p0, @p2, @p3, 'CLIENTE UNO', @p4)",
+                 Mov, Sucursal, Fecha, Num, "<Comprobante Folio=""" & Mov & """/>")
         Ejecutar("INSERT INTO FacturasDet (Movimiento, Articulo, Cantidad) VALUES (@p0, @p1, @p2)", Mov, Articulo, Cantidad)
     End Sub
 
@@ -180,11 +181,11 @@ Public Class RebatesTests
         Dim Num = Nuevo(), C = Nuevo()
         Contrato(Num, "AUTORIZADO")
         Contrato(C, "CAPTURA")
-        Factura(Num & "-1", #2/10/2024 3:00:00 PM#, "01", "A-1", 24)   ' 2 supplier units x 1.5 = 3.00
+        Factura(Num, 1, #2/10/2024 3:00:00 PM#, "01", "A-1", 24)   ' 2 supplier units x 1.5 = 3.00
         Ejecutar("INSERT INTO FacturasDet (Movimiento, Articulo, Cantidad) VALUES (@p0, 'A-9', 5)", Num & "-1")
-        Factura(Num & "-2", #3/31/2024 6:00:00 PM#, "01", "A-2", 12)   ' 2 x 2.5 = 5.00
-        Factura(Num & "-3", #3/5/2024#, "02", "A-1", 12)               ' branch not in the contract
-        Factura(Num & "-4", #4/1/2024#, "01", "A-1", 12)               ' after the contract
+        Factura(Num, 2, #3/31/2024 6:00:00 PM#, "01", "A-2", 12)   ' 2 x 2.5 = 5.00
+        Factura(Num, 3, #3/5/2024#, "02", "A-1", 12)               ' branch not in the contract
+        Factura(Num, 4, #4/1/2024#, "01", "A-1", 12)               ' after the contract
         Dim f = Abrir()
         Elegir(f, Num)
 
@@ -227,10 +228,10 @@ Public Class RebatesTests
     Public Sub FacturasFirmadasImagenesPdfYXml()
         Dim Num = Nuevo()
         Contrato(Num, "AUTORIZADO")
-        Factura(Num & "-1", #2/10/2024#, "01", "A-1", 12)
-        Factura(Num & "-2", #2/20/2024#, "01", "A-1", 12)
-        Factura(Num & "-3", #3/10/2024#, "01", "A-2", 6)
-        Factura(Num & "-4", #3/20/2024#, "01", "A-2", 6)
+        Factura(Num, 1, #2/10/2024#, "01", "A-1", 12)
+        Factura(Num, 2, #2/20/2024#, "01", "A-1", 12)
+        Factura(Num, 3, #3/10/2024#, "01", "A-2", 6)
+        Factura(Num, 4, #3/20/2024#, "01", "A-2", 6)
         Conexiones.RBT_CalcularCobroRebate(Num)
         ' Pictures: invoice 1 and 3 in blob storage, 4 names a blob that is not there, 2 has none.
         Dim Imagen As New Bitmap(60, 40)
