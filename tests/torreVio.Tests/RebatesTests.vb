@@ -28,10 +28,12 @@ Public Class RebatesTests
         Ejecutar("INSERT INTO FacturasDet (Movimiento, Articulo, Cantidad) VALUES (@p0, @p1, @p2)", Mov, Articulo, Cantidad)
     End Sub
 
-    ' The screen reads back dates it wrote as dd/MM/yyyy: it runs in the Mexican culture.
+    ' As in the program: the Mexican culture (the screen reads back dates it wrote as dd/MM/yyyy),
+    ' and the async handlers' continuations come back to this thread's message loop.
     Private Shared Function Abrir() As frmAbcRebates
         Preparar()
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
+        Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Dim f As New frmAbcRebates
         f.Show()
         Esperar()
@@ -255,6 +257,11 @@ Public Class RebatesTests
         Clic(f, "btnConsltarFacturas")
         Assert.Equal(0, f.dgvFacturasFirmadas.Rows.Count)
         f.cmbSucursales.SelectedItem = "TODAS"
+        Ejecutar("UPDATE rbt.RbtRebateReclamado SET FacturaFirmada = @p1 WHERE Factura = @p0", Num & "-1", Bytes)
+        f.chkSinImagen.Checked = True
+        Clic(f, "btnConsltarFacturas")
+        Assert.Equal({Num & "-2"}, f.dgvFacturasFirmadas.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("ColFactura").Value)))
+        f.chkSinImagen.Checked = False
         Clic(f, "btnConsltarFacturas")
 
         ' View the picture of invoice 1: downloaded to a temporary file that is then opened.
