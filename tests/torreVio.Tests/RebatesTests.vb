@@ -268,7 +268,9 @@ Public Class RebatesTests
         Dim Desde = Now.AddSeconds(-1)
         f.dgvFacturasFirmadas.CurrentCell = f.dgvFacturasFirmadas.Rows(0).Cells("ColVerIMG")
         Llamar(f, "dgvFacturasFirmadas_CellClick", f.dgvFacturasFirmadas, New DataGridViewCellEventArgs(f.ColVerIMG.Index, 0))
-        Assert.True(Hasta(Function() Directory.GetFiles(Path.GetTempPath(), "*.png").Any(Function(a) File.GetLastWriteTime(a) >= Desde AndAlso File.ReadAllBytes(a).SequenceEqual(Bytes))))
+        Dim Vistas = Function() Directory.GetFiles(Path.GetTempPath(), "*.png").Where(Function(a) File.GetLastWriteTime(a) >= Desde AndAlso File.ReadAllBytes(a).SequenceEqual(Bytes)).ToList()
+        Assert.True(Hasta(Function() Vistas().Any()))
+        Vistas().ForEach(Sub(a) File.Delete(a))
 
         f.cmbperiodofactura.SelectedIndex = -1
         Clic(f, "btnPdf")
