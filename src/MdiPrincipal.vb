@@ -26,7 +26,7 @@ Public Class MdiPrincipal
     End Sub
 
     Private Sub mnuRegistroCobranza_Click(sender As Object, e As EventArgs) Handles mnuRegistroCobranza.Click
-        'AbrirPantalla(New frmRegistroCobranza) ' issue 6
+        AbrirPantalla(New frmRegistroCobranza)
     End Sub
 
     Private Sub mnuRegistroCompensasion_Click(sender As Object, e As EventArgs) Handles mnuRegistroCompensasion.Click

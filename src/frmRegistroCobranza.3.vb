@@ -110,7 +110,7 @@ Partial Public Class frmRegistroCobranza
         Call pubRellenarCboCatalogos(cboTipoRelacionCFDI, "TIPO_RELACION_CFDI_PAGO", False)
 
         If UCase(Trim(Glb_TipoPerfil)) = "INCLUYENTE" Then
-            Call NetFunciones.EvaluarAcciones(Me.Name, cmdNuevo, cmdModificar, cmdConsultar, cmdEliminar)
+            Call VOficina.EvaluarAcciones(Me.Name, cmdNuevo, cmdModificar, cmdConsultar, cmdEliminar)
         End If
     End Sub
 

@@ -261,7 +261,7 @@ FalloGrid:
                 Dim msgres As MsgBoxResult = MsgBox("Ya existe una Solicitud de Cancelacion previa pendiente de revisar. ¿Deseeas enviar otra nuevamente? ", vbQuestion + vbYesNo, "Solicitud de Autorizacion ")
                 If msgres = MsgBoxResult.No Then Exit Sub
             End If
-            With FrmCliSolicitaCancelacion
+            With FrmCliSolicitaAutorizacion
                 .txtTipoAutorizacion.Text = "CANCELAR"
                 .txtDocumento.Text = Grid.Rows(IndexRow).Cells("ColTipo").Value
                 .txtId_Cliente.Text = Grid.Rows(IndexRow).Cells("ColId_Cliente").Value
