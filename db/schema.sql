@@ -491,6 +491,33 @@ CREATE TABLE rbt.RbtNotasRebate (
 -- == issue 5 conciliación ==
 
 -- == issue 6 cobranza ==
+-- Action buttons each user may use per screen (VOficina.EvaluarAcciones): NUEVO, MODIFICAR,
+-- CONSULTAR, ELIMINAR.
+CREATE TABLE UsuariosAcciones (
+  Id_Usuario varchar(25),
+  Pantalla   varchar(60),
+  Accion     varchar(20),
+  PRIMARY KEY (Id_Usuario, Pantalla, Accion)
+);
+
+-- Authorization requests on customer documents (FrmCliSolicitaAutorizacion), PENDIENTE until used.
+CREATE TABLE CLI_SolicitudAutorizacion (
+  Id_Solicitud     serial PRIMARY KEY,
+  Id_Empresa       varchar(15) NOT NULL DEFAULT '',
+  Tabla            varchar(30) NOT NULL DEFAULT '',
+  Movimiento       varchar(20) NOT NULL,
+  TipoAutorizacion varchar(20) NOT NULL DEFAULT '',
+  Documento        varchar(20) NOT NULL DEFAULT '',
+  Id_Cliente       varchar(15) NOT NULL DEFAULT '',
+  Id_Sucursal      varchar(10) NOT NULL DEFAULT '',
+  Total            numeric(18,2) NOT NULL DEFAULT 0,
+  Concepto         varchar(250) NOT NULL DEFAULT '',
+  c_Motivo         varchar(2) NOT NULL DEFAULT '',
+  Razon            varchar(200) NOT NULL DEFAULT '',
+  FechaSolicitud   timestamp NOT NULL DEFAULT localtimestamp,
+  Id_Usuario       varchar(25) NOT NULL DEFAULT '',
+  Estatus          varchar(15) NOT NULL DEFAULT 'PENDIENTE'
+);
 
 -- == issue 7 reportes, timbrado y correo ==
 

@@ -49,6 +49,17 @@ INSERT INTO Parametros (Parametro, Llave1, Modulo, Descripcion, Valor) VALUES
 -- == issue 5 conciliación ==
 
 -- == issue 6 cobranza ==
+-- Ledger accounts of the payments' vouchers: each bank account's and the customers' one.
+INSERT INTO CuentasCtb (Id_Empresa, Id_CuentaCtb, Nombre) VALUES
+  ('1', '1102-001', 'BANCOS BANAMEX PESOS'),
+  ('1', '1102-002', 'BANCOS BBVA DOLARES'),
+  ('1', '1105-001', 'CLIENTES NACIONALES') ON CONFLICT DO NOTHING;
+UPDATE CtaBancos SET Id_CuentaCtb = '1102-001' WHERE Id_Cuenta = 1 AND Id_CuentaCtb = '';
+UPDATE CtaBancos SET Id_CuentaCtb = '1102-002' WHERE Id_Cuenta = 2 AND Id_CuentaCtb = '';
+INSERT INTO Parametros (Parametro, Modulo, Descripcion, Valor) VALUES
+  ('CUENTA_CLIENTES', 'CLIENTES', 'Cuenta contable de clientes de las pólizas de cobranza', '1105-001') ON CONFLICT DO NOTHING;
+-- Series of the payments (SERIE 'TESO') and their vouchers.
+INSERT INTO Series (Id_Empresa, Serie, Nombre) VALUES ('1', 'TESO', 'COBRANZA') ON CONFLICT DO NOTHING;
 
 -- == issue 7 reportes, timbrado y correo ==
 

@@ -65,23 +65,13 @@ Partial Module Conexiones
     End Function
 
     ''' <summary>
-    ''' SAT catalogs of the payment CFDI: USO_CFDI_PAGO, FORMAPAGO, MONEDA (value the code MXN,
-    ''' USD…, text the currency's name) and TIPO_RELACION_CFDI_PAGO. Todos puts "TODOS" (value "")
-    ''' first.
+    ''' SAT catalogs of the payment CFDI (Catalogos): USO_CFDI_PAGO, FORMAPAGO, MONEDA (value the
+    ''' code MXN, USD…, text the currency's name) and TIPO_RELACION_CFDI_PAGO. Todos puts "TODOS"
+    ''' (value "") first.
     ''' </summary>
     Public Sub pubRellenarCboCatalogos(ByVal Cbo As ComboBox, ByVal Catalogo As String, ByVal Todos As Boolean)
-        Dim Sql As String = ""
-        Select Case UCase(Catalogo)
-            Case "USO_CFDI_PAGO"
-                Sql = "SELECT c_UsoCFDI AS Clave, c_UsoCFDI + ' - ' + Descripcion AS Texto FROM UsosCFDI WHERE c_UsoCFDI = 'CP01'"
-            Case "FORMAPAGO"
-                Sql = "SELECT c_FormaPago AS Clave, c_FormaPago + ' - ' + Descripcion AS Texto FROM FormasPago WHERE c_FormaPago <> '99' ORDER BY c_FormaPago"
-            Case "MONEDA"
-                Sql = "SELECT c_Moneda AS Clave, Nombre AS Texto FROM Monedas ORDER BY c_Moneda DESC"
-            Case "TIPO_RELACION_CFDI_PAGO"
-                Sql = "SELECT c_TipoRelacion AS Clave, c_TipoRelacion + ' - ' + Descripcion AS Texto FROM TiposRelacionCFDI WHERE c_TipoRelacion = '04'"
-        End Select
-        Dim dt As DataTable = CobTabla(Sql, Nothing)
+        Dim Texto As String = If(UCase(Catalogo) = "MONEDA", "Descripcion", "Clave + ' - ' + Descripcion")
+        Dim dt As DataTable = CobTabla("SELECT Clave, " & Texto & " AS Texto FROM Catalogos WHERE Catalogo = @p0 ORDER BY Clave", Nothing, UCase(Catalogo))
         If Todos Then
             Dim Fila As DataRow = dt.NewRow
             Fila("Clave") = ""
@@ -107,11 +97,16 @@ Partial Module Conexiones
     End Sub
 
     ''' <summary>
-    ''' The concept every payment CFDI carries (SAT): (0) product/service key, (1) description,
-    ''' (2) unit key.
+    ''' The concept every payment CFDI carries (parameters ARTICULO_ACTIVIDAD): (0) product/service
+    ''' key, (1) description, (2) unit key.
     ''' </summary>
     Public Function pubTraerArticuloActividad() As String()
-        Return New String() {"84111506", "Pago", "ACT"}
+        Dim Articulo(2) As String
+        Dim Llaves() As String = {"CVEPRODSERV", "DESCRIPCION", "UNIDAD"}
+        For i As Integer = 0 To 2
+            Articulo(i) = If(CobComando("SELECT Valor FROM Parametros WHERE Parametro = 'ARTICULO_ACTIVIDAD' AND Llave1 = @p0", Nothing, Llaves(i)).ExecuteScalar, "").ToString.Trim
+        Next
+        Return Articulo
     End Function
 
     ''' <summary>A date as text for the data functions: Opcion 0 date and time, otherwise the date.</summary>
@@ -171,11 +166,13 @@ Partial Module Conexiones
 
     ''' <summary>
     ''' Rewrites the capture voucher lines of a payment: the bank account's ledger account takes
-    ''' the amount in pesos as a debit, the customer's as a credit.
+    ''' the amount in pesos as a debit, the customers' account (parameter CUENTA_CLIENTES) as a
+    ''' credit.
     ''' </summary>
     Private Sub CobPolizaCaptura(ByVal Movimiento As String, ByVal Trans As SqlTransaction)
-        Dim P As DataRow = CobTabla("SELECT S.Id_Empresa, S.Id_Sucursal, S.Poliza, S.Concepto, S.Total_MN, B.Id_CuentaCtb AS CtaBanco, C.Id_CuentaCtb AS CtaCliente " &
-            " FROM CLI_EdoCta S INNER JOIN CtaBancos B ON B.Id_Cuenta = S.Id_CuentaBancos INNER JOIN Clientes C ON C.Id_Cliente = S.Id_Cliente WHERE S.Cve_Documento = @p0", Trans, Movimiento).Rows(0)
+        Dim P As DataRow = CobTabla("SELECT S.Id_Empresa, S.Id_Sucursal, S.Poliza, S.Concepto, S.Total_MN, B.Id_CuentaCtb AS CtaBanco, " &
+            " Coalesce((SELECT Valor FROM Parametros WHERE Parametro = 'CUENTA_CLIENTES'), '') AS CtaCliente " &
+            " FROM CLI_EdoCta S INNER JOIN CtaBancos B ON B.Id_Cuenta = S.Id_CuentaBancos WHERE S.Cve_Documento = @p0", Trans, Movimiento).Rows(0)
         CobEjecutar("DELETE FROM PolizasCapturaDet WHERE Poliza = @p0", Trans, P("Poliza"))
         Dim Renglon As Integer = 0
         For Each Linea In {New With {.Cuenta = P("CtaBanco"), .Debe = CDec(P("Total_MN")), .Haber = 0D},
@@ -189,7 +186,7 @@ Partial Module Conexiones
 
     ''' <summary>Code of a currency given as code or name ("USD" or "DOLARES").</summary>
     Private Function CobMoneda(ByVal Moneda As String, ByVal Trans As SqlTransaction) As String
-        Dim Clave As Object = CobComando("SELECT c_Moneda FROM Monedas WHERE c_Moneda = @p0 OR Nombre = @p0", Trans, If(Moneda, "").Trim).ExecuteScalar
+        Dim Clave As Object = CobComando("SELECT Clave FROM Catalogos WHERE Catalogo = 'MONEDA' AND (Clave = @p0 OR Descripcion = @p0)", Trans, If(Moneda, "").Trim).ExecuteScalar
         Return If(Clave Is Nothing, If(Moneda, "").Trim, Clave.ToString.Trim)
     End Function
 
@@ -215,15 +212,14 @@ Partial Module Conexiones
             Dim Moneda As String = CobMoneda(Datos(13), Trans)
             Dim Pesos As Decimal = CobImporte(Datos(15))
             Dim Dolares As Decimal = CobImporte(Datos(16))
-            CobEjecutar("INSERT INTO CLI_EdoCta (Id_Empresa, Cve_Documento, Serie, Folio, Id_Sucursal, Id_Cliente, Fecha, FechaPoliza, TipoDoc, sEstatus, Concepto, " &
+            CobEjecutar("INSERT INTO CLI_EdoCta (Id_Empresa, Cve_Documento, Serie, Id_Sucursal, Id_Cliente, Fecha, FechaPoliza, TipoDoc, sEstatus, Concepto, " &
                 " BancoOrigen, RfcBancoOrigen, NoCtaPago, Operacion, Referencia, Id_CuentaBancos, c_UsoCFDI, c_ClaveProdServ, c_FormaPago, c_ClaveUnidad, c_Moneda, Moneda, " &
-                " TCambio, Total, Total_MN, Total_Ext, Saldo, ChkPagoDls, Poliza, Apl_Contable, Id_Usuario, Fum) " &
-                " SELECT @p0, @p1, 'TESO', @p2, @p3, @p4, @p5, @p6, 'PAGO', 'CAPTURA', @p7, @p8, Coalesce((SELECT Rfc FROM Bancos WHERE Id_Banco = @p8), ''), @p9, @p10, @p10, @p11, " &
-                " @p12, @p13, @p14, @p15, @p16, Coalesce((SELECT Nombre FROM Monedas WHERE c_Moneda = @p16), @p16), @p17, @p18, @p19, @p20, @p18, @p21, @p1 + @p2, 0, @p22, getdate()", Trans,
-                Datos(0), Clave, Numero, Datos(1), Datos(3), CDate(Datos(2)), CDate(Datos(18)), Datos(4), If(Datos(5), ""), If(Datos(6), ""), If(Datos(7), ""),
+                " TCambio, Total, Total_MN, Total_Ext, Saldo, ChkPagoDls, Poliza, Id_Usuario, Fum) " &
+                " SELECT @p0, @p1, @p2, @p3, @p4, @p5, @p6, 'PAGO', 'CAPTURA', @p7, @p8, Coalesce((SELECT Rfc FROM Bancos WHERE Id_Banco = @p8), ''), @p9, @p10, @p10, @p11, " &
+                " @p12, @p13, @p14, @p15, @p16, Coalesce((SELECT Descripcion FROM Catalogos WHERE Catalogo = 'MONEDA' AND Clave = @p16), @p16), @p17, @p18, @p19, @p20, @p18, @p21, @p1, @p22, getdate()", Trans,
+                Datos(0), Clave, "TESO", Datos(1), Datos(3), CDate(Datos(2)), CDate(Datos(18)), Datos(4), If(Datos(5), ""), If(Datos(6), ""), If(Datos(7), ""),
                 CInt(Val(Datos(8))), If(Datos(9), "CP01"), Datos(10), Datos(11), Datos(12), Moneda, CDec(Val(If(Datos(14), "1"))),
                 If(Moneda = "MXN", Pesos, Dolares), Pesos, Dolares, CInt(Val(Datos(19))), Glb_Usuario.Trim)
-            CobEjecutar("UPDATE CLI_EdoCta SET Poliza = @p0 WHERE Cve_Documento = @p0", Trans, Clave)
             CobPolizaCaptura(Clave, Trans)
             Trans.Commit()
             Resultado(0) = Clave
@@ -253,7 +249,7 @@ Partial Module Conexiones
             Dim Pesos As Decimal = CobImporte(Datos(7))
             Dim Dolares As Decimal = CobImporte(Datos(13))
             Dim Cambios As Integer = CobEjecutar("UPDATE CLI_EdoCta SET Id_CuentaBancos = @p2, Concepto = @p3, Fecha = @p4, c_Moneda = @p5, " &
-                " Moneda = Coalesce((SELECT Nombre FROM Monedas WHERE c_Moneda = @p5), @p5), TCambio = @p6, Total = @p7, Total_MN = @p8, Total_Ext = @p9, " &
+                " Moneda = Coalesce((SELECT Descripcion FROM Catalogos WHERE Catalogo = 'MONEDA' AND Clave = @p5), @p5), TCambio = @p6, Total = @p7, Total_MN = @p8, Total_Ext = @p9, " &
                 " c_FormaPago = @p10, NoCtaPago = @p11, BancoOrigen = @p12, Id_Usuario = @p13, Fum = getdate() " &
                 " WHERE Id_Empresa = @p0 AND Cve_Documento = @p1 AND sEstatus = 'CAPTURA'", Trans,
                 Datos(0), Datos(1), CInt(Val(Datos(2))), Datos(3), CDate(Datos(4)), Moneda, CDec(Val(If(Datos(6), "1"))),
@@ -339,7 +335,7 @@ Partial Module Conexiones
             CobPolizaDefinitiva(P, P("Poliza").ToString.Trim, False, Trans)
             CobEjecutar("DELETE FROM PolizasCapturaDet WHERE Poliza = @p0", Trans, P("Poliza"))
             CobLibros(P, P("Total"), 0D, P("Poliza"), CDate(P("Fecha")), Trans)
-            CobEjecutar("UPDATE CLI_EdoCta SET sEstatus = 'ACTUALIZAD', Apl_Contable = 1, Id_Usuario = @p1, Fum = getdate() WHERE Cve_Documento = @p0", Trans, Movimiento.Trim, Glb_Usuario.Trim)
+            CobEjecutar("UPDATE CLI_EdoCta SET sEstatus = 'ACTUALIZAD', Id_Usuario = @p1, Fum = getdate() WHERE Cve_Documento = @p0", Trans, Movimiento.Trim, Glb_Usuario.Trim)
             Trans.Commit()
             Resultado(0) = "0"
         Catch ex As Exception
@@ -357,7 +353,7 @@ Partial Module Conexiones
     Private Sub CobPolizaDefinitiva(ByVal P As DataRow, ByVal Poliza As String, ByVal Reversa As Boolean, ByVal Trans As SqlTransaction)
         CobEjecutar("INSERT INTO Polizas (Id_Empresa, Poliza, Serie, Numero, Fecha, FechaCap, Estatus, NomCheque, ImpCheque, Cifra, Concepto, Referencia, AutoNumSuc, Folio_Aclaracion, Usuario) " &
             " VALUES (@p0, @p1, 'TESO', @p2, @p3, getdate(), 'ACTUALIZAD', @p4, @p5, @p5, @p6, @p7, @p8, @p7, @p9)", Trans,
-            P("Id_Empresa"), Poliza, P("Folio"), If(Reversa, Date.Today, P("FechaPoliza")), P("NombreCliente"), P("Total_MN"),
+            P("Id_Empresa"), Poliza, CInt(Val(Mid(P("Cve_Documento").ToString, 5))), If(Reversa, Date.Today, P("FechaPoliza")), P("NombreCliente"), P("Total_MN"),
             If(Reversa, "CANCELACION ", "") & P("Concepto").ToString, P("Cve_Documento"), P("Id_Sucursal"), Glb_Usuario.Trim)
         If Reversa Then
             CobEjecutar("INSERT INTO PolizasDet (Id_Empresa, Poliza, Id_Sucursal, Renglon, Id_CuentaCtb, Debe, Haber, Referencia, Concepto) " &
@@ -376,7 +372,7 @@ Partial Module Conexiones
     Private Sub CobLibros(ByVal P As DataRow, ByVal Cargo As Decimal, ByVal Abono As Decimal, ByVal Poliza As Object, ByVal Fecha As Date, ByVal Trans As SqlTransaction)
         CobEjecutar("INSERT INTO TesMovLibros (Id_Empresa, Id_Cuenta, Movimiento, AutoNumSuc, Fecha, Periodo, Clave, Sistema, Referencia, Cargo, Abono, Saldo, Concepto, " &
             " Folio_Conc, Poliza, Fecha_Poliza, Folio_Aclaracion, Fum, Id_Usuario, Nombre) " &
-            " SELECT @p0, @p1, Coalesce((SELECT Max(Movimiento) FROM TesMovLibros WHERE Id_Empresa = @p0 AND Id_Cuenta = @p1), 0) + 1, @p2, @p3, @p4, 'DEPOSITO', 'CLI', @p5, @p6, @p7, 0, @p8, " &
+            " SELECT @p0, @p1, @p9, @p2, @p3, @p4, 'DEPOSITO', 'CLI', @p5, @p6, @p7, 0, @p8, " &
             " '-', @p9, @p3, @p10, getdate(), @p11, @p12", Trans,
             P("Id_Empresa"), P("Id_CuentaBancos"), P("Id_Sucursal"), Fecha, Format(Fecha, "yyyyMM"), If(P("Operacion").ToString.Trim = "", P("Cve_Documento"), P("Operacion")),
             Cargo, Abono, P("Concepto"), Poliza, P("Cve_Documento"), Glb_Usuario.Trim, P("NombreCliente"))

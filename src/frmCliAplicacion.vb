@@ -93,9 +93,9 @@ Public Class frmCliAplicacion
             End If
             For Each a In Aplicar
                 Dim Cmd As New SqlCommand("Insert Into CLIAPLICACION (Id_Empresa, Cve_Movimiento, Numero, Fecha_Documento, Fecha_Aplicacion, Cve_Documento, Parcialidad, Cve_Aplico, " &
-                    " Cargo, Abono, SaldoAnterior, SaldoInsoluto, Estatus, Id_Usuario, Fum) " &
+                    " Cargo, Abono, Estatus, Id_Usuario, Fum) " &
                     " Select F.Id_Empresa, @Movimiento, (Select Coalesce(Max(Numero),0) + 1 From CLIAPLICACION Where Cve_Movimiento = @Movimiento), F.Fecha, getdate(), F.Cve_Documento, " &
-                    " (Select Count(*) + 1 From CLIAPLICACION Where Cve_Documento = F.Cve_Documento And Estatus = 1), @Movimiento, 0, @Importe, F.Saldo, F.Saldo - @Importe, 1, @Usuario, getdate() " &
+                    " (Select Count(*) + 1 From CLIAPLICACION Where Cve_Documento = F.Cve_Documento And Estatus = 1), @Movimiento, 0, @Importe, 1, @Usuario, getdate() " &
                     " From CLI_EdoCta F Where F.Cve_Documento = @Factura", Trans.Connection, Trans)
                 Cmd.Parameters.AddWithValue("@Movimiento", Trim(TxtCveMovimiento.Text))
                 Cmd.Parameters.AddWithValue("@Factura", a.Key)
