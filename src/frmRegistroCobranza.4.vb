@@ -310,10 +310,10 @@ FalloEliminar:
         Sql = Sql & " Coalesce(s.c_Moneda,'MXN') as c_Moneda, s.tcambio, s.iva, s.tipocartera, B.id_banco,"
         Sql = Sql & " Coalesce(S.ChkPagoDls ,0) ChkPagoDls,"
         Sql = Sql & " Coalesce(s.referencia,'') as Referencia,Coalesce(S.c_FormaPago,'99') as c_FormaPago,Coalesce(S.NoCtaPago,'') as NoCtaPago,Coalesce(S.BancoOrigen,'')as BancoOrigen, coalesce(s.RfcBancoOrigen,'') as RfcBancoOrigen,"
-        ' Aplicado is the sum of abono over CLIAPLICACION rows applied by this document, or 0 when
-        ' there are none.
+        ' Aplicado is the sum of abono over the active (estatus 1) CLIAPLICACION rows applied by
+        ' this document, or 0 when there are none.
         Sql = Sql & " (Select CoalEsce (Sum(abono),0) From CLIAPLICACION "
-        Sql = Sql & "    Where cve_aplico=s.Cve_Documento ) As Aplicado "
+        Sql = Sql & "    Where cve_aplico=s.Cve_Documento and estatus=1) As Aplicado "
         Sql = Sql & " From CLI_EdoCta S "
         Sql = Sql & " INNER JOIN Clientes C on C.Id_Cliente=S.Id_Cliente"
         Sql = Sql & " INNER JOIN Ctabancos B on S.id_cuentabancos=B.id_cuenta  and B.Id_Empresa=S.Id_Empresa"

@@ -134,15 +134,15 @@ Err1:
 
     Public Sub ResetTABS()
 
-        ' The capture tab serves add, update, delete, print and action value 10. Consult uses the
-        ' consult tab.
-        If AccionMovimientoCob = Accion.Agregar Or AccionMovimientoCob = Accion.Actualizar Or AccionMovimientoCob = Accion.Borrar Or AccionMovimientoCob = Accion.Imprimir Or AccionMovimientoCob = 10 Then
+        ' The capture tab serves add, update, consult, delete, print and action value 10. Back in
+        ' browse mode (0) the consult tab shows the list again.
+        If AccionMovimientoCob = Accion.Agregar Or AccionMovimientoCob = Accion.Actualizar Or AccionMovimientoCob = Accion.Consultar Or AccionMovimientoCob = Accion.Borrar Or AccionMovimientoCob = Accion.Imprimir Or AccionMovimientoCob = 10 Then
             ' iSelectTab must be set before SelectTab. Without it, SSTab_Selecting cancels the
             ' switch.
             iSelectTab = 1
             SSTab.SelectTab(TabCaptura)
         Else
-            If AccionMovimientoCob = Accion.Consultar Then
+            If AccionMovimientoCob = 0 Then
                 iSelectTab = 1
                 SSTab.SelectTab(TabConsulta)
             End If
