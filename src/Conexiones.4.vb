@@ -214,9 +214,9 @@ Partial Module Conexiones
             Dim Dolares As Decimal = CobImporte(Datos(16))
             CobEjecutar("INSERT INTO CLI_EdoCta (Id_Empresa, Cve_Documento, Serie, Id_Sucursal, Id_Cliente, Fecha, FechaPoliza, TipoDoc, sEstatus, Concepto, " &
                 " BancoOrigen, RfcBancoOrigen, NoCtaPago, Operacion, Referencia, Id_CuentaBancos, c_UsoCFDI, c_ClaveProdServ, c_FormaPago, c_ClaveUnidad, c_Moneda, Moneda, " &
-                " TCambio, Total, Total_MN, Total_Ext, Saldo, ChkPagoDls, Poliza, Id_Usuario, Fum) " &
+                " TCambio, Total, Total_MN, Total_Ext, ChkPagoDls, Poliza, Id_Usuario, Fum) " &
                 " SELECT @p0, @p1, @p2, @p3, @p4, @p5, @p6, 'PAGO', 'CAPTURA', @p7, @p8, Coalesce((SELECT Rfc FROM Bancos WHERE Id_Banco = @p8), ''), @p9, @p10, @p10, @p11, " &
-                " @p12, @p13, @p14, @p15, @p16, Coalesce((SELECT Descripcion FROM Catalogos WHERE Catalogo = 'MONEDA' AND Clave = @p16), @p16), @p17, @p18, @p19, @p20, @p18, @p21, @p1, @p22, getdate()", Trans,
+                " @p12, @p13, @p14, @p15, @p16, Coalesce((SELECT Descripcion FROM Catalogos WHERE Catalogo = 'MONEDA' AND Clave = @p16), @p16), @p17, @p18, @p19, @p20, @p21, @p1, @p22, getdate()", Trans,
                 Datos(0), Clave, "TESO", Datos(1), Datos(3), CDate(Datos(2)), CDate(Datos(18)), Datos(4), If(Datos(5), ""), If(Datos(6), ""), If(Datos(7), ""),
                 CInt(Val(Datos(8))), If(Datos(9), "CP01"), Datos(10), Datos(11), Datos(12), Moneda, CDec(Val(If(Datos(14), "1"))),
                 If(Moneda = "MXN", Pesos, Dolares), Pesos, Dolares, CInt(Val(Datos(19))), Glb_Usuario.Trim)
@@ -351,18 +351,16 @@ Partial Module Conexiones
     ''' Reversa (the cancellation voucher).
     ''' </summary>
     Private Sub CobPolizaDefinitiva(ByVal P As DataRow, ByVal Poliza As String, ByVal Reversa As Boolean, ByVal Trans As SqlTransaction)
+        Dim Numero As Integer = CInt(Val(Mid(P("Cve_Documento").ToString, 5)))
+        Dim Fecha As Date = If(Reversa, Date.Today, CDate(P("FechaPoliza")))
         CobEjecutar("INSERT INTO Polizas (Id_Empresa, Poliza, Serie, Numero, Fecha, FechaCap, Estatus, NomCheque, ImpCheque, Cifra, Concepto, Referencia, AutoNumSuc, Folio_Aclaracion, Usuario) " &
             " VALUES (@p0, @p1, 'TESO', @p2, @p3, getdate(), 'ACTUALIZAD', @p4, @p5, @p5, @p6, @p7, @p8, @p7, @p9)", Trans,
-            P("Id_Empresa"), Poliza, CInt(Val(Mid(P("Cve_Documento").ToString, 5))), If(Reversa, Date.Today, P("FechaPoliza")), P("NombreCliente"), P("Total_MN"),
+            P("Id_Empresa"), Poliza, Numero, Fecha, P("NombreCliente"), P("Total_MN"),
             If(Reversa, "CANCELACION ", "") & P("Concepto").ToString, P("Cve_Documento"), P("Id_Sucursal"), Glb_Usuario.Trim)
-        If Reversa Then
-            CobEjecutar("INSERT INTO PolizasDet (Id_Empresa, Poliza, Id_Sucursal, Renglon, Id_CuentaCtb, Debe, Haber, Referencia, Concepto) " &
-                " SELECT Id_Empresa, @p1, Id_Sucursal, Renglon, Id_CuentaCtb, Haber, Debe, Referencia, Concepto FROM PolizasDet WHERE Id_Empresa = @p0 AND Poliza = @p2", Trans,
-                P("Id_Empresa"), Poliza, P("Poliza"))
-        Else
-            CobEjecutar("INSERT INTO PolizasDet (Id_Empresa, Poliza, Id_Sucursal, Renglon, Id_CuentaCtb, Debe, Haber, Referencia, Concepto) " &
-                " SELECT Id_Empresa, Poliza, Id_Sucursal, Renglon, Id_CuentaCtb, Debe, Haber, Referencia, Concepto FROM PolizasCapturaDet WHERE Poliza = @p0", Trans, Poliza)
-        End If
+        CobEjecutar("INSERT INTO PolizasDet (Id_Empresa, Poliza, Renglon, Id_Sucursal, Fecha, Serie, Numero, Id_CuentaCtb, Debe, Haber, Referencia, Concepto) " &
+            " SELECT @p0, @p1, Renglon, Id_Sucursal, @p3, 'TESO', @p4, Id_CuentaCtb, " & If(Reversa, "Haber, Debe", "Debe, Haber") & ", Referencia, Concepto " &
+            If(Reversa, " FROM PolizasDet WHERE Id_Empresa = @p0 AND Poliza = @p2", " FROM PolizasCapturaDet WHERE Poliza = @p2"), Trans,
+            P("Id_Empresa"), Poliza, P("Poliza"), Fecha, Numero)
     End Sub
 
     ''' <summary>

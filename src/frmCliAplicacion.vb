@@ -54,8 +54,8 @@ Public Class frmCliAplicacion
     Private Sub frmCliAplicacion_VisibleChanged(sender As Object, e As EventArgs) Handles Me.VisibleChanged
         If Not Visible Then Exit Sub
         txtSaldo.Text = FormatNumber(SaldoPago(Glb_cnnServer, Nothing), 2)
-        Dim Cmd As New SqlCommand("Select Cve_Documento, Fecha, FechaVence, Total, Saldo From CLI_EdoCta Where Id_Empresa = @Empresa And Id_Cliente = @Cliente " &
-            " And TipoDoc = 'FACTURA' And sEstatus <> 'CANCELADO' And Saldo > 0 And c_Moneda = @Moneda Order By FechaVence, Cve_Documento", Glb_cnnServer)
+        Dim Cmd As New SqlCommand("Select Cve_Documento, Fecha, Coalesce(FechaVence, Fecha) As FechaVence, Total, Saldo From CLI_EdoCta Where Id_Empresa = @Empresa And Id_Cliente = @Cliente " &
+            " And TipoDoc = 'FACTURA' And sEstatus <> 'CANCELADO' And Saldo > 0 And c_Moneda = @Moneda Order By 3, Cve_Documento", Glb_cnnServer)
         Cmd.Parameters.AddWithValue("@Empresa", Trim(Glb_Id_Empresa))
         Cmd.Parameters.AddWithValue("@Cliente", Trim(txtCliente.Text))
         Cmd.Parameters.AddWithValue("@Moneda", Moneda)
