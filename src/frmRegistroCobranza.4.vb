@@ -375,6 +375,7 @@ FalloEliminar:
                 CboBancos.SelectedValue = Dr.Item("BancoOrigen")
 
             Loop
+            Dr.Close()
             TraerDatosMovimientoCobranza = True
             iOpcEx1 = 1
             ' The frame is green only for ACTUALIZAD, matching the grid colour.

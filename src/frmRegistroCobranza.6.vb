@@ -290,6 +290,7 @@ Err1:
                 lblPoliza.Text = dr("Poliza").ToString.Trim.ToUpper
 
             Loop
+            dr.Close()
 
             ActualizaDatosMovimientoCobranza = True
             iOpcEx1 = 1

@@ -190,7 +190,7 @@ Public Class CobranzaTests
         Clic("CmdAceptar")
         Assert.Contains("Modificado Correctamente", Mensajes.Last)
         Assert.Equal("PAGO CORREGIDO 150.00", String.Join(" ", Consultar("SELECT Concepto, Total FROM CLI_EdoCta WHERE Cve_Documento = @p0", Movimiento).Rows(0).ItemArray))
-        Assert.Equal(150D, Escalar("SELECT Sum(Debe) FROM PolizasCapturaDet WHERE Poliza = @p0", Movimiento))
+        Assert.Equal(150D, CDec(Escalar("SELECT Sum(Debe) FROM PolizasCapturaDet WHERE Poliza = @p0", Movimiento)))
     End Sub
 
     <Fact>
@@ -241,15 +241,15 @@ Public Class CobranzaTests
         Assert.Equal(1000D, CDec(F.TxtImporteAplicado.Text))
         Assert.Equal(0D, CDec(F.TxtImporteXaplicar.Text))
         Assert.Equal(2, F.GridAplicaciones.Rows.Count)
-        Assert.Equal(0D, Escalar("SELECT Saldo FROM CLI_EdoCta WHERE Cve_Documento = @p0", Factura1))
-        Assert.Equal(300D, Escalar("SELECT Saldo FROM CLI_EdoCta WHERE Cve_Documento = @p0", Factura2))
+        Assert.Equal(0D, CDec(Escalar("SELECT Saldo FROM CLI_EdoCta WHERE Cve_Documento = @p0", Factura1)))
+        Assert.Equal(300D, CDec(Escalar("SELECT Saldo FROM CLI_EdoCta WHERE Cve_Documento = @p0", Factura2)))
         Clic("btnAplicar")
         Assert.Contains("no cuanta con saldo", Mensajes.Last)
 
         F.GridAplicaciones.CurrentCell = F.GridAplicaciones.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("Documento").Value) = Factura1).Cells(0)
         Clic("btnDesaplicar")
         Assert.Equal(400D, CDec(F.TxtImporteAplicado.Text))
-        Assert.Equal(600D, Escalar("SELECT Saldo FROM CLI_EdoCta WHERE Cve_Documento = @p0", Factura1))
+        Assert.Equal(600D, CDec(Escalar("SELECT Saldo FROM CLI_EdoCta WHERE Cve_Documento = @p0", Factura1)))
         Dim Cancelada = F.GridAplicaciones.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("Estatus").Value) = "CANCELADO")
         F.GridAplicaciones.CurrentCell = Cancelada.Cells(0)
         Clic("btnDesaplicar")
@@ -332,7 +332,7 @@ Public Class CobranzaTests
         ClicCelda(Movimiento, "ColAccion")
         Assert.Contains("se cancelo satisfactoriamente", Mensajes.Last)
         Assert.Equal("CANCELADO C" & Movimiento & " Monto equivocado", String.Join(" ", Consultar("SELECT sEstatus, PolizaCancelacion, RazonCancelacion FROM CLI_EdoCta WHERE Cve_Documento = @p0", Movimiento).Rows(0).ItemArray))
-        Assert.Equal(100D, Escalar("SELECT Abono FROM TesMovLibros WHERE Folio_Aclaracion = @p0 AND Abono > 0", Movimiento))
+        Assert.Equal(100D, CDec(Escalar("SELECT Abono FROM TesMovLibros WHERE Folio_Aclaracion = @p0 AND Abono > 0", Movimiento)))
         Assert.Equal("APLICADA", Escalar("SELECT Estatus FROM CLI_SolicitudAutorizacion WHERE Movimiento = @p0", Movimiento))
     End Sub
 
