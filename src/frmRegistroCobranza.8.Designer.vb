@@ -227,7 +227,7 @@ Partial Class frmRegistroCobranza
         Me.Tab2.Text = "CFDI relacionados"
         Poner(Me.Tab1, Me.Label37, 6, 13, 82, 20, "Uso CFDI")
         Poner(Me.Tab1, Me.cboUsoCfdi, 90, 10, 230, 21)
-        Poner(Me.Tab1, Me.Label2, 6, 41, 82, 20, "Forma de pago")
+        Poner(Me.Tab1, Me.Label2, 6, 41, 82, 20, "Forma pago")
         Poner(Me.Tab1, Me.CboFormaPago, 90, 38, 230, 21)
         Poner(Me.Tab1, Me.Label15, 6, 69, 82, 20, "Clave prod.")
         Poner(Me.Tab1, Me.txtCveProdServ, 90, 66, 100, 21)

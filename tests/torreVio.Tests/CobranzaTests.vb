@@ -353,6 +353,22 @@ Public Class CobranzaTests
     End Sub
 
     <Fact>
+    Public Sub PerfilIncluyenteSoloTieneSusAcciones()
+        Ejecutar("INSERT INTO UsuariosAcciones (Id_Usuario, Pantalla, Accion) VALUES (@p0, 'frmRegistroCobranza', 'NUEVO'), (@p0, 'frmRegistroCobranza', 'CONSULTAR')", Glb_Usuario)
+        Glb_TipoPerfil = "INCLUYENTE"
+        Try
+            Using G As New frmRegistroCobranza
+                G.Show()
+                Esperar()
+                Dim Activo = Function(b As String) DirectCast(G.GetType.GetProperty(b, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(G), Button).Enabled
+                Assert.Equal({True, False, True, False}, {Activo("cmdNuevo"), Activo("cmdModificar"), Activo("cmdConsultar"), Activo("cmdEliminar")})
+            End Using
+        Finally
+            Ejecutar("DELETE FROM UsuariosAcciones WHERE Id_Usuario = @p0", Glb_Usuario)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ExportaLaListaAExcel()
         Dim Movimiento = Pago(100)
         F.RellenaGrid()
