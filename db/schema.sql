@@ -503,4 +503,54 @@ CREATE TABLE rbt.RbtNotasRebate (
 -- == issue 11 comisiones ==
 
 -- == issue 12 carta porte ==
+-- Invoice lines: the goods a carta porte takes from its invoice (Facturas.Movimiento)
+CREATE TABLE FacturasDet (
+  Movimiento    varchar(20),
+  Renglon       int,
+  Articulo      varchar(30) NOT NULL DEFAULT '',
+  Descripcion   varchar(1000) NOT NULL DEFAULT '',
+  Cantidad      numeric(18,4) NOT NULL DEFAULT 0,
+  Precio        numeric(18,4) NOT NULL DEFAULT 0,
+  Importe       numeric(18,2) NOT NULL DEFAULT 0,
+  ClaveProdServ varchar(10) NOT NULL DEFAULT '',
+  ClaveUnidad   varchar(5) NOT NULL DEFAULT '',
+  Unidad        varchar(20) NOT NULL DEFAULT '',
+  PesoKg        numeric(18,3) NOT NULL DEFAULT 0,
+  PRIMARY KEY (Movimiento, Renglon)
+);
+
+-- A carta porte (CFDI traslado with the CartaPorte complement) made from an invoice.
+-- Estatus PENDIENTE, TIMBRADA, TERMINADA; XmlSinTimbrar is the XML to stamp, XmlSellado the stamped one.
+CREATE TABLE CartaPorte (
+  LlaveCartaPorte varchar(36) PRIMARY KEY,
+  Id_Empresa      varchar(15) NOT NULL,
+  Id_Sucursal     varchar(10) NOT NULL,
+  Factura         varchar(20) NOT NULL,
+  Estatus         varchar(10) NOT NULL DEFAULT 'PENDIENTE',
+  Usuario         varchar(25) NOT NULL DEFAULT '',
+  FechaCreacion   timestamp NOT NULL DEFAULT localtimestamp,
+  XmlSinTimbrar   text,
+  XmlSellado      text,
+  TimbreFiscal    text,
+  Uuid            varchar(40),
+  FechaTimbrado   timestamp,
+  FechaTerminado  timestamp
+);
+
+-- Its goods: DescripcionInterna as on the invoice, Descripcion as cleaned for the XML
+CREATE TABLE CartaPorteMercancias (
+  IdInterno          serial PRIMARY KEY,
+  LlaveCartaPorte    varchar(36) NOT NULL,
+  Renglon            int NOT NULL DEFAULT 0,
+  Articulo           varchar(30) NOT NULL DEFAULT '',
+  DescripcionInterna varchar(1000) NOT NULL DEFAULT '',
+  Descripcion        varchar(1000) NOT NULL DEFAULT '',
+  ClaveProdServ      varchar(10) NOT NULL DEFAULT '',
+  ClaveUnidad        varchar(5) NOT NULL DEFAULT '',
+  Unidad             varchar(20) NOT NULL DEFAULT '',
+  Cantidad           numeric(18,4) NOT NULL DEFAULT 0,
+  PesoKg             numeric(18,3) NOT NULL DEFAULT 0,
+  Precio             numeric(18,4) NOT NULL DEFAULT 0,
+  Importe            numeric(18,2) NOT NULL DEFAULT 0
+);
 

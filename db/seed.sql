@@ -62,3 +62,41 @@ INSERT INTO Parametros (Parametro, Llave1, Modulo, Descripcion, Valor) VALUES
 
 -- == issue 12 carta porte ==
 
+INSERT INTO Catalogos (Catalogo, Clave, Descripcion) VALUES
+  ('ESTATUS_CARTAPORTE', 'PENDIENTE', 'Importada de la factura, por timbrar'),
+  ('ESTATUS_CARTAPORTE', 'TIMBRADA', 'Timbrada'),
+  ('ESTATUS_CARTAPORTE', 'TERMINADA', 'Terminada'),
+  ('REGIMEN_FISCAL', '601', 'General de Ley Personas Morales');
+
+-- Companies that generate carta porte (Llave1 company), the clean-up pattern of the goods'
+-- descriptions, the actions each status allows (Llave1 status, Llave2 action) and what the PDF
+-- reads (Llave1 column: patterns on the stamped XML, format templates, fixed texts).
+INSERT INTO Parametros (Parametro, Llave1, Llave2, Modulo, Descripcion, Valor) VALUES
+  ('CARTAPORTE_EMPRESA', '1', '', 'CARTAPORTE', 'La empresa genera carta porte', 'SI'),
+  ('CARTAPORTE_LIMPIEZA', '', '', 'CARTAPORTE', 'Caracteres que se quitan de la descripción de las mercancías', '[|"''*#~^]'),
+  ('CARTAPORTE_ACCESO', 'PENDIENTE', 'EXPORTAR', 'CARTAPORTE', '', 'SI'),
+  ('CARTAPORTE_ACCESO', 'PENDIENTE', 'REGENERAR', 'CARTAPORTE', '', 'SI'),
+  ('CARTAPORTE_ACCESO', 'PENDIENTE', 'TIMBRAR', 'CARTAPORTE', '', 'SI'),
+  ('CARTAPORTE_ACCESO', 'TIMBRADA', 'EXPORTAR', 'CARTAPORTE', '', 'SI'),
+  ('CARTAPORTE_ACCESO', 'TIMBRADA', 'PDF', 'CARTAPORTE', '', 'SI'),
+  ('CARTAPORTE_ACCESO', 'TIMBRADA', 'TERMINAR', 'CARTAPORTE', '', 'SI'),
+  ('CARTAPORTE_ACCESO', 'TERMINADA', 'EXPORTAR', 'CARTAPORTE', '', 'SI'),
+  ('CARTAPORTE_ACCESO', 'TERMINADA', 'PDF', 'CARTAPORTE', '', 'SI'),
+  ('CARTAPORTE_PDF', 'regExpExtraccion', '', 'CARTAPORTE', 'Valor entre comillas del atributo hallado', '"[^"]*"'),
+  ('CARTAPORTE_PDF', 'regExpCertificado', '', 'CARTAPORTE', 'Certificado del emisor', '\sCertificado="[^"]*"'),
+  ('CARTAPORTE_PDF', 'noCertificado', '', 'CARTAPORTE', 'Número de certificado del emisor', '\sNoCertificado="[^"]*"'),
+  ('CARTAPORTE_PDF', 'regExpSelloCFDI', '', 'CARTAPORTE', 'Sello del CFDI', '\sSello="[^"]*"'),
+  ('CARTAPORTE_PDF', 'regExpSelloSAT', '', 'CARTAPORTE', 'Sello del SAT', '\sSelloSAT="[^"]*"'),
+  ('CARTAPORTE_PDF', 'regExpFechaTimbrado', '', 'CARTAPORTE', 'Fecha de timbrado', '\sFechaTimbrado="[^"]*"'),
+  ('CARTAPORTE_PDF', 'regExpCertificadoSAT', '', 'CARTAPORTE', 'Número de certificado del SAT', '\sNoCertificadoSAT="[^"]*"'),
+  ('CARTAPORTE_PDF', 'regExpUuid', '', 'CARTAPORTE', 'Folio fiscal', '\sUUID="[^"]*"'),
+  ('CARTAPORTE_PDF', 'qr', '', 'CARTAPORTE', '{0} uuid, {1} RFC emisor, {2} RFC receptor, {3} total, {4} últimos 8 del sello',
+   'https://verificacfdi.facturaelectronica.sat.gob.mx/default.aspx?id={0}&re={1}&rr={2}&tt={3}&fe={4}'),
+  ('CARTAPORTE_PDF', 'cadenaComplementoSellos', '', 'CARTAPORTE', '{0} certificado SAT, {1} sello CFDI, {2} sello SAT',
+   'No. de serie del certificado del SAT: {0} | Sello digital del CFDI: {1} | Sello del SAT: {2}'),
+  ('CARTAPORTE_PDF', 'informacionPie', '', 'CARTAPORTE', '{0} uuid, {1} fecha timbrado, {2} y {3} certificados, {4} régimen, {5} lugar',
+   'Folio fiscal: {0} | Fecha de certificación: {1} | No. de certificado del emisor: {2} | No. de certificado del SAT: {3} | Régimen fiscal: {4} | Lugar de expedición: {5}'),
+  ('CARTAPORTE_PDF', 'finalPagina', '', 'CARTAPORTE', 'Leyenda final', 'Este documento es una representación impresa de un CFDI de traslado con complemento Carta Porte'),
+  ('CARTAPORTE_PDF', 'versionComplemento', '', 'CARTAPORTE', 'Versión del complemento Carta Porte', '3.1'),
+  ('CARTAPORTE_PDF', 'versionTraslado', '', 'CARTAPORTE', 'Versión del CFDI de traslado', '4.0'),
+  ('CARTAPORTE_PDF', 'totalEnLetras', '', 'CARTAPORTE', 'Total de un traslado (siempre cero)', 'CERO PESOS 00/100 M.N.');
