@@ -67,7 +67,7 @@ iniciar_servicios() {
   [ -d "$RAIZ/stubs/SqlServer" ] && iniciar_standin SqlServer "$TDS_PORT" SqlServer
   [ -d "$RAIZ/stubs/Pac" ] && PAC_DATA="$VAR/pac" iniciar_standin Pac "$PAC_PORT" Pac
   export TORREVIO_CNN="Server=127.0.0.1,$TDS_PORT;Database=torrevio;User Id=sa;Password=torrevio;Encrypt=false"
-  export MONO_IOMAP=all
+  export MONO_IOMAP=all LANG=es_MX.UTF-8
 }
 
 detener_servicios() {
