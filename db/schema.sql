@@ -524,12 +524,7 @@ CREATE TABLE CLI_SolicitudAutorizacion (
 -- == issue 8 compensación ==
 
 -- == issue 9 rebates ==
--- Invoice lines (RBT_CalcularCobroRebate claims them by internal article) and the invoice's CFDI XML (rbt_GetXMLRebate)
-CREATE TABLE FacturasDet (
-  Movimiento varchar(20) NOT NULL,
-  Articulo   varchar(30) NOT NULL DEFAULT '',
-  Cantidad   numeric(18,4) NOT NULL DEFAULT 0
-);
+-- The invoice's CFDI XML (rbt_GetXMLRebate). RBT_CalcularCobroRebate claims the lines of FacturasDet (issue 12).
 ALTER TABLE Facturas ADD COLUMN Xml text;
 
 -- == issue 10 pólizas de rebate ==

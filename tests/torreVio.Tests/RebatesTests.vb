@@ -25,14 +25,12 @@ Public Class RebatesTests
         Dim Mov = Num & "-" & i
         Ejecutar("INSERT INTO Facturas (Movimiento, Id_Empresa, Id_Sucursal, Folio, Fecha, Id_Cliente, NomFac, Xml) VALUES (@p0, '1', @p1, @p0, @p2, @p3, 'CLIENTE UNO', @p4)",
                  Mov, Sucursal, Fecha, Num, "<Comprobante Folio=""" & Mov & """/>")
-        Ejecutar("INSERT INTO FacturasDet (Movimiento, Articulo, Cantidad) VALUES (@p0, @p1, @p2)", Mov, Articulo, Cantidad)
+        Ejecutar("INSERT INTO FacturasDet (Movimiento, Renglon, Articulo, Cantidad) VALUES (@p0, 1, @p1, @p2)", Mov, Articulo, Cantidad)
     End Sub
 
-    ' As in the program: the Mexican culture (the screen reads back dates it wrote as dd/MM/yyyy),
-    ' and the async handlers' continuations come back to this thread's message loop.
+    ' As in the program, the async handlers' continuations come back to this thread's message loop.
     Private Shared Function Abrir() As frmAbcRebates
         Preparar()
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
         Threading.SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
         Dim f As New frmAbcRebates
         f.Show()
@@ -184,7 +182,7 @@ Public Class RebatesTests
         Contrato(Num, "AUTORIZADO")
         Contrato(C, "CAPTURA")
         Factura(Num, 1, #2/10/2024 3:00:00 PM#, "01", "A-1", 24)   ' 2 supplier units x 1.5 = 3.00
-        Ejecutar("INSERT INTO FacturasDet (Movimiento, Articulo, Cantidad) VALUES (@p0, 'A-9', 5)", Num & "-1")
+        Ejecutar("INSERT INTO FacturasDet (Movimiento, Renglon, Articulo, Cantidad) VALUES (@p0, 2, 'A-9', 5)", Num & "-1")
         Factura(Num, 2, #3/31/2024 6:00:00 PM#, "01", "A-2", 12)   ' 2 x 2.5 = 5.00
         Factura(Num, 3, #3/5/2024#, "02", "A-1", 12)               ' branch not in the contract
         Factura(Num, 4, #4/1/2024#, "01", "A-1", 12)               ' after the contract
@@ -253,10 +251,10 @@ Public Class RebatesTests
         Clic(f, "btnFacturas")
         Assert.Equal({"202402", "202403"}, f.cmbperiodofactura.Items.Cast(Of String))
         Assert.Equal({"VER IMG", "NO IMG"}, f.dgvFacturasFirmadas.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("ColVerIMG").Value)))
-        f.cmbSucursales.SelectedItem = "02"
+        f.cmbSucursales.SelectedValue = "02"
         Clic(f, "btnConsltarFacturas")
         Assert.Equal(0, f.dgvFacturasFirmadas.Rows.Count)
-        f.cmbSucursales.SelectedItem = "TODAS"
+        f.cmbSucursales.SelectedValue = "TODAS"
         Ejecutar("UPDATE rbt.RbtRebateReclamado SET FacturaFirmada = @p1 WHERE Factura = @p0", Num & "-1", Bytes)
         f.chkSinImagen.Checked = True
         Clic(f, "btnConsltarFacturas")
