@@ -91,4 +91,5 @@ detener_servicios() {
   for s in SqlServer Pac azurite; do
     if [ -f "$VAR/$s.pid" ]; then kill "$(cat "$VAR/$s.pid")" 2>/dev/null || true; rm -f "$VAR/$s.pid"; fi
   done
+  su postgres -c "$PGBIN/pg_ctl -D '$VAR/pgdata' -m fast -w stop" >/dev/null 2>&1 || true
 }
