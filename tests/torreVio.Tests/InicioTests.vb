@@ -10,6 +10,9 @@ Public Class InicioTests
             Assert.True(Principal.IsMdiContainer)
             Assert.NotNull(Principal.PicLogo.Image)
             Assert.Equal(5, Principal.MenuPrincipal.Items.Count)
+            Principal.mnuAbcRebates.PerformClick()
+            Esperar()
+            Assert.IsType(Of frmAbcRebates)(Principal.MdiChildren.Single)
         End Using
     End Sub
 End Class
