@@ -30,7 +30,7 @@ Public Class MdiPrincipal
     End Sub
 
     Private Sub mnuRegistroCompensasion_Click(sender As Object, e As EventArgs) Handles mnuRegistroCompensasion.Click
-        'AbrirPantalla(New frmRegistroCompensasion) ' issue 8
+        AbrirPantalla(New frmRegistroCompensasion)
     End Sub
 
     Private Sub mnuCalculoComisiones_Click(sender As Object, e As EventArgs) Handles mnuCalculoComisiones.Click

@@ -376,7 +376,7 @@ ErrorConsulta:
             Case 1
 
 
-                ' Only slots 0 to 9 are filled, and slot 10 stays empty for the insert.
+                ' Slot 10 carries the bank account, which the list of compensations joins on.
                 ReDim Respuesta(4)
                 'Datos Principales
                 Valores(0) = Glb_Id_Empresa.Trim
@@ -389,6 +389,7 @@ ErrorConsulta:
                 Valores(7) = TxtTotalDepositoPesos.Text
                 Valores(8) = TxtTotalDepositoDolares.Text
                 Valores(9) = txtReferencia.Text
+                Valores(10) = CboCuentas.SelectedValue
 
 
                 Respuesta = CLI_SP_InsertaRegistroCompensacion(Valores, Me.LstListaOC)

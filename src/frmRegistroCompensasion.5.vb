@@ -398,7 +398,7 @@ L0:
         TxtNombreProveedor.Text = TraeProveedor(Trim(TxtProovedor.Text), "", "PROVEEDOR")
 
         txtCtaPro1.Text = Glb_CtaPro1
-        txtCtaPro1.Text = Glb_CtaPro2
+        txtCtaPro2.Text = Glb_CtaPro2
         ' The supplier's status must start with NORM. Otherwise the supplier is rejected and the
         ' key field regains focus.
         If Mid(UCase(Trim(Glb_EstatusProveedor)), 1, 4) <> "NORM" Then
@@ -421,7 +421,7 @@ L0:
         TxtProovedor.Text = Glb_Proveedor
         TxtNombreProveedor.Text = TraeProveedor(Trim(TxtProovedor.Text), "", "PROVEEDOR")
         txtCtaPro1.Text = Glb_CtaPro1
-        txtCtaPro1.Text = Glb_CtaPro2
+        txtCtaPro2.Text = Glb_CtaPro2
         TxtProovedor.Focus()
     End Sub
 
