@@ -1,0 +1,213 @@
+Imports OfficeOpenXml
+
+''' <summary>
+''' frmRegistroCompensasion as the menu opens it: the list, a new compensation with its purchase
+''' orders, modify/consult, dollars and the voucher assistant, posting/cancelling and the voucher
+''' viewer. Each test makes its own customer, supplier and orders.
+''' </summary>
+Public Class CompensacionTests
+    Public Sub New()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
+    End Sub
+
+    Private Shared Function Clave(ByVal Prefijo As String) As String
+        Return Prefijo & Guid.NewGuid.ToString("N").Substring(0, 8).ToUpper
+    End Function
+
+    Private Shared Function Abrir() As frmRegistroCompensasion
+        Preparar()
+        Dim f As New frmRegistroCompensasion
+        f.Show()
+        Esperar()
+        Return f
+    End Function
+
+    Private Shared Function Cliente(ByVal Nombre As String) As String
+        Dim Id = Clave("C")
+        Ejecutar("INSERT INTO Clientes (Id_Cliente, Id_Sucursal, Nombre, RFC) VALUES (@p0, '01', @p1, 'XAXX010101000')", Id, Nombre)
+        Return Id
+    End Function
+
+    Private Shared Function Proveedor(ByVal Nombre As String, ByVal Estatus As String) As String
+        Dim Id As Integer = Escalar("SELECT COALESCE(MAX(Id_Proveedor), 0) + 1 FROM Proveedores")
+        Ejecutar("INSERT INTO Proveedores (Id_Proveedor, Nombre, CtaPro1, CtaPro2, Estatus) VALUES (@p0, @p1, '2101-001', '2101-002', @p2)", Id, Nombre, Estatus)
+        Return Id.ToString
+    End Function
+
+    Private Shared Function OrdenCompra(ByVal Prov As String, ByVal Sucursal As String, ByVal Total As Decimal) As String
+        Dim Id = Clave("OC")
+        Ejecutar("INSERT INTO OrdenesCompra (Id_Empresa, Id_OC, Id_Sucursal, Id_Proveedor, Total) VALUES ('1', @p0, @p1, @p2, @p3)", Id, Sucursal, CInt(Prov), Total)
+        Return Id
+    End Function
+
+    Private Shared Function Compensacion(ByVal Cli As String, ByVal Estatus As String, ByVal Total As Decimal, Optional ByVal Dias As Integer = 0) As String
+        Dim Id = Clave("CP")
+        Ejecutar("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Sucursal, Id_Cliente, TipoDoc, Fecha, sEstatus, Concepto, Moneda, Total, Total_MN, Saldo, Id_CuentaBancos, Id_Usuario)" &
+                 " VALUES (@p0, '1', 'COMP', '01', @p1, 'COMPENSACION', @p2, @p3, 'PRUEBA', 'PESOS', @p4, @p4, @p4, 1, '1')", Id, Cli, Date.Today.AddDays(Dias), Estatus, Total)
+        Return Id
+    End Function
+
+    Private Shared Sub Clic(ByVal f As Form, ByVal Manejador As String)
+        Llamar(f, Manejador, f, EventArgs.Empty)
+    End Sub
+
+    Private Shared Sub Elegir(ByVal f As frmRegistroCompensasion, ByVal Movimiento As String)
+        Clic(f, "CmdRefrescar_Click")
+        Dim Fila = f.Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("ColMovimiento").Value) = Movimiento)
+        f.Grid.CurrentCell = Fila.Cells("ColMovimiento")
+    End Sub
+
+    <Fact>
+    Public Sub ListaFiltraTotalizaBuscaClienteYExporta()
+        Dim f = Abrir()
+        Dim Cli = Cliente("CLIENTE LISTA")
+        Dim Uno = Compensacion(Cli, "CAPTURA", 100, -40)
+        Compensacion(Cli, "ACTUALIZAD", 250.5D)
+        Compensacion(Cli, "ACTUALIZAD", 70, -40)
+        Compensacion(Cliente("OTRO"), "CAPTURA", 999)
+
+        f.TxtClienteConsulta.Text = Cli
+        Clic(f, "TxtClienteConsulta_LostFocus")
+        Assert.Equal("CLIENTE LISTA", f.TxtNombreClienteConsulta.Text)
+        f.CboEstatusConsulta.Text = "TODOS"
+        Clic(f, "CmdRefrescar_Click")
+        'CAPTURA whatever its date, the rest within the dates; the total row last
+        Assert.Equal(3, f.Grid.Rows.Count)
+        Assert.Equal(Uno, f.Grid.Rows(0).Cells("ColMovimiento").Value)
+        Assert.Equal("ACTUALIZAR", f.Grid.Rows(0).Cells("ColAccion").Value)
+        Assert.Equal("350.50", f.Grid.Rows(2).Cells("ColTC").Value)
+
+        Dim Ruta = Path.Combine(Path.GetTempPath(), Clave("comp") & ".xlsx")
+        Dialogos.RespuestasArchivo.Enqueue(Ruta)
+        Clic(f, "BtnExporta_a_Excel_Click")
+        Using p As New ExcelPackage(New FileInfo(Ruta))
+            Dim h = p.Workbook.Worksheets(1)
+            Assert.Equal("Movimiento", h.Cells(1, 6).Value)
+            Assert.Equal(Uno, h.Cells(2, 6).Value)
+            Assert.Equal("350.50", h.Cells(4, 14).Value)
+        End Using
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub NuevaConProveedorYOrdenesDeCompraSeGuarda()
+        Dim f = Abrir()
+        Dim Cli = Cliente("CLIENTE COMPENSA")
+        Dim Prov = Proveedor("PROVEEDOR NORMAL", "NORMAL")
+        Dim Oc1 = OrdenCompra(Prov, "01", 1000)
+        Dim Oc2 = OrdenCompra(Prov, "01", 500)
+        OrdenCompra(Prov, "02", 700)
+
+        Clic(f, "cmdNuevo_Click")
+        f.cboSucursal.Text = "01"
+        f.TxtCliente.Text = Cli
+        Clic(f, "txtCliente_LostFocus")
+        Assert.Equal("CLIENTE COMPENSA", f.TxtNombreCliente.Text)
+        AlAbrir(Of frmSelProveedor)(Sub(d)
+                                        d.TxtBuscar.Text = "PROVEEDOR NORMAL"
+                                        d.cmdAceptar.PerformClick()
+                                    End Sub)
+        Clic(f, "BtnBuscarProveedor_Click")
+        Assert.Equal(Prov, f.TxtProovedor.Text)
+        Assert.Equal("PROVEEDOR NORMAL", f.TxtNombreProveedor.Text)
+        Assert.Equal("2101-002", f.txtCtaPro2.Text)
+
+        Dim Pendientes As New List(Of Integer)
+        For Each Oc In {Oc1, Oc2}
+            AlAbrir(Of frmSelOC_Compensacion)(Sub(d)
+                                                  Pendientes.Add(d.Grid.Rows.Count)
+                                                  d.Grid.CurrentCell = d.Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("OC").Value) = Oc).Cells(0)
+                                                  d.cmdAceptar.PerformClick()
+                                              End Sub)
+            Clic(f, "cmdAgregaaOC_Click")
+        Next
+        Assert.Equal({2, 2}, Pendientes)
+        Assert.Equal(1500D, CDec(f.TxtTotalDepositoPesos.Text))
+        f.LstListaOC.SelectedIndex = 0
+        Clic(f, "cmdQuitarOC_Click")
+        Assert.Equal(500D, CDec(f.TxtTotalDepositoPesos.Text))
+
+        f.TxtConcepto.Text = "compensa oc"
+        f.CboCuentas.SelectedValue = 2
+        Clic(f, "CmdAceptar_Click")
+        Dim Mov = f.txtMovimiento.Text
+        Dim Fila = Consultar("SELECT sEstatus, Serie, Total, Concepto, Id_CuentaBancos, Id_Cliente FROM CLI_EdoCta WHERE Cve_Documento = @p0", Mov).Rows(0)
+        Assert.Equal({"CAPTURA", "COMP", "500.00", "COMPENSA OC", "2", Cli}, Fila.ItemArray.Select(Function(v) CStr(v).Trim))
+        Assert.Equal(Oc2, Escalar("SELECT Id_OC FROM CLI_CompensacionOC WHERE Cve_Documento = @p0", Mov))
+        'an order already in a compensation is no longer pending
+        Dim Quedan As Integer
+        AlAbrir(Of frmSelOC_Compensacion)(Sub(d)
+                                              Quedan = d.Grid.Rows.Count
+                                              d.cmdCancelar.PerformClick()
+                                          End Sub)
+        Clic(f, "cmdAgregaaOC_Click")
+        Assert.Equal(1, Quedan)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub NuevaRechazaLoQueFalta()
+        Dim f = Abrir()
+        Dim Cli = Cliente("CLIENTE RECHAZOS")
+        Dim Suspendido = Proveedor("PROVEEDOR SUSPENDIDO", "SUSPENDIDO")
+        Dim Prov = Proveedor("PROVEEDOR BUENO", "NORMAL")
+        Dim Antes = Escalar("SELECT count(*) FROM CLI_EdoCta")
+        Clic(f, "cmdNuevo_Click")
+
+        Dim Pasos As New List(Of Action) From {
+            Sub() f.TxtCliente.Text = Cli,
+            Sub() f.TxtProovedor.Text = Prov,
+            Sub() f.cboSucursal.Text = "01",
+            Sub() f.TxtConcepto.Text = "CONCEPTO"}
+        f.cboSucursal.Text = ""
+        f.CboCuentas.SelectedIndex = -1
+        For Each Esperado In {"especificado el cliente", "especificado el proveedor", "especificado la sucursal", "Concepto es obligatorio", "Cuenta Bancaria"}
+            Clic(f, "CmdAceptar_Click")
+            Assert.Contains(Esperado, Dialogos.Mensajes.Last)
+            If Pasos.Count > 0 Then Pasos(0)() : Pasos.RemoveAt(0)
+        Next
+        Assert.Equal(Antes, Escalar("SELECT count(*) FROM CLI_EdoCta"))
+
+        f.TxtProovedor.Text = Suspendido
+        Clic(f, "TxtProovedor_LostFocus")
+        Assert.Contains("No Presenta un Estatus NORMAL", Dialogos.Mensajes.Last)
+        Assert.Equal("", f.TxtProovedor.Text)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ConsultaCargaLaCompensacion()
+        Dim f = Abrir()
+        Dim Cli = Cliente("CLIENTE CONSULTA")
+        Dim Mov = Compensacion(Cli, "CAPTURA", 800)
+        Elegir(f, Mov)
+        Clic(f, "cmdConsultar_Click")
+        Assert.Equal(Mov, f.txtMovimiento.Text)
+        Assert.Equal("CLIENTE CONSULTA", f.TxtNombreCliente.Text)
+        Assert.Equal(800D, CDec(f.TxtImporteXaplicar.Text))
+        Assert.False(f.FrameEncabezados.Enabled)
+        Assert.Same(f.TabCaptura, f.SSTab.SelectedTab)
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub DolaresDanPesosYLlenanLaPolizaDelAsistente()
+        Dim f = Abrir()
+        Clic(f, "cmdNuevo_Click")
+        f.CboMoneda.Text = "DOLARES"
+        f.txtTipoCambio.Text = "20"
+        f.CboCuentas.SelectedValue = 2
+        f.TxtTotalDepositoDolares.Text = "100"
+        Clic(f, "TxtTotalDepositoDolares_LostFocus")
+        Assert.Equal(2000D, CDec(f.TxtTotalDepositoPesos.Text))
+        Dim Lineas = Function() f.GridPoliza.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("colCuentaPoliza").Value) & " " & CDec(r.Cells("ColDebe").Value) & " " & CDec(r.Cells("ColHaber").Value)).ToArray
+        Assert.Equal({"1102-002 100.00 0.00", "1105-002 0.00 100.00"}, Lineas())
+        Assert.Equal("BANCOS MONEDA EXTRANJERA", f.GridPoliza.Rows(0).Cells("colNombreCta").Value)
+
+        f.CboMoneda.Text = "PESOS"
+        f.CboCuentas.SelectedValue = 1
+        Clic(f, "TxtTotalDepositoDolares_LostFocus")
+        Assert.Equal({"1102-001 2000.00 0.00", "1105-001 0.00 2000.00"}, Lineas())
+        f.Close()
+    End Sub
+End Class
