@@ -495,6 +495,48 @@ CREATE TABLE rbt.RbtNotasRebate (
 -- == issue 7 reportes, timbrado y correo ==
 
 -- == issue 8 compensación ==
+-- Suppliers (compensación: TraeProveedor, frmSelProveedor); Estatus NORMAL lets them be compensated
+CREATE TABLE Proveedores (
+  Id_Proveedor int PRIMARY KEY,
+  Nombre       varchar(150) NOT NULL DEFAULT '',
+  CtaPro1      varchar(30) NOT NULL DEFAULT '',
+  CtaPro2      varchar(30) NOT NULL DEFAULT '',
+  Estatus      varchar(10) NOT NULL DEFAULT 'NORMAL'
+);
+
+-- Purchase orders, PENDIENTE until received (frmSelOC_Compensacion)
+CREATE TABLE OrdenesCompra (
+  Id_Empresa   varchar(15),
+  Id_OC        varchar(20),
+  Id_Sucursal  varchar(10) NOT NULL DEFAULT '',
+  Id_Proveedor int NOT NULL,
+  Fecha        timestamp NOT NULL DEFAULT localtimestamp,
+  Total        numeric(18,2) NOT NULL DEFAULT 0,
+  Estatus      varchar(10) NOT NULL DEFAULT 'PENDIENTE',
+  PRIMARY KEY (Id_Empresa, Id_OC)
+);
+
+-- Purchase orders a compensation (CLI_EdoCta, serie COMP) settles
+CREATE TABLE CLI_CompensacionOC (
+  Cve_Documento varchar(20),
+  Id_OC         varchar(20),
+  Id_Empresa    varchar(15) NOT NULL DEFAULT '',
+  Total         numeric(18,2) NOT NULL DEFAULT 0,
+  PRIMARY KEY (Cve_Documento, Id_OC)
+);
+
+-- Voucher assistants (CargarAsistentePolizas, Rellena_Asistente): each line puts the amount in the
+-- Debe (D) or Haber (H) of its ledger account; BANCO stands for the bank account's ledger account
+CREATE TABLE AsistentesPolizas (
+  Id_Empresa   varchar(15),
+  Asistente    varchar(50),
+  Renglon      int,
+  Tipo         varchar(20) NOT NULL DEFAULT '',
+  Id_CuentaCtb varchar(30) NOT NULL DEFAULT '',
+  Movimiento   varchar(1) NOT NULL DEFAULT 'D',
+  Concepto     varchar(250) NOT NULL DEFAULT '',
+  PRIMARY KEY (Id_Empresa, Asistente, Renglon)
+);
 
 -- == issue 9 rebates ==
 

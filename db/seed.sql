@@ -53,6 +53,22 @@ INSERT INTO Parametros (Parametro, Llave1, Modulo, Descripcion, Valor) VALUES
 -- == issue 7 reportes, timbrado y correo ==
 
 -- == issue 8 compensación ==
+INSERT INTO Catalogos (Catalogo, Clave, Descripcion) VALUES ('METODOPAGO_COMPENSACION', '17', 'Compensación');
+
+INSERT INTO CuentasCtb (Id_Empresa, Id_CuentaCtb, Nombre) VALUES
+  ('1', '1102-001', 'BANCOS MONEDA NACIONAL'),
+  ('1', '1102-002', 'BANCOS MONEDA EXTRANJERA'),
+  ('1', '1105-001', 'CLIENTES NACIONALES'),
+  ('1', '1105-002', 'CLIENTES EXTRANJEROS')
+  ON CONFLICT DO NOTHING;
+UPDATE CtaBancos SET Id_CuentaCtb = '1102-001' WHERE Id_Cuenta = 1 AND Id_CuentaCtb = '';
+UPDATE CtaBancos SET Id_CuentaCtb = '1102-002' WHERE Id_Cuenta = 2 AND Id_CuentaCtb = '';
+
+INSERT INTO AsistentesPolizas (Id_Empresa, Asistente, Renglon, Tipo, Id_CuentaCtb, Movimiento, Concepto) VALUES
+  ('1', 'COMP_PESOS', 1, 'Depositos', 'BANCO', 'D', 'COMPENSACION'),
+  ('1', 'COMP_PESOS', 2, 'Depositos', '1105-001', 'H', 'COMPENSACION CLIENTE'),
+  ('1', 'COMP_DLLS', 1, 'Depositos', 'BANCO', 'D', 'COMPENSACION'),
+  ('1', 'COMP_DLLS', 2, 'Depositos', '1105-002', 'H', 'COMPENSACION CLIENTE');
 
 -- == issue 9 rebates ==
 
