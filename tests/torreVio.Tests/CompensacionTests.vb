@@ -14,12 +14,14 @@ Public Class CompensacionTests
         Return Prefijo & Guid.NewGuid.ToString("N").Substring(0, 8).ToUpper
     End Function
 
+    ''' <summary>Opens the screen from the main window's menu.</summary>
     Private Shared Function Abrir() As frmRegistroCompensasion
         Preparar()
-        Dim f As New frmRegistroCompensasion
-        f.Show()
+        Dim Principal As New MdiPrincipal
+        Principal.Show()
+        Principal.mnuRegistroCompensasion.PerformClick()
         Esperar()
-        Return f
+        Return Principal.MdiChildren.OfType(Of frmRegistroCompensasion).Single
     End Function
 
     Private Shared Function Cliente(ByVal Nombre As String) As String
@@ -86,7 +88,7 @@ Public Class CompensacionTests
             Assert.Equal(Uno, h.Cells(2, 6).Value)
             Assert.Equal("350.50", h.Cells(4, 14).Value)
         End Using
-        f.Close()
+        f.MdiParent.Close()
     End Sub
 
     <Fact>
@@ -142,7 +144,7 @@ Public Class CompensacionTests
                                           End Sub)
         Clic(f, "cmdAgregaaOC_Click")
         Assert.Equal(1, Quedan)
-        f.Close()
+        f.MdiParent.Close()
     End Sub
 
     <Fact>
@@ -172,7 +174,7 @@ Public Class CompensacionTests
         Clic(f, "TxtProovedor_LostFocus")
         Assert.Contains("No Presenta un Estatus NORMAL", Dialogos.Mensajes.Last)
         Assert.Equal("", f.TxtProovedor.Text)
-        f.Close()
+        f.MdiParent.Close()
     End Sub
 
     <Fact>
@@ -187,7 +189,7 @@ Public Class CompensacionTests
         Assert.Equal(800D, CDec(f.TxtImporteXaplicar.Text))
         Assert.False(f.FrameEncabezados.Enabled)
         Assert.Same(f.TabCaptura, f.SSTab.SelectedTab)
-        f.Close()
+        f.MdiParent.Close()
     End Sub
 
     <Fact>
@@ -208,6 +210,6 @@ Public Class CompensacionTests
         f.CboCuentas.SelectedValue = 1
         Clic(f, "TxtTotalDepositoDolares_LostFocus")
         Assert.Equal({"1102-001 2000.00 0.00", "1105-001 0.00 2000.00"}, Lineas())
-        f.Close()
+        f.MdiParent.Close()
     End Sub
 End Class
