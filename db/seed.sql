@@ -66,14 +66,8 @@ INSERT INTO Series (Id_Empresa, Serie, Nombre) VALUES ('1', 'TESO', 'COBRANZA') 
 -- == issue 8 compensación ==
 INSERT INTO Catalogos (Catalogo, Clave, Descripcion) VALUES ('METODOPAGO_COMPENSACION', '17', 'Compensación');
 
-INSERT INTO CuentasCtb (Id_Empresa, Id_CuentaCtb, Nombre) VALUES
-  ('1', '1102-001', 'BANCOS MONEDA NACIONAL'),
-  ('1', '1102-002', 'BANCOS MONEDA EXTRANJERA'),
-  ('1', '1105-001', 'CLIENTES NACIONALES'),
-  ('1', '1105-002', 'CLIENTES EXTRANJEROS')
-  ON CONFLICT DO NOTHING;
-UPDATE CtaBancos SET Id_CuentaCtb = '1102-001' WHERE Id_Cuenta = 1 AND Id_CuentaCtb = '';
-UPDATE CtaBancos SET Id_CuentaCtb = '1102-002' WHERE Id_Cuenta = 2 AND Id_CuentaCtb = '';
+-- The dollar assistant credits foreign customers (the bank accounts' ledger accounts come from issue 6)
+INSERT INTO CuentasCtb (Id_Empresa, Id_CuentaCtb, Nombre) VALUES ('1', '1105-002', 'CLIENTES EXTRANJEROS') ON CONFLICT DO NOTHING;
 
 INSERT INTO AsistentesPolizas (Id_Empresa, Asistente, Renglon, Tipo, Id_CuentaCtb, Movimiento, Concepto) VALUES
   ('1', 'COMP_PESOS', 1, 'Depositos', 'BANCO', 'D', 'COMPENSACION'),

@@ -19,16 +19,11 @@ Partial Module Conexiones
     End Function
 
     ''' <summary>
-    ''' The company's active branches (by key); Todas puts "TODAS" first. Every branch serves every
-    ''' group of users: no table relates them, so Grupo selects nothing here.
+    ''' The company's branches of every type; Todas puts "TODAS" first. Every branch serves every
+    ''' group of users (no table relates them), so Grupo selects nothing.
     ''' </summary>
     Public Sub pubRellenarCboSucursales(ByVal cbo As ComboBox, ByVal Empresa As String, ByVal Grupo As String, ByVal Todas As Boolean)
-        cbo.Items.Clear()
-        If Todas Then cbo.Items.Add("TODAS")
-        For Each r As DataRow In LeerTablaComp("SELECT Id_Sucursal FROM Sucursales WHERE Id_Empresa = @p0 AND Estatus = 'ACTIVO' ORDER BY Id_Sucursal", Empresa).Rows
-            cbo.Items.Add(r(0).ToString.Trim)
-        Next
-        If cbo.Items.Count > 0 Then cbo.SelectedIndex = 0
+        pubRellenarCboSucursales(cbo, Todas, "")
     End Sub
 
     ''' <summary>
@@ -87,16 +82,12 @@ Partial Module Conexiones
     End Function
 
     ''' <summary>
-    ''' (0) "0" when the customer doesn't exist, "1" when it does; (1) name, (2) RFC, (3) status.
-    ''' Sets Glb_NombreCliente. The other arguments of the callers select nothing here.
+    ''' (0) "0" when the customer doesn't exist, "1" when it does; (1) name, (2) RFC, (3) status;
+    ''' sets Glb_NombreCliente. The other arguments of the callers select nothing.
     ''' </summary>
     Public Function TraeDatosCliente(ByVal Cliente As String, Optional ByVal Moneda As String = "", Optional ByVal Sucursal As String = "",
                                      Optional ByVal Opcion As Integer = 0, Optional ByVal Extra1 As String = "", Optional ByVal Extra2 As String = "") As String()
-        Dim Dt As DataTable = LeerTablaComp("SELECT Nombre, RFC, Estatus FROM Clientes WHERE Id_Cliente = @p0", Cliente.Trim)
-        Glb_NombreCliente = ""
-        If Dt.Rows.Count = 0 Then Return New String() {"0", "", "", ""}
-        Glb_NombreCliente = Dt.Rows(0)("Nombre").ToString.Trim
-        Return New String() {"1", Glb_NombreCliente, Dt.Rows(0)("RFC").ToString.Trim, Dt.Rows(0)("Estatus").ToString.Trim}
+        Return CLI_SP_TraerDatosxCliente(Cliente)
     End Function
 
     ''' <summary>
@@ -117,7 +108,8 @@ Partial Module Conexiones
     End Function
 
     ''' <summary>
-    ''' Saves a new compensation in CAPTURA (serie COMP) with the purchase orders listed (each item
+    ''' Saves a new compensation in CAPTURA (serie COMP) with its capture voucher (as a payment's)
+    ''' and the purchase orders listed (each item
     ''' "OC : &lt;order&gt; Total : …" with its total as value). Valores: (0) company, (1) branch,
     ''' (2) customer, (3) concept, (4) date, (5) currency, (6) exchange rate, (7) total pesos,
     ''' (8) total dollars, (9) reference, (10) bank account. Returns (0) the new key, (1) the error
@@ -132,8 +124,8 @@ Partial Module Conexiones
             Dim Dolares As Decimal = If(Valores(8).Trim = "", 0D, CDec(Valores(8)))
             Dim Dolar As Boolean = Valores(5).Trim.ToUpper = "DOLARES"
             Cmd = New SqlCommand("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Sucursal, Id_Cliente, TipoDoc, Fecha, sEstatus, Concepto, Moneda, c_Moneda, TCambio," &
-                " Total, Total_MN, Total_Ext, Saldo, Referencia, c_FormaPago, Id_CuentaBancos, Id_Usuario, Fum) VALUES (@Clave, @Empresa, 'COMP', @Sucursal, @Cliente, 'COMPENSACION', @Fecha," &
-                " 'CAPTURA', @Concepto, @Moneda, @cMoneda, @TC, @Total, @Pesos, @Dolares, @Total, @Referencia, '17', @Cuenta, @Usuario, getdate())", Glb_cnnServer, Transa)
+                " Total, Total_MN, Total_Ext, Referencia, c_FormaPago, MetodoPago, Id_CuentaBancos, Poliza, FechaPoliza, Id_Usuario, Fum) VALUES (@Clave, @Empresa, 'COMP', @Sucursal, @Cliente, 'COMPENSACION'," &
+                " @Fecha, 'CAPTURA', @Concepto, @Moneda, @cMoneda, @TC, @Total, @Pesos, @Dolares, @Referencia, '17', '17', @Cuenta, @Clave, @Fecha, @Usuario, getdate())", Glb_cnnServer, Transa)
             Cmd.Parameters.AddWithValue("@Clave", Clave)
             Cmd.Parameters.AddWithValue("@Empresa", Valores(0))
             Cmd.Parameters.AddWithValue("@Sucursal", Valores(1))
@@ -150,6 +142,7 @@ Partial Module Conexiones
             Cmd.Parameters.AddWithValue("@Cuenta", CInt(Valores(10)))
             Cmd.Parameters.AddWithValue("@Usuario", Glb_Usuario)
             Cmd.ExecuteNonQuery()
+            CobPolizaCaptura(Clave, Transa)
             For Each Item As DataRowView In ListaOC.Items
                 Dim Texto As String = Item(0).ToString
                 Dim OC As String = Texto.Substring(5, Texto.IndexOf(" Total : ") - 5).Trim

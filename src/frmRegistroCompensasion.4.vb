@@ -89,6 +89,7 @@ Partial Public Class frmRegistroCompensasion
                 CboBancos.Text = Rs!BancoOrigen
 
             Loop
+            Rs.Close()
 
             TraerDatosMovimientoCobranza = True
             iOpcEx1 = 1
@@ -163,7 +164,7 @@ Falso:
             Do While Rs.Read
                 Barra.Value = Renglon
 
-                GridAplicaciones.Rows.Add(Trim(Rs!MovimientoAplicacion).Trim, Format(Rs!Fecha_Documento, "dd/MMM/yyyy"), Format(Rs!Fecha_Vence, "dd/MMM/yyyy"), Format(Rs!Fecha_Pago, "dd/MMM/yyyy"), Rs!DiasVencidos, Trim(Rs!Documento), Format(Rs!Fecha_Aplicacion, "dd/MMM/yyyy"), Trim(Rs!Movimiento), Rs!NoAplicacion, Rs!Estatus, FormatNumber(Rs!Cargo, 2, , , ), FormatNumber(Rs!Abono, 2, , , ), Trim(Rs!id_Usuario), Format(Rs!Fum, "dd/MM/yyyy hh:mm:ss"))
+                GridAplicaciones.Rows.Add(Trim(Rs!MovimientoAplicacion).Trim, Format(Rs!Fecha_Documento, "dd/MMM/yyyy"), Format(Rs!Fecha_Vence, "dd/MMM/yyyy"), Format(If(IsDBNull(Rs!Fecha_Pago), Nothing, Rs!Fecha_Pago), "dd/MMM/yyyy"), Rs!DiasVencidos, Trim(Rs!Documento), Format(Rs!Fecha_Aplicacion, "dd/MMM/yyyy"), Trim(Rs!Movimiento), Rs!NoAplicacion, Rs!Estatus, FormatNumber(Rs!Cargo, 2, , , ), FormatNumber(Rs!Abono, 2, , , ), Trim(Rs!id_Usuario), Format(Rs!Fum, "dd/MM/yyyy hh:mm:ss"))
                 If Rs!Estatus.ToString().Trim().ToUpper() = "ACTUALIZAD" Then
                     GridAplicaciones.Rows(GridAplicaciones.Rows.Count - 1).DefaultCellStyle.BackColor = Color.LightSkyBlue
                     GridAplicaciones.Rows(GridAplicaciones.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.Black

@@ -221,6 +221,7 @@ L0:
                 TxtImporteXaplicar.Text = CDbl(dr.Item("Total")) - CDbl(dr.Item("Aplicado"))
                 lblPoliza.Text = dr.Item("Poliza").ToString.Trim.ToUpper
             End While
+            dr.Close()
 
             ActualizaDatosMovimientoCobranza = True
             iOpcEx1 = 1

@@ -10,8 +10,10 @@ Public Class CompensacionTests
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
     End Sub
 
+    Private Shared ReadOnly Azar As New Random
+
     Private Shared Function Clave(ByVal Prefijo As String) As String
-        Return Prefijo & Guid.NewGuid.ToString("N").Substring(0, 8).ToUpper
+        Return Prefijo & Azar.Next(100000, 999999)
     End Function
 
     ''' <summary>Opens the screen from the main window's menu.</summary>
@@ -43,9 +45,9 @@ Public Class CompensacionTests
     End Function
 
     Private Shared Function Compensacion(ByVal Cli As String, ByVal Estatus As String, ByVal Total As Decimal, Optional ByVal Dias As Integer = 0) As String
-        Dim Id = Clave("CP")
-        Ejecutar("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Sucursal, Id_Cliente, TipoDoc, Fecha, sEstatus, Concepto, Moneda, Total, Total_MN, Saldo, Id_CuentaBancos, Id_Usuario)" &
-                 " VALUES (@p0, '1', 'COMP', '01', @p1, 'COMPENSACION', @p2, @p3, 'PRUEBA', 'PESOS', @p4, @p4, @p4, 1, '1')", Id, Cli, Date.Today.AddDays(Dias), Estatus, Total)
+        Dim Id = Clave("COMP")
+        Ejecutar("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Sucursal, Id_Cliente, TipoDoc, Fecha, sEstatus, Concepto, Moneda, Total, Total_MN, MetodoPago, Poliza, Id_CuentaBancos, Id_Usuario)" &
+                 " VALUES (@p0, '1', 'COMP', '01', @p1, 'COMPENSACION', @p2, @p3, 'PRUEBA', 'PESOS', @p4, @p4, '17', @p0, 1, '1')", Id, Cli, Date.Today.AddDays(Dias), Estatus, Total)
         Return Id
     End Function
 
@@ -53,7 +55,23 @@ Public Class CompensacionTests
         Llamar(f, Manejador, f, EventArgs.Empty)
     End Sub
 
+    Private Shared Sub ClicCelda(ByVal f As frmRegistroCompensasion, ByVal Columna As String)
+        Llamar(f, "Grid_CellContentClick", f.Grid, New DataGridViewCellEventArgs(f.Grid.Columns(Columna).Index, f.Grid.CurrentCell.RowIndex))
+    End Sub
+
+    Private Shared Function Campo(ByVal Mov As String, ByVal Columna As String) As String
+        Return CStr(Escalar("SELECT " & Columna & " FROM CLI_EdoCta WHERE Cve_Documento = @p0", Mov)).Trim
+    End Function
+
+    Private Shared Function Factura(ByVal Cli As String, ByVal Total As Decimal) As String
+        Dim Id = Clave("FA")
+        Ejecutar("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Sucursal, Id_Cliente, TipoDoc, FechaVence, sEstatus, Total, Total_MN, Saldo)" &
+                 " VALUES (@p0, '1', 'FA', '01', @p1, 'FACTURA', getdate(), 'ACTUALIZAD', @p2, @p2, @p2)", Id, Cli, Total)
+        Return Id
+    End Function
+
     Private Shared Sub Elegir(ByVal f As frmRegistroCompensasion, ByVal Movimiento As String)
+        f.CboEstatusConsulta.Text = "TODOS"
         Clic(f, "CmdRefrescar_Click")
         Dim Fila = f.Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("ColMovimiento").Value) = Movimiento)
         f.Grid.CurrentCell = Fila.Cells("ColMovimiento")
@@ -78,6 +96,7 @@ Public Class CompensacionTests
         Assert.Equal(Uno, f.Grid.Rows(0).Cells("ColMovimiento").Value)
         Assert.Equal("ACTUALIZAR", f.Grid.Rows(0).Cells("ColAccion").Value)
         Assert.Equal("350.50", f.Grid.Rows(2).Cells("ColTC").Value)
+        Assert.Empty(Dialogos.Mensajes)
 
         Dim Ruta = Path.Combine(Path.GetTempPath(), Clave("comp") & ".xlsx")
         Dialogos.RespuestasArchivo.Enqueue(Ruta)
@@ -95,7 +114,8 @@ Public Class CompensacionTests
     Public Sub NuevaConProveedorYOrdenesDeCompraSeGuarda()
         Dim f = Abrir()
         Dim Cli = Cliente("CLIENTE COMPENSA")
-        Dim Prov = Proveedor("PROVEEDOR NORMAL", "NORMAL")
+        Dim Nombre = "PROVEEDOR " & Clave("N")
+        Dim Prov = Proveedor(Nombre, "NORMAL")
         Dim Oc1 = OrdenCompra(Prov, "01", 1000)
         Dim Oc2 = OrdenCompra(Prov, "01", 500)
         OrdenCompra(Prov, "02", 700)
@@ -106,12 +126,12 @@ Public Class CompensacionTests
         Clic(f, "txtCliente_LostFocus")
         Assert.Equal("CLIENTE COMPENSA", f.TxtNombreCliente.Text)
         AlAbrir(Of frmSelProveedor)(Sub(d)
-                                        d.TxtBuscar.Text = "PROVEEDOR NORMAL"
+                                        d.TxtBuscar.Text = Nombre
                                         d.cmdAceptar.PerformClick()
                                     End Sub)
         Clic(f, "BtnBuscarProveedor_Click")
         Assert.Equal(Prov, f.TxtProovedor.Text)
-        Assert.Equal("PROVEEDOR NORMAL", f.TxtNombreProveedor.Text)
+        Assert.Equal(Nombre, f.TxtNombreProveedor.Text)
         Assert.Equal("2101-002", f.txtCtaPro2.Text)
 
         Dim Pendientes As New List(Of Integer)
@@ -184,11 +204,36 @@ Public Class CompensacionTests
         Dim Mov = Compensacion(Cli, "CAPTURA", 800)
         Elegir(f, Mov)
         Clic(f, "cmdConsultar_Click")
+        Assert.Empty(Dialogos.Mensajes)
         Assert.Equal(Mov, f.txtMovimiento.Text)
         Assert.Equal("CLIENTE CONSULTA", f.TxtNombreCliente.Text)
         Assert.Equal(800D, CDec(f.TxtImporteXaplicar.Text))
         Assert.False(f.FrameEncabezados.Enabled)
         Assert.Same(f.TabCaptura, f.SSTab.SelectedTab)
+        f.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ModificaSoloEnCaptura()
+        Dim f = Abrir()
+        Dim Cli = Cliente("CLIENTE MODIFICA")
+        Dim Cap = Compensacion(Cli, "CAPTURA", 300)
+        Dim Act = Compensacion(Cli, "ACTUALIZAD", 300)
+        Elegir(f, Act)
+        Clic(f, "cmdModificar_Click")
+        Assert.Contains("No Presenta un Estatus PENDIENTES", Dialogos.Mensajes.Last)
+
+        Elegir(f, Cap)
+        Clic(f, "cmdModificar_Click")
+        Assert.True(f.FrameEncabezados.Enabled)
+        Assert.False(f.TxtCliente.Enabled)
+        f.TxtConcepto.Text = "concepto nuevo"
+        f.TxtProovedor.Text = Proveedor("PROVEEDOR MODIFICA", "NORMAL")
+        f.CboCuentas.SelectedValue = 2
+        Clic(f, "CmdAceptar_Click")
+        Assert.Contains("Modificado Correctamente", Dialogos.Mensajes.Last)
+        Assert.Equal("CONCEPTO NUEVO", Campo(Cap, "Concepto"))
+        Assert.Equal("2", Campo(Cap, "Id_CuentaBancos"))
         f.MdiParent.Close()
     End Sub
 
@@ -204,12 +249,96 @@ Public Class CompensacionTests
         Assert.Equal(2000D, CDec(f.TxtTotalDepositoPesos.Text))
         Dim Lineas = Function() f.GridPoliza.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("colCuentaPoliza").Value) & " " & CDec(r.Cells("ColDebe").Value) & " " & CDec(r.Cells("ColHaber").Value)).ToArray
         Assert.Equal({"1102-002 100.00 0.00", "1105-002 0.00 100.00"}, Lineas())
-        Assert.Equal("BANCOS MONEDA EXTRANJERA", f.GridPoliza.Rows(0).Cells("colNombreCta").Value)
+        Assert.Equal("BANCOS BBVA DOLARES", f.GridPoliza.Rows(0).Cells("colNombreCta").Value)
 
         f.CboMoneda.Text = "PESOS"
         f.CboCuentas.SelectedValue = 1
         Clic(f, "TxtTotalDepositoDolares_LostFocus")
         Assert.Equal({"1102-001 2000.00 0.00", "1105-001 0.00 2000.00"}, Lineas())
+        f.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub AplicaAFacturasYDesaplica()
+        Dim f = Abrir()
+        Dim Cli = Cliente("CLIENTE APLICA")
+        Dim Mov = Compensacion(Cli, "CAPTURA", 500)
+        Dim Fac = Factura(Cli, 800)
+        Elegir(f, Mov)
+        Clic(f, "cmdModificar_Click")
+        AlAbrir(Of frmCliAplicacion)(Sub(d)
+                                         d.Grid.Rows(0).Cells("ColImporte").Value = "300"
+                                         d.cmdAplicar.PerformClick()
+                                     End Sub)
+        Clic(f, "btnAplicar_Click")
+        Assert.Equal(200D, CDec(f.TxtImporteXaplicar.Text))
+        Assert.Equal(Fac, f.GridAplicaciones.Rows(0).Cells("Documento").Value)
+        Assert.Equal("500.00", Campo(Fac, "Saldo"))
+
+        f.GridAplicaciones.CurrentCell = f.GridAplicaciones.Rows(0).Cells(0)
+        Clic(f, "btnDesaplicar_Click")
+        Assert.Equal("CANCELADO", f.GridAplicaciones.Rows(0).Cells("Estatus").Value)
+        Assert.Equal(500D, CDec(f.TxtImporteXaplicar.Text))
+        Assert.Equal("800.00", Campo(Fac, "Saldo"))
+        f.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub PublicaCancelaYPideAutorizacion()
+        Dim f = Abrir()
+        Dim Cli = Cliente("CLIENTE PUBLICA")
+        Dim Publicar = Compensacion(Cli, "CAPTURA", 400)
+        Dim Cancelar = Compensacion(Cli, "CAPTURA", 100)
+        Elegir(f, Publicar)
+        ClicCelda(f, "ColAccion")
+        Assert.Equal("ACTUALIZAD", Campo(Publicar, "sEstatus"))
+        Assert.Equal(1, CInt(Escalar("SELECT count(*) FROM Polizas WHERE Poliza = @p0", Publicar)))
+
+        Elegir(f, Cancelar)
+        Dialogos.Respuestas.Enqueue(MsgBoxResult.Yes)
+        Dialogos.Respuestas.Enqueue("CAPTURADA POR ERROR")
+        Clic(f, "cmdEliminar_Click")
+        Assert.Equal("CANCELADO", Campo(Cancelar, "sEstatus"))
+        Assert.Equal("CAPTURADA POR ERROR", Campo(Cancelar, "RazonCancelacion"))
+
+        'posted: only through an authorization request
+        Elegir(f, Publicar)
+        Dim Pedido As String = ""
+        AlAbrir(Of FrmCliSolicitaAutorizacion)(Sub(d)
+                                                   Pedido = d.txtMovimiento.Text & " " & d.txtTipoAutorizacion.Text
+                                                   d.cboMotivo.SelectedIndex = 1
+                                                   d.txtRazon.Text = "NO PROCEDE"
+                                                   d.cmdEnviar.PerformClick()
+                                               End Sub)
+        Clic(f, "cmdEliminar_Click")
+        Assert.Equal(Publicar & " CANCELAR", Pedido)
+        Assert.Equal("ACTUALIZAD", Campo(Publicar, "sEstatus"))
+
+        'authorized: the CANCELAR action cancels it with a reason
+        Ejecutar("UPDATE CLI_EdoCta SET TempAutorizado = 'SI' WHERE Cve_Documento = @p0", Publicar)
+        Elegir(f, Publicar)
+        Assert.Equal("CANCELAR", f.Grid.CurrentRow.Cells("ColAccion").Value)
+        Dialogos.Respuestas.Enqueue(MsgBoxResult.Yes)
+        Dialogos.Respuestas.Enqueue("AUTORIZADA")
+        ClicCelda(f, "ColAccion")
+        Assert.Equal("CANCELADO", Campo(Publicar, "sEstatus"))
+        Assert.Equal("C" & Publicar, Campo(Publicar, "PolizaCancelacion"))
+        f.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub LaCeldaPolizaAbreElVisor()
+        Dim f = Abrir()
+        Dim Mov = Compensacion(Cliente("CLIENTE POLIZA"), "CAPTURA", 250)
+        Assert.Equal("0", Conexiones.CLI_SP_ActualizaRegCobranza(Mov)(0))
+        Elegir(f, Mov)
+        Dim Visto As String = ""
+        AlAbrir(Of frmVerCtbPoliza)(Sub(d)
+                                        Visto = d.TxtPoliza.Text & " " & d.txtEstatus.Text & " " & d.Grid.Rows.Count
+                                        d.cmdCerrar.PerformClick()
+                                    End Sub)
+        ClicCelda(f, "ColPoliza")
+        Assert.Equal(Mov & " ACTUALIZAD 2", Visto)
         f.MdiParent.Close()
     End Sub
 End Class
