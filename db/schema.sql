@@ -566,6 +566,8 @@ CREATE TABLE AsistentesPolizas (
 );
 
 -- == issue 9 rebates ==
+-- The invoice's CFDI XML (rbt_GetXMLRebate). RBT_CalcularCobroRebate claims the lines of FacturasDet (issue 12).
+ALTER TABLE Facturas ADD COLUMN Xml text;
 
 -- == issue 10 pólizas de rebate ==
 

@@ -6,10 +6,6 @@ Imports OfficeOpenXml
 ''' viewer. Each test makes its own customer, supplier and orders.
 ''' </summary>
 Public Class CompensacionTests
-    Public Sub New()
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
-    End Sub
-
     Private Shared ReadOnly Azar As New Random
 
     Private Shared Function Clave(ByVal Prefijo As String) As String
