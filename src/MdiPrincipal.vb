@@ -38,10 +38,10 @@ Public Class MdiPrincipal
     End Sub
 
     Private Sub mnuConciliacionManual_Click(sender As Object, e As EventArgs) Handles mnuConciliacionManual.Click
-        'AbrirPantalla(New frmConciliacionManual) ' issue 5
+        AbrirPantalla(New frmConciliacionManual)
     End Sub
 
     Private Sub mnuMovConciliados_Click(sender As Object, e As EventArgs) Handles mnuMovConciliados.Click
-        'AbrirPantalla(New frmMovConciliados) ' issue 5
+        AbrirPantalla(New frmMovConciliados)
     End Sub
 End Class
