@@ -47,12 +47,11 @@ Partial Module Conexiones
     End Sub
 
     ''' <summary>
-    ''' Value of the company's parameter Parametro for the keys; ValorDefault when it has no row.
+    ''' Value of the parameter Parametro for the keys; ValorDefault when it has no row.
     ''' Cnn is the connection to read on (Nothing: the shared one).
     ''' </summary>
     Public Function PubParametro(ByVal Parametro As String, ByVal Cnn As SqlConnection, ByVal Llave1 As String, ByVal Llave2 As String, ByVal Llave3 As String, ByVal ValorDefault As String) As String
-        Dim Cmd As New SqlCommand("Select Valor From Parametros Where Id_Empresa = @Empresa And Parametro = @Parametro And Llave1 = @Llave1 And Llave2 = @Llave2 And Llave3 = @Llave3", If(Cnn, Glb_cnnServer))
-        Cmd.Parameters.AddWithValue("@Empresa", Trim(Glb_Id_Empresa))
+        Dim Cmd As New SqlCommand("Select Valor From Parametros Where Parametro = @Parametro And Llave1 = @Llave1 And Llave2 = @Llave2 And Llave3 = @Llave3", If(Cnn, Glb_cnnServer))
         Cmd.Parameters.AddWithValue("@Parametro", Parametro)
         Cmd.Parameters.AddWithValue("@Llave1", Trim(Llave1))
         Cmd.Parameters.AddWithValue("@Llave2", Trim(Llave2))
@@ -70,8 +69,7 @@ Partial Module Conexiones
         Dim Valor As String = PubParametro(Parametro, Nothing, Llave1, Llave2, Llave3, Nothing)
         If Valor IsNot Nothing Then Return Valor
 
-        Dim Cmd As New SqlCommand("Insert Into Parametros (Id_Empresa, Parametro, Llave1, Llave2, Llave3, Valor, Modulo, Descripcion) Values (@Empresa, @Parametro, @Llave1, @Llave2, @Llave3, @Valor, @Modulo, @Descripcion)", Glb_cnnServer)
-        Cmd.Parameters.AddWithValue("@Empresa", Trim(Glb_Id_Empresa))
+        Dim Cmd As New SqlCommand("Insert Into Parametros (Parametro, Llave1, Llave2, Llave3, Valor, Modulo, Descripcion) Values (@Parametro, @Llave1, @Llave2, @Llave3, @Valor, @Modulo, @Descripcion)", Glb_cnnServer)
         Cmd.Parameters.AddWithValue("@Parametro", Parametro)
         Cmd.Parameters.AddWithValue("@Llave1", Trim(Llave1))
         Cmd.Parameters.AddWithValue("@Llave2", Trim(Llave2))
@@ -113,7 +111,7 @@ Partial Module Conexiones
         If Tipo = "L" Then
             Sql = Sql & ", Coalesce(C.Id_Cliente,'') Id_Cliente, Coalesce(K.Nombre,'') Cliente, Coalesce(K.Rfc,'') Rfc, Coalesce(C.c_FormaPago,'') c_Forma_Pago, Coalesce(F.Descripcion,'') Forma_Pago " &
                 " From TesMovLibros T Left Join Cli_EdoCta C on C.Cve_Documento = Coalesce(T.Folio_Aclaracion,'') And C.Id_Empresa = T.Id_Empresa " &
-                " Left Join Clientes K on K.Id_Cliente = C.Id_Cliente Left Join FormasPago F on F.c_FormaPago = C.c_FormaPago "
+                " Left Join Clientes K on K.Id_Cliente = C.Id_Cliente Left Join Catalogos F on F.Catalogo = 'FORMAPAGO' And F.Clave = C.c_FormaPago "
         Else
             Sql = Sql & " From TesMovBancos T "
         End If

@@ -886,7 +886,7 @@ salida:
 
                     If Trim(vEstadoBancos) = "SI" Or Trim(vEstadoBancos) = "YA" Then
                     Else
-                        vFechaBancos = CDate(Trim(GridBancos.Rows(vItemBancos).Cells.Item("ColFechaBancosBancos").Value))
+                        vFechaBancos = CDate(Trim(GridBancos.Rows(vItemBancos).Cells.Item("ColFechaBancos").Value))
                         vCargosBancos = Trim(GridBancos.Rows.Item(vItemBancos).Cells.Item("ColCargoBancos").Value.ToString())
                         vAbonosBancos = Trim(GridBancos.Rows(vItemBancos).Cells.Item("ColAbonoBancos").Value.ToString())
 
@@ -1037,7 +1037,7 @@ salida:
 
                     If Trim(vEstadoBancos) = "SI" Or Trim(vEstadoBancos) = "YA" Then
                     Else
-                        FechaBancoALibros = CDate(Trim(GridBancos.Rows(vItemBancos).Cells.Item("ColFechaBancosBancos").Value.ToString()))
+                        FechaBancoALibros = CDate(Trim(GridBancos.Rows(vItemBancos).Cells.Item("ColFechaBancos").Value.ToString()))
                         vRefFiltroBancos = Mid(Trim(GridBancos.Rows(vItemBancos).Cells.Item("ColReferenciaBancos").Value.ToString()), 1, 7)
 
                         vBancosClave = Trim(GridBancos.Rows(vItemBancos).Cells.Item("ColClaveBancos").Value.ToString())
