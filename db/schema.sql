@@ -489,6 +489,9 @@ CREATE TABLE rbt.RbtNotasRebate (
 );
 
 -- == issue 5 conciliación ==
+-- frmMovConciliados unions TesMovLibros.Fecha_Banco with '' (SQL Server turns '' into a date,
+-- PostgreSQL refuses it for timestamp): the column holds the bank date as text.
+ALTER TABLE TesMovLibros ALTER COLUMN Fecha_Banco TYPE varchar(30);
 
 -- == issue 6 cobranza ==
 

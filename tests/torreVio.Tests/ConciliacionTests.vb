@@ -168,7 +168,7 @@ Public Class ConciliacionTests
         Dim B = Consultar("SELECT Folio_Conc, Poliza, Fecha_Poliza FROM TesMovBancos WHERE Id_Cuenta = 54 AND Movimiento = 'B1'").Rows(0)
         Assert.NotEqual("-", L!Folio_Conc)
         Assert.Equal(L!Folio_Conc, B!Folio_Conc)
-        Assert.Equal({CObj(Today), Format(Today, "yyyyMM"), "1", "MANUAL", New Date(2024, 3, 7)}, {L!Fecha_Conc, L!Periodo_Conc, L!Usuario_Conciliacion, L!Tipo_Conciliacion, L!Fecha_Banco})
+        Assert.Equal({CObj(Today), Format(Today, "yyyyMM"), "1", "MANUAL", New Date(2024, 3, 7)}, {L!Fecha_Conc, L!Periodo_Conc, L!Usuario_Conciliacion, L!Tipo_Conciliacion, CDate(L!Fecha_Banco)})
         Assert.Equal({CObj("P-L1"), New Date(2024, 3, 5)}, {B!Poliza, B!Fecha_Poliza})
         f.Close()
     End Sub
