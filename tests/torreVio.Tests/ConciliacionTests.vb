@@ -248,7 +248,7 @@ Public Class ConciliacionTests
             Assert.Equal({"1", "100.00", "1", "20.00", "1", "100.00", "1", "20.00"},
                          {f.Txt_NumCargosL.Text, f.Txt_CargosL.Text, f.Txt_NumAbonosL.Text, f.Txt_AbonosL.Text, f.Txt_NumCargosB.Text, f.Txt_CargosB.Text, f.Txt_NumAbonosB.Text, f.Txt_AbonosB.Text})
 
-            Dim Ruta = Path.Combine(Path.GetTempPath(), "movconc57.xls")
+            Dim Ruta = Path.Combine(Path.GetTempPath(), "movconc" & Guid.NewGuid().ToString("N") & ".xls")
             AlPedirArchivo(Ruta)
             Llamar(f, "BtnExporta_a_Excel_Click", Nothing, EventArgs.Empty)
             Assert.Contains("El documento fue exportado correctamente.", Mensajes)
