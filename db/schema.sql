@@ -520,6 +520,22 @@ CREATE TABLE CLI_SolicitudAutorizacion (
 );
 
 -- == issue 7 reportes, timbrado y correo ==
+-- The stamped CFDI of a payment: XML as the PAC returned it and its stamp (TimbreFiscalDigital).
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_XML text DEFAULT '';
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_FechaTimbrado timestamp;
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_SelloCFD text DEFAULT '';
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_SelloSAT text DEFAULT '';
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_NoCertificadoSAT varchar(20) DEFAULT '';
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_CadenaSAT text DEFAULT '';
+-- Contacts of customers (Tipo 'C') and suppliers (Tipo 'P') that mail goes to (FrmSelContactos).
+CREATE TABLE Contactos (
+  Tipo   varchar(1),
+  Codigo varchar(15),
+  Numero int,
+  Nombre varchar(100) NOT NULL DEFAULT '',
+  Email  varchar(100) NOT NULL DEFAULT '',
+  PRIMARY KEY (Tipo, Codigo, Numero)
+);
 
 -- == issue 8 compensación ==
 

@@ -1,10 +1,13 @@
 # Sourced by test.sh and start.sh: installs what is missing and starts the services.
 # PG_PORT (15432), TDS_PORT (14330) and PAC_PORT (8089) may be set to run a second copy.
+# SMTP_PORT (26, the port the code's SmtpClient uses) and MAILDEV_WEB (1080): the mail sink.
 set -e
 RAIZ=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
 PG_PORT=${PG_PORT:-15432}
 TDS_PORT=${TDS_PORT:-14330}
 PAC_PORT=${PAC_PORT:-8089}
+SMTP_PORT=${SMTP_PORT:-26}
+export MAILDEV_WEB=${MAILDEV_WEB:-1080}
 PGBIN=/usr/lib/postgresql/15/bin
 VAR="$RAIZ/.var"
 mkdir -p "$VAR"
@@ -15,6 +18,7 @@ instalar() {
   command -v xvfb-run >/dev/null || faltan="$faltan xvfb"
   [ -x "$PGBIN/initdb" ] || faltan="$faltan postgresql"
   command -v xauth >/dev/null || faltan="$faltan xauth"
+  command -v npm >/dev/null || faltan="$faltan npm"
   if [ -n "$faltan" ]; then
     apt-get update -qq
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $faltan >/dev/null
@@ -59,6 +63,20 @@ iniciar_standin() {
   echo "$1 no arrancó en el puerto $2"; cat "$VAR/$1.log"; return 1
 }
 
+# The SMTP sink (npm maildev, installed once into .var/npm): what it receives is listed as JSON
+# at http://127.0.0.1:$MAILDEV_WEB/email.
+iniciar_maildev() {
+  [ -x "$VAR/npm/node_modules/.bin/maildev" ] || npm install --prefix "$VAR/npm" --no-audit --no-fund -s maildev@2 >"$VAR/npm.log" 2>&1 || { cat "$VAR/npm.log"; return 1; }
+  if [ -f "$VAR/maildev.pid" ]; then kill "$(cat "$VAR/maildev.pid")" 2>/dev/null || true; fi
+  "$VAR/npm/node_modules/.bin/maildev" -s "$SMTP_PORT" -w "$MAILDEV_WEB" --ip 127.0.0.1 >"$VAR/maildev.log" 2>&1 &
+  echo $! >"$VAR/maildev.pid"
+  for i in $(seq 1 100); do
+    (exec 3<>/dev/tcp/127.0.0.1/$MAILDEV_WEB) 2>/dev/null && return 0
+    sleep 0.2
+  done
+  echo "maildev no arrancó en el puerto $SMTP_PORT"; cat "$VAR/maildev.log"; return 1
+}
+
 iniciar_servicios() {
   instalar
   iniciar_postgres
@@ -66,12 +84,14 @@ iniciar_servicios() {
   export PG_CNN="Host=127.0.0.1;Port=$PG_PORT;Username=postgres;Database=torrevio;Pooling=false"
   [ -d "$RAIZ/stubs/SqlServer" ] && iniciar_standin SqlServer "$TDS_PORT" SqlServer
   [ -d "$RAIZ/stubs/Pac" ] && PAC_DATA="$VAR/pac" iniciar_standin Pac "$PAC_PORT" Pac
+  iniciar_maildev
+  export TORREVIO_PAC="http://127.0.0.1:$PAC_PORT/"
   export TORREVIO_CNN="Server=127.0.0.1,$TDS_PORT;Database=torrevio;User Id=sa;Password=torrevio;Encrypt=false"
   export MONO_IOMAP=all
 }
 
 detener_servicios() {
-  for s in SqlServer Pac; do
+  for s in SqlServer Pac maildev; do
     if [ -f "$VAR/$s.pid" ]; then kill "$(cat "$VAR/$s.pid")" 2>/dev/null || true; rm -f "$VAR/$s.pid"; fi
   done
 }

@@ -142,8 +142,8 @@ Partial Public Class frmRegistroCobranza
                     ' bytes. After the loop it shows the QR of the last row.
                     imgQR.Image = GeneraQR(sSello)
 
-                    drRptCfdi.Item("qr") = Conexiones.imgToByteConverter(imgQR.Image)
-                    drRptCfdi.Item("logo") = Conexiones.imgToByteConverter(MdiPrincipal.PicLogo.Image)
+                    drRptCfdi.Item("qr") = Conexiones.ImageToByteArray(imgQR.Image)
+                    drRptCfdi.Item("logo") = Conexiones.ImageToByteArray(MdiPrincipal.PicLogo.Image)
 
                     dtRptCFDI_PAGO.Rows.Add(drRptCfdi)
 
@@ -441,8 +441,8 @@ Err_:
             sSello = LecturaPago("cbb").ToString
             imgQR.Image = GeneraQR(sSello)
 
-            drRptCfdi.Item("qr") = Conexiones.imgToByteConverter(imgQR.Image)
-            drRptCfdi.Item("logo") = Conexiones.imgToByteConverter(MdiPrincipal.PicLogo.Image)
+            drRptCfdi.Item("qr") = Conexiones.ImageToByteArray(imgQR.Image)
+            drRptCfdi.Item("logo") = Conexiones.ImageToByteArray(MdiPrincipal.PicLogo.Image)
 
             dtRptCFDI_PAGO.Rows.Add(drRptCfdi)
 
