@@ -87,7 +87,7 @@ iniciar_servicios() {
   iniciar_maildev
   export TORREVIO_PAC="http://127.0.0.1:$PAC_PORT/"
   export TORREVIO_CNN="Server=127.0.0.1,$TDS_PORT;Database=torrevio;User Id=sa;Password=torrevio;Encrypt=false"
-  export MONO_IOMAP=all
+  export MONO_IOMAP=all LANG=es_MX.UTF-8
 }
 
 detener_servicios() {
