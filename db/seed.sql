@@ -64,6 +64,16 @@ INSERT INTO Series (Id_Empresa, Serie, Nombre) VALUES ('1', 'TESO', 'COBRANZA') 
 -- == issue 7 reportes, timbrado y correo ==
 
 -- == issue 8 compensación ==
+INSERT INTO Catalogos (Catalogo, Clave, Descripcion) VALUES ('METODOPAGO_COMPENSACION', '17', 'Compensación');
+
+-- The dollar assistant credits foreign customers (the bank accounts' ledger accounts come from issue 6)
+INSERT INTO CuentasCtb (Id_Empresa, Id_CuentaCtb, Nombre) VALUES ('1', '1105-002', 'CLIENTES EXTRANJEROS') ON CONFLICT DO NOTHING;
+
+INSERT INTO AsistentesPolizas (Id_Empresa, Asistente, Renglon, Tipo, Id_CuentaCtb, Movimiento, Concepto) VALUES
+  ('1', 'COMP_PESOS', 1, 'Depositos', 'BANCO', 'D', 'COMPENSACION'),
+  ('1', 'COMP_PESOS', 2, 'Depositos', '1105-001', 'H', 'COMPENSACION CLIENTE'),
+  ('1', 'COMP_DLLS', 1, 'Depositos', 'BANCO', 'D', 'COMPENSACION'),
+  ('1', 'COMP_DLLS', 2, 'Depositos', '1105-002', 'H', 'COMPENSACION CLIENTE');
 
 -- == issue 9 rebates ==
 

@@ -1,11 +1,12 @@
 # Sourced by test.sh and start.sh: installs what is missing and starts the services.
-# PG_PORT (15432), TDS_PORT (14330) and PAC_PORT (8089) may be set to run a second copy.
+# PG_PORT (15432), TDS_PORT (14330), PAC_PORT (8089) and AZURITE_PORT (10000) may be set to run a second copy.
 # SMTP_PORT (26, the port the code's SmtpClient uses) and MAILDEV_WEB (1080): the mail sink.
 set -e
 RAIZ=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
 PG_PORT=${PG_PORT:-15432}
 TDS_PORT=${TDS_PORT:-14330}
 PAC_PORT=${PAC_PORT:-8089}
+AZURITE_PORT=${AZURITE_PORT:-10000}
 SMTP_PORT=${SMTP_PORT:-26}
 export MAILDEV_WEB=${MAILDEV_WEB:-1080}
 PGBIN=/usr/lib/postgresql/15/bin
@@ -77,6 +78,20 @@ iniciar_maildev() {
   echo "maildev no arrancó en el puerto $SMTP_PORT"; cat "$VAR/maildev.log"; return 1
 }
 
+# Azure Blob Storage emulator (npm azurite), blob service only, in memory, on 127.0.0.1:$AZURITE_PORT.
+iniciar_azurite() {
+  local dir="$VAR/azurite"
+  [ -x "$dir/node_modules/.bin/azurite-blob" ] || npm install --prefix "$dir" --no-audit --no-fund -s azurite@3.37.0 >/dev/null
+  if [ -f "$VAR/azurite.pid" ]; then kill "$(cat "$VAR/azurite.pid")" 2>/dev/null || true; fi
+  "$dir/node_modules/.bin/azurite-blob" --blobHost 127.0.0.1 --blobPort "$AZURITE_PORT" --inMemoryPersistence --skipApiVersionCheck --silent >"$VAR/azurite.log" 2>&1 &
+  echo $! >"$VAR/azurite.pid"
+  for i in $(seq 1 100); do
+    (exec 3<>/dev/tcp/127.0.0.1/$AZURITE_PORT) 2>/dev/null && break
+    sleep 0.2
+  done
+  export TORREVIO_BLOBS="DefaultEndpointsProtocol=http;AccountName=devstoreaccount1;AccountKey=Eby8vdM02xNOcqFlqUwJPLlmEtlCDXJ1OUzFT50uSRZ6IFsuFq2UVErCz4I6tq/K1SZFPTOtr/KBHBeksoGMGw==;BlobEndpoint=http://127.0.0.1:$AZURITE_PORT/devstoreaccount1;"
+}
+
 iniciar_servicios() {
   instalar
   iniciar_postgres
@@ -84,6 +99,7 @@ iniciar_servicios() {
   export PG_CNN="Host=127.0.0.1;Port=$PG_PORT;Username=postgres;Database=torrevio;Pooling=false"
   [ -d "$RAIZ/stubs/SqlServer" ] && iniciar_standin SqlServer "$TDS_PORT" SqlServer
   [ -d "$RAIZ/stubs/Pac" ] && PAC_DATA="$VAR/pac" iniciar_standin Pac "$PAC_PORT" Pac
+  iniciar_azurite
   iniciar_maildev
   export TORREVIO_PAC="http://127.0.0.1:$PAC_PORT/"
   export TORREVIO_CNN="Server=127.0.0.1,$TDS_PORT;Database=torrevio;User Id=sa;Password=torrevio;Encrypt=false"
@@ -91,7 +107,8 @@ iniciar_servicios() {
 }
 
 detener_servicios() {
-  for s in SqlServer Pac maildev; do
+  for s in SqlServer Pac azurite maildev; do
     if [ -f "$VAR/$s.pid" ]; then kill "$(cat "$VAR/$s.pid")" 2>/dev/null || true; rm -f "$VAR/$s.pid"; fi
   done
+  su postgres -c "$PGBIN/pg_ctl -D '$VAR/pgdata' -m fast -w stop" >/dev/null 2>&1 || true
 }

@@ -67,7 +67,7 @@ Partial Public Class frmAbcRebates
                                     myImage.RotateFlip(RotateFlipType.Rotate90FlipNone) ' Rota 90 grados
                                 End If
                                 ' Convertir System.Drawing.Image a iTextSharp.text.Image
-                                Dim pdfImage As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(myImage, System.Drawing.Imaging.ImageFormat.Jpeg)
+                                Dim pdfImage As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(Conexiones.ImageToByteArray(myImage))
                                 ' Ajustar el tamaño de la imagen en el PDF
                                 pdfImage.ScaleToFit(myPdfDocFactura.PageSize.Width - 10, myPdfDocFactura.PageSize.Height - 10) ' Ajustar al tamaño del PDF
                                 pdfImage.Alignment = Element.ALIGN_MIDDLE
@@ -85,7 +85,7 @@ Partial Public Class frmAbcRebates
                 ' file.
                 myPdfDocFactura.Close()
 
-                System.Diagnostics.Process.Start(_filenameFND)
+                AbrirEnNavegador(_filenameFND)
                 miBackWorker.CancelarModal()
 
                 MsgBox("Se Genero el archivo PDF para el Rebate " + Me.NumeroContrato, MsgBoxStyle.Information, "Informacion")
@@ -146,7 +146,7 @@ Partial Public Class frmAbcRebates
                     Using Proceso As New System.Diagnostics.Process()
                         Proceso.StartInfo.FileName = tempFilePath
                         ' The file path opens through its Windows file association.
-                        Proceso.Start()
+                        AbrirEnNavegador(Proceso.StartInfo.FileName)
                     End Using
                 Else
                     ' Manejar el caso en que el blob no se encuentre o haya un error
