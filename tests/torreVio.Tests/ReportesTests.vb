@@ -80,6 +80,28 @@ Public Class ReportesTests
     End Sub
 
     <Fact>
+    Public Sub ReporteDePolizaDeCompensacionActualizada()
+        Dim Principal As New MdiPrincipal
+        Principal.Show()
+        Principal.mnuRegistroCompensasion.PerformClick()
+        Esperar()
+        Dim C = Principal.MdiChildren.OfType(Of frmRegistroCompensasion).Single
+        Dim Movimiento = "COMP" & Guid.NewGuid.ToString("N").Substring(0, 8).ToUpper
+        Ejecutar("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Sucursal, Id_Cliente, TipoDoc, sEstatus, Concepto, Total, Total_MN, Poliza, Id_CuentaBancos) " &
+                 "VALUES (@p0, '1', 'COMP', '01', @p1, 'COMPENSACION', 'CAPTURA', 'PRUEBA', 80, 80, @p0, 1)", Movimiento, Cliente)
+        CLI_SP_ActualizaRegCobranza(Movimiento)
+        C.TxtClienteConsulta.Text = Cliente
+        C.CboEstatusConsulta.Text = "TODOS"
+        Llamar(C, "CmdRefrescar_Click", C, EventArgs.Empty)
+        C.Grid.CurrentCell = C.Grid.Rows(0).Cells("ColMovimiento")
+        Llamar(C, "CmdReporte_Click", C, EventArgs.Empty)
+        Assert.EndsWith("Clientes\rptPolizaContable.rpt", DirectCast(Application.OpenForms.OfType(Of FrmReporte).Last.Visor.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument).FileName)
+        Assert.Equal(2, Reporte.Rows.Count)
+        Assert.Equal(Movimiento & " 80.00", Reporte.Rows(0).Cells("Poliza").Value & " " & Reporte.Rows(0).Cells("Debe").Value)
+        Principal.Close()
+    End Sub
+
+    <Fact>
     Public Sub TimbraPagoActualizadoUnaSolaVez()
         Dim Capturado = Pago(100, False)
         Assert.Equal("", Timbrado(Capturado))
