@@ -86,7 +86,7 @@ Public Class ReportesTests
         Principal.mnuRegistroCompensasion.PerformClick()
         Esperar()
         Dim C = Principal.MdiChildren.OfType(Of frmRegistroCompensasion).Single
-        Dim Movimiento = "COMP" & Guid.NewGuid.ToString("N").Substring(0, 8).ToUpper
+        Dim Movimiento = "R" & Guid.NewGuid.ToString("N").Substring(0, 10)
         Ejecutar("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Sucursal, Id_Cliente, TipoDoc, sEstatus, Concepto, Total, Total_MN, Poliza, Id_CuentaBancos) " &
                  "VALUES (@p0, '1', 'COMP', '01', @p1, 'COMPENSACION', 'CAPTURA', 'PRUEBA', 80, 80, @p0, 1)", Movimiento, Cliente)
         CLI_SP_ActualizaRegCobranza(Movimiento)
