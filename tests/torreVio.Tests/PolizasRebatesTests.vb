@@ -3,18 +3,6 @@
 ''' claims each test puts in rbt.RbtRebates / rbt.RbtRebateReclamado.
 ''' </summary>
 Public Class PolizasRebatesTests
-    Implements IDisposable
-    Private ReadOnly Cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-
-    ''' <summary>The screen reads back its own dd/MM/yyyy cells: Mexican regional settings.</summary>
-    Public Sub New()
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        Threading.Thread.CurrentThread.CurrentCulture = Cultura
-    End Sub
-
     ''' <summary>A new contract (its number is returned), two months from Inicio.</summary>
     Private Shared Function Contrato(ByVal Estatus As String, ByVal Inicio As Date, Optional ByVal Poliza As String = "") As String
         Dim Numero = "PR-" & Guid.NewGuid.ToString("N").Substring(0, 8).ToUpper
