@@ -24,7 +24,7 @@ Partial Public Class frmPolizasRebates
         BtnImportarXML = Boton("Importar XML NCR") : btnSalir = Boton("Salir") : btnRegresar = Boton("Regresar")
         cmdRefrescar = Boton("Refrescar") : BtnExportarAExcel = Boton("Excel") : btnExportarExcel = Boton("Exportar a Excel")
         Button1 = Boton("Consultar") : btnConsltarFacturas = Boton("Consultar") : btnPdf = Boton("PDF")
-        txtNumContrato = New TextBox With {.Width = 200}
+        txtNumContrato = New TextBox With {.Width = 150}
         CboNombreHoja = New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 120, .Visible = False}
         CboPeriodoD = New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 90}
         cmbperiodofactura = New ComboBox With {.Width = 90}
@@ -33,8 +33,8 @@ Partial Public Class frmPolizasRebates
         DpFechaFin = New DateTimePicker With {.Format = DateTimePickerFormat.Short, .Width = 100}
         chkPeriodo = New CheckBox With {.Text = "Periodo", .AutoSize = True}
         chkPendientes = New CheckBox With {.Text = "Pendientes de", .AutoSize = True}
-        optPendientePolizaPro = New RadioButton With {.Text = "Póliza de provisión", .AutoSize = True, .Checked = True}
-        optPendienteCPolizaPro = New RadioButton With {.Text = "Cancelación de provisión", .AutoSize = True}
+        optPendientePolizaPro = New RadioButton With {.Text = "Provisión", .AutoSize = True, .Checked = True}
+        optPendienteCPolizaPro = New RadioButton With {.Text = "Cancelación", .AutoSize = True}
         chkSinImagen = New CheckBox With {.Text = "Sin imagen", .AutoSize = True}
         imgFactura = New PictureBox With {.Dock = DockStyle.Right, .Width = 300, .SizeMode = PictureBoxSizeMode.StretchImage}
 
@@ -47,7 +47,7 @@ Partial Public Class frmPolizasRebates
 
         ' Finalized contracts and their vouchers
         Label2.Text = "Contrato" : Label8.Text = "Del" : Label9.Text = "Al"
-        Fila(gpPeriodo, 5, 15, Label8, DpFechaIni, Label9, DpFechaFin) : gpPeriodo.Size = New Size(270, 45)
+        Fila(gpPeriodo, 5, 15, Label8, DpFechaIni, Label9, DpFechaFin) : gpPeriodo.Size = New Size(290, 45)
         Fila(FrameConsultas, 10, 22, Label2, txtNumContrato, chkPeriodo, gpPeriodo, chkPendientes, optPendientePolizaPro, optPendienteCPolizaPro,
              cmdRefrescar, BtnExportarAExcel, CboNombreHoja)
         gpPeriodo.Top = 8 : BtnExportarAExcel.Visible = False
@@ -71,7 +71,7 @@ Partial Public Class frmPolizasRebates
         Etiqueta(PanelTotImporte, Panel29, Label17, lblTotImporteRebate)
         Etiqueta(PanelTotIVA, Panel26, Label11, lblTotIvaRebate)
         Etiqueta(PanelTotRbt, Panel34, Label23, lblTotTotalRebate)
-        Apila(PanelTotales, DockStyle.Left, PanelTotNum, Panel33, PanelTotImporte, Panel30, PanelTotIVA, Panel27, PanelTotRbt, Panel17)
+        Apila(PanelTotales, DockStyle.Left, Panel17, PanelTotRbt, Panel27, PanelTotIVA, Panel30, PanelTotImporte, Panel33, PanelTotNum)
         PanelTotales.Dock = DockStyle.Top : PanelTotales.Height = 45
         Label7.Text = "Periodo"
         Fila(PanelBotonera, 5, 5, btnExportarExcel, Label7, CboPeriodoD, Button1)
