@@ -108,7 +108,11 @@ iniciar_servicios() {
 
 detener_servicios() {
   for s in SqlServer Pac azurite maildev; do
-    if [ -f "$VAR/$s.pid" ]; then kill "$(cat "$VAR/$s.pid")" 2>/dev/null || true; rm -f "$VAR/$s.pid"; fi
+    if [ -f "$VAR/$s.pid" ]; then
+      local pid; pid=$(cat "$VAR/$s.pid"); kill "$pid" 2>/dev/null || true
+      for i in $(seq 1 25); do kill -0 "$pid" 2>/dev/null || break; sleep 0.2; done
+      kill -9 "$pid" 2>/dev/null || true; rm -f "$VAR/$s.pid"
+    fi
   done
   su postgres -c "$PGBIN/pg_ctl -D '$VAR/pgdata' -m fast -w stop" >/dev/null 2>&1 || true
 }
