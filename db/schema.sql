@@ -489,16 +489,137 @@ CREATE TABLE rbt.RbtNotasRebate (
 );
 
 -- == issue 5 conciliación ==
+-- frmMovConciliados unions TesMovLibros.Fecha_Banco with '' (SQL Server turns '' into a date,
+-- PostgreSQL refuses it for timestamp): the column holds the bank date as text.
+ALTER TABLE TesMovLibros ALTER COLUMN Fecha_Banco TYPE varchar(30);
 
 -- == issue 6 cobranza ==
+-- Action buttons each user may use per screen (VOficina.EvaluarAcciones): NUEVO, MODIFICAR,
+-- CONSULTAR, ELIMINAR.
+CREATE TABLE UsuariosAcciones (
+  Id_Usuario varchar(25),
+  Pantalla   varchar(60),
+  Accion     varchar(20),
+  PRIMARY KEY (Id_Usuario, Pantalla, Accion)
+);
+
+-- Authorization requests on customer documents (FrmCliSolicitaAutorizacion), PENDIENTE until used.
+CREATE TABLE CLI_SolicitudAutorizacion (
+  Id_Solicitud     serial PRIMARY KEY,
+  Id_Empresa       varchar(15) NOT NULL DEFAULT '',
+  Tabla            varchar(30) NOT NULL DEFAULT '',
+  Movimiento       varchar(20) NOT NULL,
+  TipoAutorizacion varchar(20) NOT NULL DEFAULT '',
+  Documento        varchar(20) NOT NULL DEFAULT '',
+  Id_Cliente       varchar(15) NOT NULL DEFAULT '',
+  Id_Sucursal      varchar(10) NOT NULL DEFAULT '',
+  Total            numeric(18,2) NOT NULL DEFAULT 0,
+  Concepto         varchar(250) NOT NULL DEFAULT '',
+  c_Motivo         varchar(2) NOT NULL DEFAULT '',
+  Razon            varchar(200) NOT NULL DEFAULT '',
+  FechaSolicitud   timestamp NOT NULL DEFAULT localtimestamp,
+  Id_Usuario       varchar(25) NOT NULL DEFAULT '',
+  Estatus          varchar(15) NOT NULL DEFAULT 'PENDIENTE'
+);
 
 -- == issue 7 reportes, timbrado y correo ==
+-- The stamped CFDI of a payment: XML as the PAC returned it and its stamp (TimbreFiscalDigital).
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_XML text DEFAULT '';
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_FechaTimbrado timestamp;
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_SelloCFD text DEFAULT '';
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_SelloSAT text DEFAULT '';
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_NoCertificadoSAT varchar(20) DEFAULT '';
+ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_CadenaSAT text DEFAULT '';
+-- Contacts of customers (Tipo 'C') and suppliers (Tipo 'P') that mail goes to (FrmSelContactos).
+CREATE TABLE Contactos (
+  Tipo   varchar(1),
+  Codigo varchar(15),
+  Numero int,
+  Nombre varchar(100) NOT NULL DEFAULT '',
+  Email  varchar(100) NOT NULL DEFAULT '',
+  PRIMARY KEY (Tipo, Codigo, Numero)
+);
 
 -- == issue 8 compensación ==
+-- Suppliers (compensación: TraeProveedor, frmSelProveedor); Estatus NORMAL lets them be compensated
+CREATE TABLE Proveedores (
+  Id_Proveedor int PRIMARY KEY,
+  Nombre       varchar(150) NOT NULL DEFAULT '',
+  CtaPro1      varchar(30) NOT NULL DEFAULT '',
+  CtaPro2      varchar(30) NOT NULL DEFAULT '',
+  Estatus      varchar(10) NOT NULL DEFAULT 'NORMAL'
+);
+
+-- Purchase orders, PENDIENTE until received (frmSelOC_Compensacion)
+CREATE TABLE OrdenesCompra (
+  Id_Empresa   varchar(15),
+  Id_OC        varchar(20),
+  Id_Sucursal  varchar(10) NOT NULL DEFAULT '',
+  Id_Proveedor int NOT NULL,
+  Fecha        timestamp NOT NULL DEFAULT localtimestamp,
+  Total        numeric(18,2) NOT NULL DEFAULT 0,
+  Estatus      varchar(10) NOT NULL DEFAULT 'PENDIENTE',
+  PRIMARY KEY (Id_Empresa, Id_OC)
+);
+
+-- Purchase orders a compensation (CLI_EdoCta, serie COMP) settles
+CREATE TABLE CLI_CompensacionOC (
+  Cve_Documento varchar(20),
+  Id_OC         varchar(20),
+  Id_Empresa    varchar(15) NOT NULL DEFAULT '',
+  Total         numeric(18,2) NOT NULL DEFAULT 0,
+  PRIMARY KEY (Cve_Documento, Id_OC)
+);
+
+-- Voucher assistants (CargarAsistentePolizas, Rellena_Asistente): each line puts the amount in the
+-- Debe (D) or Haber (H) of its ledger account; BANCO stands for the bank account's ledger account
+CREATE TABLE AsistentesPolizas (
+  Id_Empresa   varchar(15),
+  Asistente    varchar(50),
+  Renglon      int,
+  Tipo         varchar(20) NOT NULL DEFAULT '',
+  Id_CuentaCtb varchar(30) NOT NULL DEFAULT '',
+  Movimiento   varchar(1) NOT NULL DEFAULT 'D',
+  Concepto     varchar(250) NOT NULL DEFAULT '',
+  PRIMARY KEY (Id_Empresa, Asistente, Renglon)
+);
 
 -- == issue 9 rebates ==
+-- The invoice's CFDI XML (rbt_GetXMLRebate). RBT_CalcularCobroRebate claims the lines of FacturasDet (issue 12).
+ALTER TABLE Facturas ADD COLUMN Xml text;
 
 -- == issue 10 pólizas de rebate ==
+-- Total of an imported credit note (the CFDI's Total)
+ALTER TABLE rbt.RbtNotasRebate ADD COLUMN Total numeric(18,2) NOT NULL DEFAULT 0;
+
+-- rbt.Registrar_XML_NCR (called by name, see stubs/SqlServer): registers the supplier's credit
+-- note CFDI for a contract: its UUID (TimbreFiscalDigital), Serie+Folio as the note, its Total and
+-- the XML. iError 1: the UUID is already registered; 2: the XML has no stamp (UUID).
+CREATE FUNCTION rbt.Registrar_XML_NCR(id_empresa text, sxml text, numerocontrato text, id_usuario text,
+                                      OUT ierror int, OUT msg text) LANGUAGE plpgsql AS $$
+DECLARE
+  x xml := xmlparse(DOCUMENT sxml);
+  vUUID text := upper((xpath('//*[local-name()="TimbreFiscalDigital"]/@UUID', x))[1]::text);
+  vNota text := coalesce((xpath('/*/@Serie', x))[1]::text, '') || coalesce((xpath('/*/@Folio', x))[1]::text, '');
+  vTotal numeric := coalesce((xpath('/*/@Total', x))[1]::text, '0')::numeric;
+BEGIN
+  ierror := 0; msg := '';
+  IF vUUID IS NULL THEN
+    ierror := 2; msg := 'El XML de la nota ' || vNota || ' no esta timbrado (no tiene UUID)';
+  ELSIF EXISTS (SELECT 1 FROM rbt.RbtNotasRebate N WHERE upper(N.CFDI_UUID) = vUUID) THEN
+    ierror := 1; msg := 'La nota de credito ' || vNota || ' con UUID ' || vUUID || ' ya esta registrada';
+  ELSE
+    INSERT INTO rbt.RbtNotasRebate (NumeroContrato, Nota, CFDI_UUID, Id_Empresa, Xml, Id_Usuario, Total)
+    VALUES (registrar_xml_ncr.numerocontrato, vNota, vUUID, registrar_xml_ncr.id_empresa, sxml, registrar_xml_ncr.id_usuario, vTotal);
+  END IF;
+END $$;
+
+-- rbt.spr_GetXML_NCR: the stored XML of a contract's credit note by its UUID (NULL when none).
+CREATE FUNCTION rbt.spr_GetXML_NCR(numerocontrato text, uuid text, OUT sxml text, OUT ierror int, OUT msg text)
+  LANGUAGE sql AS $$
+  SELECT (SELECT N.Xml FROM rbt.RbtNotasRebate N WHERE N.NumeroContrato = $1 AND upper(N.CFDI_UUID) = upper($2) LIMIT 1), 0, ''
+$$;
+
 
 -- == issue 11 comisiones ==
 -- frmComisiones: the salesperson of each invoice, salespeople with their region (NORTE, OCCIDENTE,
@@ -540,4 +661,54 @@ CREATE TABLE com.ClientesSCOM (Id_Cliente varchar(15) PRIMARY KEY, Nombre varcha
 CREATE TABLE com.ArticulosSCOM (Articulo varchar(30) PRIMARY KEY, Nombre varchar(150) NOT NULL DEFAULT '', UsuarioAlta varchar(25) NOT NULL DEFAULT '', FechaAlta timestamp NOT NULL DEFAULT localtimestamp);
 
 -- == issue 12 carta porte ==
+-- Invoice lines: the goods a carta porte takes from its invoice (Facturas.Movimiento)
+CREATE TABLE FacturasDet (
+  Movimiento    varchar(20),
+  Renglon       int,
+  Articulo      varchar(30) NOT NULL DEFAULT '',
+  Descripcion   varchar(1000) NOT NULL DEFAULT '',
+  Cantidad      numeric(18,4) NOT NULL DEFAULT 0,
+  Precio        numeric(18,4) NOT NULL DEFAULT 0,
+  Importe       numeric(18,2) NOT NULL DEFAULT 0,
+  ClaveProdServ varchar(10) NOT NULL DEFAULT '',
+  ClaveUnidad   varchar(5) NOT NULL DEFAULT '',
+  Unidad        varchar(20) NOT NULL DEFAULT '',
+  PesoKg        numeric(18,3) NOT NULL DEFAULT 0,
+  PRIMARY KEY (Movimiento, Renglon)
+);
+
+-- A carta porte (CFDI traslado with the CartaPorte complement) made from an invoice.
+-- Estatus PENDIENTE, TIMBRADA, TERMINADA; XmlSinTimbrar is the XML to stamp, XmlSellado the stamped one.
+CREATE TABLE CartaPorte (
+  LlaveCartaPorte varchar(36) PRIMARY KEY,
+  Id_Empresa      varchar(15) NOT NULL,
+  Id_Sucursal     varchar(10) NOT NULL,
+  Factura         varchar(20) NOT NULL,
+  Estatus         varchar(10) NOT NULL DEFAULT 'PENDIENTE',
+  Usuario         varchar(25) NOT NULL DEFAULT '',
+  FechaCreacion   timestamp NOT NULL DEFAULT localtimestamp,
+  XmlSinTimbrar   text,
+  XmlSellado      text,
+  TimbreFiscal    text,
+  Uuid            varchar(40),
+  FechaTimbrado   timestamp,
+  FechaTerminado  timestamp
+);
+
+-- Its goods: DescripcionInterna as on the invoice, Descripcion as cleaned for the XML
+CREATE TABLE CartaPorteMercancias (
+  IdInterno          serial PRIMARY KEY,
+  LlaveCartaPorte    varchar(36) NOT NULL,
+  Renglon            int NOT NULL DEFAULT 0,
+  Articulo           varchar(30) NOT NULL DEFAULT '',
+  DescripcionInterna varchar(1000) NOT NULL DEFAULT '',
+  Descripcion        varchar(1000) NOT NULL DEFAULT '',
+  ClaveProdServ      varchar(10) NOT NULL DEFAULT '',
+  ClaveUnidad        varchar(5) NOT NULL DEFAULT '',
+  Unidad             varchar(20) NOT NULL DEFAULT '',
+  Cantidad           numeric(18,4) NOT NULL DEFAULT 0,
+  PesoKg             numeric(18,3) NOT NULL DEFAULT 0,
+  Precio             numeric(18,4) NOT NULL DEFAULT 0,
+  Importe            numeric(18,2) NOT NULL DEFAULT 0
+);
 

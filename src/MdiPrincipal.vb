@@ -18,19 +18,19 @@ Public Class MdiPrincipal
     End Sub
 
     Private Sub mnuAbcRebates_Click(sender As Object, e As EventArgs) Handles mnuAbcRebates.Click
-        'AbrirPantalla(New frmAbcRebates) ' issue 9
+        AbrirPantalla(New frmAbcRebates)
     End Sub
 
     Private Sub mnuPolizasRebates_Click(sender As Object, e As EventArgs) Handles mnuPolizasRebates.Click
-        'AbrirPantalla(New frmPolizasRebates) ' issue 10
+        AbrirPantalla(New frmPolizasRebates) ' issue 10
     End Sub
 
     Private Sub mnuRegistroCobranza_Click(sender As Object, e As EventArgs) Handles mnuRegistroCobranza.Click
-        'AbrirPantalla(New frmRegistroCobranza) ' issue 6
+        AbrirPantalla(New frmRegistroCobranza)
     End Sub
 
     Private Sub mnuRegistroCompensasion_Click(sender As Object, e As EventArgs) Handles mnuRegistroCompensasion.Click
-        'AbrirPantalla(New frmRegistroCompensasion) ' issue 8
+        AbrirPantalla(New frmRegistroCompensasion)
     End Sub
 
     Private Sub mnuCalculoComisiones_Click(sender As Object, e As EventArgs) Handles mnuCalculoComisiones.Click
@@ -38,10 +38,10 @@ Public Class MdiPrincipal
     End Sub
 
     Private Sub mnuConciliacionManual_Click(sender As Object, e As EventArgs) Handles mnuConciliacionManual.Click
-        'AbrirPantalla(New frmConciliacionManual) ' issue 5
+        AbrirPantalla(New frmConciliacionManual)
     End Sub
 
     Private Sub mnuMovConciliados_Click(sender As Object, e As EventArgs) Handles mnuMovConciliados.Click
-        'AbrirPantalla(New frmMovConciliados) ' issue 5
+        AbrirPantalla(New frmMovConciliados)
     End Sub
 End Class

@@ -221,6 +221,7 @@ L0:
                 TxtImporteXaplicar.Text = CDbl(dr.Item("Total")) - CDbl(dr.Item("Aplicado"))
                 lblPoliza.Text = dr.Item("Poliza").ToString.Trim.ToUpper
             End While
+            dr.Close()
 
             ActualizaDatosMovimientoCobranza = True
             iOpcEx1 = 1
@@ -398,7 +399,7 @@ L0:
         TxtNombreProveedor.Text = TraeProveedor(Trim(TxtProovedor.Text), "", "PROVEEDOR")
 
         txtCtaPro1.Text = Glb_CtaPro1
-        txtCtaPro1.Text = Glb_CtaPro2
+        txtCtaPro2.Text = Glb_CtaPro2
         ' The supplier's status must start with NORM. Otherwise the supplier is rejected and the
         ' key field regains focus.
         If Mid(UCase(Trim(Glb_EstatusProveedor)), 1, 4) <> "NORM" Then
@@ -421,7 +422,7 @@ L0:
         TxtProovedor.Text = Glb_Proveedor
         TxtNombreProveedor.Text = TraeProveedor(Trim(TxtProovedor.Text), "", "PROVEEDOR")
         txtCtaPro1.Text = Glb_CtaPro1
-        txtCtaPro1.Text = Glb_CtaPro2
+        txtCtaPro2.Text = Glb_CtaPro2
         TxtProovedor.Focus()
     End Sub
 
