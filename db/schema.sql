@@ -623,23 +623,14 @@ $$;
 
 -- == issue 11 comisiones ==
 -- frmComisiones: the salesperson of each invoice, salespeople with their region (NORTE, OCCIDENTE,
--- GENERAL), the invoice lines the commission reads (article, litres, sale and cost), the three
--- factor tables, the litre objectives and the lists of what earns no commission.
+-- GENERAL), the three factor tables, the litre objectives and the lists of what earns no
+-- commission. The litres and cost of each invoice line are added to FacturasDet in seed.sql
+-- (issue 12 creates it further down).
 ALTER TABLE Facturas ADD COLUMN Id_Vendedor varchar(15) NOT NULL DEFAULT '';
 CREATE TABLE com.Vendedores (
   Id_Vendedor varchar(15) PRIMARY KEY,
   Nombre      varchar(150) NOT NULL DEFAULT '',
   Region      varchar(20) NOT NULL DEFAULT 'GENERAL'
-);
-CREATE TABLE com.FacturasDet (
-  Movimiento  varchar(20) NOT NULL,
-  Renglon     int NOT NULL,
-  Articulo    varchar(30) NOT NULL,
-  Descripcion varchar(150) NOT NULL DEFAULT '',
-  Litros      numeric(18,4) NOT NULL DEFAULT 0,
-  Importe     numeric(18,2) NOT NULL DEFAULT 0,
-  Costo       numeric(18,2) NOT NULL DEFAULT 0,
-  PRIMARY KEY (Movimiento, Renglon)
 );
 CREATE TABLE com.MargBruto (Ubta numeric(9,2) NOT NULL, Factor numeric(9,4) NOT NULL, Escala varchar(20) NOT NULL DEFAULT '');
 CREATE TABLE com.EscVolVendido (Volumen numeric(9,2) NOT NULL, Factor numeric(9,4) NOT NULL);

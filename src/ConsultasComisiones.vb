@@ -112,7 +112,7 @@ Public Class ConsultasComisiones
     ''' <summary>Litres of the company's invoices dated in the month, by salesperson.</summary>
     Private Function LitrosVendidos(ByVal Ejercicio As Integer, ByVal Periodo As Integer) As Dictionary(Of String, Decimal)
         Dim Litros As New Dictionary(Of String, Decimal)
-        For Each r As DataRow In Consulta("SELECT F.Id_Vendedor, sum(D.Litros) FROM Facturas F JOIN com.FacturasDet D ON D.Movimiento = F.Movimiento " &
+        For Each r As DataRow In Consulta("SELECT F.Id_Vendedor, sum(D.Litros) FROM Facturas F JOIN FacturasDet D ON D.Movimiento = F.Movimiento " &
                                           "WHERE F.Id_Empresa = @Empresa AND F.Fecha >= @Desde AND F.Fecha < @Hasta GROUP BY F.Id_Vendedor",
                                           "@Empresa", Glb_Id_Empresa, "@Desde", Desde(Ejercicio, Periodo), "@Hasta", Desde(Ejercicio, Periodo).AddMonths(1)).Rows
             If Not IsDBNull(r(0)) Then Litros(Trim(r(0))) = CDec(r(1))
@@ -193,11 +193,11 @@ Public Class ConsultasComisiones
         If FiltroRegion <> "" Then FiltroRegion = " AND V.Region IN (" & FiltroRegion & ")"
 
         ' Venta and Costo count only the lines of articles not excluded; VentaTotal counts all.
-        Dim Lineas As String = " FROM com.FacturasDet D WHERE D.Movimiento = F.Movimiento AND D.Articulo NOT IN (SELECT Articulo FROM com.ArticulosSCOM)), 0)"
+        Dim Lineas As String = " FROM FacturasDet D WHERE D.Movimiento = F.Movimiento AND D.Articulo NOT IN (SELECT Articulo FROM com.ArticulosSCOM)), 0)"
         Dim Pagos = Consulta("SELECT V.Region, V.Id_Vendedor, V.Nombre AS Vendedor, C.Id_Cliente, C.Nombre AS Cliente, A.Cve_Aplico AS Pago, " &
             "A.Fecha_Aplicacion AS Fecha_Pago, F.Movimiento AS Factura, F.Folio, F.Fecha AS Fecha_Factura, A.Abono AS Importe_Pagado, " &
             "coalesce((SELECT sum(D.Importe)" & Lineas & " AS Venta, coalesce((SELECT sum(D.Costo)" & Lineas & " AS Costo, " &
-            "coalesce((SELECT sum(D.Importe) FROM com.FacturasDet D WHERE D.Movimiento = F.Movimiento), 0) AS VentaTotal " &
+            "coalesce((SELECT sum(D.Importe) FROM FacturasDet D WHERE D.Movimiento = F.Movimiento), 0) AS VentaTotal " &
             "FROM CLIAPLICACION A JOIN CLI_EdoCta P ON P.Cve_Documento = A.Cve_Aplico " &
             "JOIN Facturas F ON F.Movimiento = A.Cve_Documento JOIN Clientes C ON C.Id_Cliente = F.Id_Cliente " &
             "JOIN com.Vendedores V ON V.Id_Vendedor = F.Id_Vendedor " &

@@ -3,6 +3,6 @@ Public Class frmModal_ArticulosSCOM
     Inherits frmModal_ExclusionSCOM
 
     Public Sub New()
-        MyBase.New("Artículos sin comisión", "com.ArticulosSCOM", "Articulo", "SELECT Articulo, max(Descripcion) AS Descripcion FROM com.FacturasDet GROUP BY Articulo ORDER BY Articulo")
+        MyBase.New("Artículos sin comisión", "com.ArticulosSCOM", "Articulo", "SELECT Articulo, max(Descripcion) AS Descripcion FROM FacturasDet GROUP BY Articulo ORDER BY Articulo")
     End Sub
 End Class

@@ -11,7 +11,7 @@ Public Class ComisionesTests
     Private Sub Factura(Mov As String, Vend As String, Cli As String, Fecha As Date, ParamArray Lineas()() As Object)
         Ejecutar("INSERT INTO Facturas (Movimiento, Id_Empresa, Folio, Fecha, Id_Cliente, Id_Vendedor) VALUES (@p0, @p1, @p0, @p2, @p3, @p4)", Mov, Glb_Id_Empresa, Fecha, Cli, Vend)
         For i = 0 To Lineas.Length - 1
-            Ejecutar("INSERT INTO com.FacturasDet (Movimiento, Renglon, Articulo, Descripcion, Litros, Importe, Costo) VALUES (@p0, @p1, @p2, @p2, @p3, @p4, @p5)",
+            Ejecutar("INSERT INTO FacturasDet (Movimiento, Renglon, Articulo, Descripcion, Litros, Importe, Costo) VALUES (@p0, @p1, @p2, @p2, @p3, @p4, @p5)",
                      Mov, i + 1, Lineas(i)(0), Lineas(i)(1), Lineas(i)(2), Lineas(i)(3))
         Next
     End Sub
@@ -26,7 +26,7 @@ Public Class ComisionesTests
     Private Sub Datos()
         Preparar()
         For Each Tabla In {"com.MargBruto", "com.EscVolVendido", "com.DiasCartera", "com.ObjetivosVendedor", "com.VendedoresSCOM", "com.ClientesSCOM", "com.ArticulosSCOM",
-                         "com.FacturasDet", "com.Vendedores", "CliAplicacion WHERE Cve_Movimiento LIKE 'COMA%'", "CLI_EdoCta WHERE Cve_Documento LIKE 'COMP%'",
+                         "com.Vendedores", "FacturasDet WHERE Movimiento LIKE 'COMF%'", "CliAplicacion WHERE Cve_Movimiento LIKE 'COMA%'", "CLI_EdoCta WHERE Cve_Documento LIKE 'COMP%'",
                          "Facturas WHERE Movimiento LIKE 'COMF%'", "Clientes WHERE Id_Cliente LIKE 'COMC%'"}
             Ejecutar("DELETE FROM " & Tabla)
         Next
