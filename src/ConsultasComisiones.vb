@@ -115,7 +115,7 @@ Public Class ConsultasComisiones
         For Each r As DataRow In Consulta("SELECT F.Id_Vendedor, sum(D.Litros) FROM Facturas F JOIN FacturasDet D ON D.Movimiento = F.Movimiento " &
                                           "WHERE F.Id_Empresa = @Empresa AND F.Fecha >= @Desde AND F.Fecha < @Hasta GROUP BY F.Id_Vendedor",
                                           "@Empresa", Glb_Id_Empresa, "@Desde", Desde(Ejercicio, Periodo), "@Hasta", Desde(Ejercicio, Periodo).AddMonths(1)).Rows
-            If Not IsDBNull(r(0)) Then Litros(Trim(r(0))) = CDec(r(1))
+            Litros(Trim(r(0))) = CDec(r(1))
         Next
         Return Litros
     End Function

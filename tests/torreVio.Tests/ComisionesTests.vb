@@ -18,40 +18,40 @@ Public Class ComisionesTests
 
     Private Sub Aplica(N As Integer, Fac As String, Fecha As Date, Abono As Decimal, Optional Estatus As Integer = 1)
         Ejecutar("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Cliente, Fecha, Total) SELECT @p0, @p1, 'TESO', Id_Cliente, @p2, @p3 FROM Facturas WHERE Movimiento = @p4",
-                 "COMP" & N, Glb_Id_Empresa, Fecha, Abono, Fac)
+                 "CMSP" & N, Glb_Id_Empresa, Fecha, Abono, Fac)
         Ejecutar("INSERT INTO CliAplicacion (Cve_Movimiento, Numero, Id_Empresa, Cve_Documento, Cve_Aplico, Fecha_Aplicacion, Abono, Estatus) VALUES (@p0, 1, @p1, @p2, @p3, @p4, @p5, @p6)",
-                 "COMA" & N, Glb_Id_Empresa, Fac, "COMP" & N, Fecha, Abono, Estatus)
+                 "CMSA" & N, Glb_Id_Empresa, Fac, "CMSP" & N, Fecha, Abono, Estatus)
     End Sub
 
     Private Sub Datos()
         Preparar()
         For Each Tabla In {"com.MargBruto", "com.EscVolVendido", "com.DiasCartera", "com.ObjetivosVendedor", "com.VendedoresSCOM", "com.ClientesSCOM", "com.ArticulosSCOM",
-                         "com.Vendedores", "FacturasDet WHERE Movimiento LIKE 'COMF%'", "CliAplicacion WHERE Cve_Movimiento LIKE 'COMA%'", "CLI_EdoCta WHERE Cve_Documento LIKE 'COMP%'",
-                         "Facturas WHERE Movimiento LIKE 'COMF%'", "Clientes WHERE Id_Cliente LIKE 'COMC%'"}
+                         "com.Vendedores", "FacturasDet WHERE Movimiento LIKE 'CMSF%'", "CliAplicacion WHERE Cve_Movimiento LIKE 'CMSA%'", "CLI_EdoCta WHERE Cve_Documento LIKE 'CMSP%'",
+                         "Facturas WHERE Movimiento LIKE 'CMSF%'", "Clientes WHERE Id_Cliente LIKE 'CMSC%'"}
             Ejecutar("DELETE FROM " & Tabla)
         Next
         Ejecutar("INSERT INTO com.MargBruto (Ubta, Factor, Escala) VALUES (0, 1, 'C'), (20, 2, 'B'), (30, 3, 'A')")
         Ejecutar("INSERT INTO com.EscVolVendido (Volumen, Factor) VALUES (0, 0.5), (80, 1), (100, 1.2)")
         Ejecutar("INSERT INTO com.DiasCartera (Cartera, Dias, Factor) VALUES ('0-30', 30, 1), ('31-60', 60, 0.5)")
         Ejecutar("INSERT INTO com.Vendedores (Id_Vendedor, Nombre, Region) VALUES ('V1', 'ANA', 'NORTE'), ('V2', 'BETO', 'OCCIDENTE')")
-        Ejecutar("INSERT INTO Clientes (Id_Cliente, Nombre) VALUES ('COMC1', 'CLIENTE UNO'), ('COMC2', 'CLIENTE DOS')")
+        Ejecutar("INSERT INTO Clientes (Id_Cliente, Nombre) VALUES ('CMSC1', 'CLIENTE UNO'), ('CMSC2', 'CLIENTE DOS')")
         Ejecutar("INSERT INTO com.ObjetivosVendedor (Empresa, Id_Region, Id_Vendedor, Vendedor, Ejercicio, Periodo, Litros) VALUES ('1', 'NORTE', 'V1', 'ANA', 2024, 3, 100), ('1', 'OCCIDENTE', 'V2', 'BETO', 2024, 3, 200)")
         ' Lines: article, litres, sale, cost. Margins 20, 25, 19.99, 30, 50 and -50.
-        Factura("COMF1", "V1", "COMC1", #3/1/2024#, {"A1", 80, 1000, 800})
-        Factura("COMF2", "V2", "COMC2", #2/10/2024#, {"A2", 50, 1000, 750})
-        Factura("COMF3", "V1", "COMC2", #3/5/2024#, {"A1", 20, 1000, 800.1})
-        Factura("COMF4", "V1", "COMC1", #2/1/2024#, {"A3", 10, 1000, 700}, {"A1", 0, 1000, 700})
-        Factura("COMF5", "V1", "COMC1", #1/1/2024#, {"A1", 10, 100, 50})
-        Factura("COMF6", "V1", "COMC1", #3/10/2024#, {"A3", 0, 100, 150})
+        Factura("CMSF1", "V1", "CMSC1", #3/1/2024#, {"A1", 80, 1000, 800})
+        Factura("CMSF2", "V2", "CMSC2", #2/10/2024#, {"A2", 50, 1000, 750})
+        Factura("CMSF3", "V1", "CMSC2", #3/5/2024#, {"A1", 20, 1000, 800.1})
+        Factura("CMSF4", "V1", "CMSC1", #2/1/2024#, {"A3", 10, 1000, 700}, {"A1", 0, 1000, 700})
+        Factura("CMSF5", "V1", "CMSC1", #1/1/2024#, {"A1", 10, 100, 50})
+        Factura("CMSF6", "V1", "CMSC1", #3/10/2024#, {"A3", 0, 100, 150})
         ' Days: 30, 30, 1, 31, 61, 2; a cancelled one and one in April are left out.
-        Aplica(1, "COMF1", #3/31/2024#, 1160)
-        Aplica(2, "COMF2", #3/11/2024#, 500)
-        Aplica(3, "COMF3", #3/6/2024#, 100)
-        Aplica(4, "COMF4", #3/3/2024#, 1000)
-        Aplica(5, "COMF5", #3/2/2024#, 100)
-        Aplica(6, "COMF6", #3/12/2024#, 200)
-        Aplica(7, "COMF1", #3/15/2024#, 999, 0)
-        Aplica(8, "COMF1", #4/1/2024#, 999)
+        Aplica(1, "CMSF1", #3/31/2024#, 1160)
+        Aplica(2, "CMSF2", #3/11/2024#, 500)
+        Aplica(3, "CMSF3", #3/6/2024#, 100)
+        Aplica(4, "CMSF4", #3/3/2024#, 1000)
+        Aplica(5, "CMSF5", #3/2/2024#, 100)
+        Aplica(6, "CMSF6", #3/12/2024#, 200)
+        Aplica(7, "CMSF1", #3/15/2024#, 999, 0)
+        Aplica(8, "CMSF1", #4/1/2024#, 999)
     End Sub
 
     Private Function Abrir() As frmComisiones
@@ -176,7 +176,7 @@ Public Class ComisionesTests
         f.cmb_periodo_Princ.SelectedIndex = 2
         f.lb_Region.SetSelected(0, True)
         Recalcular(f)
-        Assert.Equal({"COMP5", "COMP4", "COMP6", "COMP1", "COMP3"}, Columna(f.DGTest, "Pago"))
+        Assert.Equal({"CMSP5", "CMSP4", "CMSP6", "CMSP1", "CMSP3"}, Columna(f.DGTest, "Pago"))
         Assert.Equal({"0.00", "18.00", "0.00", "27.84", "1.20"}, Columna(f.DGTest, 20))
         Esperar()
         Assert.Equal(Color.LightSalmon, f.DGTest.Rows(0).DefaultCellStyle.BackColor)
@@ -194,7 +194,7 @@ Public Class ComisionesTests
         f.txt_IdVend.Clear()
         f.rdb_cliente.Checked = True
         Recalcular(f)
-        Assert.Equal({"COMC1", "COMC2", "COMC2"}, Columna(f.DGTest, "Id_Cliente"))
+        Assert.Equal({"CMSC1", "CMSC2", "CMSC2"}, Columna(f.DGTest, "Id_Cliente"))
         Assert.Equal({"4", "1", "1"}, Columna(f.DGTest, "Pagos"))
         Assert.Equal({"45.84", "1.20", "5.00"}, Columna(f.DGTest, "Comision"))
 
@@ -229,7 +229,7 @@ Public Class ComisionesTests
         f.btn_ExArticulos.PerformClick()
         Llamar(f, "CambioTab", 1)
         Recalcular(f)
-        ' COMF4 keeps the half of its sale that is not A1.
+        ' CMSF4 keeps the half of its sale that is not A1.
         Assert.Equal({"0.00", "9.00", "0.00", "0.00", "0.00", "5.00"}, Columna(f.DGTest, 20))
 
         Llamar(f, "CambioTab", 3)
@@ -246,7 +246,7 @@ Public Class ComisionesTests
                                             End Sub)
         f.btn_ExVendedores.PerformClick()
         AlAbrir(Of frmModal_ClientesSCOM)(Sub(d)
-                                              d.cmb_Catalogo.SelectedValue = "COMC1"
+                                              d.cmb_Catalogo.SelectedValue = "CMSC1"
                                               d.btn_Agregar.PerformClick()
                                               d.Close()
                                           End Sub)
@@ -254,7 +254,7 @@ Public Class ComisionesTests
         Assert.Equal(0L, CLng(Escalar("SELECT count(*) FROM com.ArticulosSCOM")))
         Llamar(f, "CambioTab", 1)
         Recalcular(f)
-        Assert.Equal({"COMP3"}, Columna(f.DGTest, "Pago"))
+        Assert.Equal({"CMSP3"}, Columna(f.DGTest, "Pago"))
         Assert.Equal({"1.20"}, Columna(f.DGTest, 20))
     End Sub
 
@@ -264,16 +264,16 @@ Public Class ComisionesTests
         Dim dt = New ConsultasComisiones().CalcularComisiones(3, 2024, 0, "")
         Dim Fila = Function(Fac As String) dt.Select("Factura = '" & Fac & "'")(0)
         ' Margin 20 (a bound) takes its row; 19.99 the one below; -50 is below every row.
-        Assert.Equal("B 2", Fila("COMF1")("Escala") & " " & CDec(Fila("COMF1")("Factor_Margen")).ToString("0.##"))
-        Assert.Equal("C 1", Fila("COMF3")("Escala") & " " & CDec(Fila("COMF3")("Factor_Margen")).ToString("0.##"))
-        Assert.Equal(0D, CDec(Fila("COMF6")("Factor_Margen")))
+        Assert.Equal("B 2", Fila("CMSF1")("Escala") & " " & CDec(Fila("CMSF1")("Factor_Margen")).ToString("0.##"))
+        Assert.Equal("C 1", Fila("CMSF3")("Escala") & " " & CDec(Fila("CMSF3")("Factor_Margen")).ToString("0.##"))
+        Assert.Equal(0D, CDec(Fila("CMSF6")("Factor_Margen")))
         ' Reach 100 (a bound) takes 1.2; reach 0 the first row.
-        Assert.Equal(1.2D, CDec(Fila("COMF1")("Factor_Volumen")))
-        Assert.Equal(0.5D, CDec(Fila("COMF2")("Factor_Volumen")))
+        Assert.Equal(1.2D, CDec(Fila("CMSF1")("Factor_Volumen")))
+        Assert.Equal(0.5D, CDec(Fila("CMSF2")("Factor_Volumen")))
         ' 30 days (a bound) keep factor 1, 31 take the next range, 61 are past the last.
-        Assert.Equal({30, 31, 61}, {"COMF1", "COMF4", "COMF5"}.Select(Function(x) CInt(Fila(x)("Dias_Cartera"))))
-        Assert.Equal({1D, 0.5D, 0D}, {"COMF1", "COMF4", "COMF5"}.Select(Function(x) CDec(Fila(x)("Factor_Dias"))))
-        Assert.Equal({"27.84", "18.00", "0.00", "0.00"}, {"COMF1", "COMF4", "COMF5", "COMF6"}.Select(Function(x) CStr(Fila(x)("Comision"))))
+        Assert.Equal({30, 31, 61}, {"CMSF1", "CMSF4", "CMSF5"}.Select(Function(x) CInt(Fila(x)("Dias_Cartera"))))
+        Assert.Equal({1D, 0.5D, 0D}, {"CMSF1", "CMSF4", "CMSF5"}.Select(Function(x) CDec(Fila(x)("Factor_Dias"))))
+        Assert.Equal({"27.84", "18.00", "0.00", "0.00"}, {"CMSF1", "CMSF4", "CMSF5", "CMSF6"}.Select(Function(x) CStr(Fila(x)("Comision"))))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
