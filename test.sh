@@ -8,7 +8,7 @@ cd "$RAIZ"
 dotnet build tests/torreVio.Tests -v q -nologo >"$VAR/build.log" 2>&1 || { grep -E "error" "$VAR/build.log" | sort -u; cat "$VAR/build.log" | tail -5; exit 1; }
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 set +e
-xvfb-run -a -s "-screen 0 1600x1000x24" mono "$RUNNER" tests/torreVio.Tests/bin/Debug/net48/torreVio.Tests.dll \
+timeout -k 10 900 xvfb-run -a -s "-screen 0 1600x1000x24" mono "$RUNNER" tests/torreVio.Tests/bin/Debug/net48/torreVio.Tests.dll \
   -parallel none -noshadow -nologo -xml "$VAR/resultados.xml" ${PRUEBAS:+-method "$PRUEBAS"}
 python3 - "$VAR/resultados.xml" <<'PY'
 import sys, xml.etree.ElementTree as ET

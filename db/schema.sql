@@ -703,3 +703,5 @@ CREATE TABLE CartaPorteMercancias (
   Importe            numeric(18,2) NOT NULL DEFAULT 0
 );
 
+-- Issue 11: what the commission reads of each invoice line (FacturasDet is created just above).
+ALTER TABLE FacturasDet ADD COLUMN Litros numeric(18,4) NOT NULL DEFAULT 0, ADD COLUMN Costo numeric(18,2) NOT NULL DEFAULT 0;

@@ -90,9 +90,6 @@ INSERT INTO Parametros (Parametro, Llave1, Modulo, Descripcion, Valor) VALUES
 
 
 -- == issue 11 comisiones ==
--- What the commission reads of each invoice line: its litres and its cost (FacturasDet is created
--- after this issue's part of schema.sql).
-ALTER TABLE FacturasDet ADD COLUMN Litros numeric(18,4) NOT NULL DEFAULT 0, ADD COLUMN Costo numeric(18,2) NOT NULL DEFAULT 0;
 
 -- == issue 12 carta porte ==
 
