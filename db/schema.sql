@@ -366,34 +366,8 @@ CREATE TABLE TesMovLibros (
   PRIMARY KEY (Id_Cuenta, Movimiento)
 );
 
-CREATE TABLE TesMovBancos (
-  Id_Empresa           varchar(15) NOT NULL DEFAULT '',
-  Id_Cuenta            int,
-  Movimiento           varchar(20),
-  AutoNumSuc           varchar(20) DEFAULT '',
-  Fecha                timestamp NOT NULL DEFAULT localtimestamp,
-  Periodo              varchar(6) DEFAULT '',
-  Clave                varchar(20) DEFAULT '',
-  Sistema              varchar(20) DEFAULT '',
-  Referencia           varchar(100) DEFAULT '',
-  Cargo                numeric(18,2) NOT NULL DEFAULT 0,
-  Abono                numeric(18,2) NOT NULL DEFAULT 0,
-  Saldo                numeric(18,2) DEFAULT 0,
-  Concepto             varchar(250) DEFAULT '',
-  Nombre               varchar(150) DEFAULT '',
-  Periodo_Conc         varchar(6) DEFAULT '',
-  Folio_Conc           varchar(20) NOT NULL DEFAULT '-',
-  Fecha_Conc           timestamp,
-  Poliza               varchar(20) DEFAULT '',
-  Fecha_Poliza         timestamp,
-  Folio_Aclaracion     varchar(30) DEFAULT '',
-  Fum_Conciliacion     timestamp,
-  Usuario_Conciliacion varchar(25) DEFAULT '',
-  Tipo_Conciliacion    varchar(20) DEFAULT '',
-  Id_Usuario           varchar(25) DEFAULT '',
-  Fum                  timestamp NOT NULL DEFAULT localtimestamp,
-  PRIMARY KEY (Id_Cuenta, Movimiento)
-);
+-- The bank statement has the books' columns.
+CREATE TABLE TesMovBancos (LIKE TesMovLibros INCLUDING ALL);
 
 -- ---------------------------------------------------------------------------------------------
 -- Rebates: frmAbcRebates, frmPolizasRebates
