@@ -8,7 +8,14 @@ Imports System.Reflection
 ''' the screens open (MsgBox and InputBox through Dialogos; forms and file dialogs when shown).
 ''' </summary>
 Public Module Ayudas
+    ''' <summary>Answers still waiting for a dialog; a new test drops those an earlier one left.</summary>
+    Private ReadOnly Pendientes As New List(Of Timer)
+
     Public Sub Preparar()
+        For Each Reloj As Timer In Pendientes
+            Reloj.Dispose()
+        Next
+        Pendientes.Clear()
         Dialogos.Mensajes = New List(Of String)
         Dialogos.Respuestas.Clear()
         Dialogos.RespuestasArchivo.Clear()
@@ -53,10 +60,11 @@ Public Module Ayudas
     ''' </summary>
     Public Sub AlAbrir(Of T As Form)(ByVal Accion As Action(Of T), Optional ByVal Tipo As String = Nothing)
         Dim Reloj As New Timer With {.Interval = 50}
+        Pendientes.Add(Reloj)
         AddHandler Reloj.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
                                        If TypeOf f Is T AndAlso f.Visible AndAlso (Tipo Is Nothing OrElse f.GetType.Name = Tipo) Then
-                                           Reloj.Stop()
+                                           Pendientes.Remove(Reloj)
                                            Reloj.Dispose()
                                            Accion(DirectCast(f, T))
                                            Exit For
@@ -67,10 +75,12 @@ Public Module Ayudas
     End Sub
 
     ''' <summary>
-    ''' Answers the next open or save file dialog with Ruta, as a user types it and clicks the button.
+    ''' Answers the next open or save file dialog with Ruta, as a user types it and clicks the button
+    ''' once the dialog has settled (Mono fills its name box and folder view after it shows).
     ''' </summary>
     Public Sub AlPedirArchivo(ByVal Ruta As String)
         AlAbrir(Of Form)(Sub(d)
+                             Esperar(400)
                              Dim Controles = d.Controls.Cast(Of Control)()
                              Controles.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = Ruta
                              Controles.OfType(Of Button).First(Function(b) b.Text = "Save" OrElse b.Text = "Open").PerformClick()

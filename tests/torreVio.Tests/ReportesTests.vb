@@ -89,7 +89,7 @@ Public Class ReportesTests
         Dim Movimiento = "R" & Guid.NewGuid.ToString("N").Substring(0, 10)
         Ejecutar("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Sucursal, Id_Cliente, TipoDoc, sEstatus, Concepto, Total, Total_MN, Poliza, Id_CuentaBancos) " &
                  "VALUES (@p0, '1', 'COMP', '01', @p1, 'COMPENSACION', 'CAPTURA', 'PRUEBA', 80, 80, @p0, 1)", Movimiento, Cliente)
-        CLI_SP_ActualizaRegCobranza(Movimiento)
+        Assert.Equal({"0", ""}, CLI_SP_ActualizaRegCobranza(Movimiento))
         C.TxtClienteConsulta.Text = Cliente
         C.CboEstatusConsulta.Text = "TODOS"
         Llamar(C, "CmdRefrescar_Click", C, EventArgs.Empty)
