@@ -50,6 +50,11 @@ Partial Public Class frmRegistroCompensasion
         GridPoliza.Rows.Clear()
 
         GridAplicaciones.Rows.Clear()
+        TxtProovedor.Text = ""
+        TxtNombreProveedor.Text = ""
+        txtCtaPro1.Text = ""
+        txtCtaPro2.Text = ""
+        ds.Tables(0).Rows.Clear()
     End Sub
     Private Sub frmRegistroCompensasion_Load(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Load
 
@@ -317,7 +322,7 @@ Partial Public Class frmRegistroCompensasion
         End If
         Cursor = Cursors.Default
         'Mostrando Totales del Grid
-        Grid.Rows.Add("", "", "", "", "", "", "", "", "", "", "", "", "", FormatNumber(Total, 2), "", "", "", "")
+        Grid.Rows.Add("", "", "", "", "", "", "", "", "", "", "", "", "", "", FormatNumber(Total, 2), "", "", "", "")
         Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.Yellow
 
         Barra.Value = Barra.Maximum

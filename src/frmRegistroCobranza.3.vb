@@ -56,6 +56,7 @@ Partial Public Class frmRegistroCobranza
         cboSucursal.SelectedIndex = 0
         If CboFormaPago.Items.Count > 0 Then CboFormaPago.SelectedIndex = 0
         listCfdiRelacionados.DataSource = Nothing
+        dtRelCfdi.Rows.Clear()
         CboBancos.SelectedIndex = 0
         txtRfcBanco.Text = ""
         CboMoneda.SelectedIndex = 0

@@ -33,10 +33,11 @@ Public Class frmSelCFDiaRelacionar
         Glb_sUUIDRel = ""
         Glb_sCveDocumentoFacturaRel = ""
         Dim Cmd As New SqlCommand("Select Cve_Documento, Fecha, CFDI_UUID, c_Moneda, Total From CLI_EdoCta Where Id_Empresa = @Empresa And Id_Cliente = @Cliente " &
-            " And TipoDoc = @Tipo And Coalesce(CFDI_UUID,'') <> '' And sEstatus <> 'CANCELADO' Order By Fecha Desc", Glb_cnnServer)
+            " And TipoDoc = @Tipo And c_Moneda = @Moneda And Coalesce(CFDI_UUID,'') <> '' And sEstatus <> 'CANCELADO' Order By Fecha Desc", Glb_cnnServer)
         Cmd.Parameters.AddWithValue("@Empresa", Trim(Glb_Id_Empresa))
         Cmd.Parameters.AddWithValue("@Cliente", Trim(txtId_Cliente.Text))
         Cmd.Parameters.AddWithValue("@Tipo", Trim(txtTipoDoctoDefault.Text))
+        Cmd.Parameters.AddWithValue("@Moneda", Trim(txtMonedaDefault.Text))
         Dim dt As New DataTable
         Using dr As SqlDataReader = Cmd.ExecuteReader
             dt.Load(dr)

@@ -36,10 +36,10 @@ Public Class CobranzaTests
     End Sub
 
     ''' <summary>A stamped invoice of the test's customer with its balance.</summary>
-    Private Function Factura(ByVal Total As Decimal) As String
+    Private Function Factura(ByVal Total As Decimal, Optional ByVal Moneda As String = "MXN") As String
         Dim Doc As String = "F" & Guid.NewGuid.ToString("N").Substring(0, 10)
-        Ejecutar("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Sucursal, Id_Cliente, TipoDoc, sEstatus, FechaVence, Total, Total_MN, Saldo, CFDI_UUID) " &
-                 "VALUES (@p0, '1', 'A', '01', @p1, 'FACTURA', 'ACTUALIZAD', getdate(), @p2, @p2, @p2, @p3)", Doc, Cliente, Total, Guid.NewGuid.ToString)
+        Ejecutar("INSERT INTO CLI_EdoCta (Cve_Documento, Id_Empresa, Serie, Id_Sucursal, Id_Cliente, TipoDoc, sEstatus, FechaVence, Total, Total_MN, Saldo, CFDI_UUID, c_Moneda) " &
+                 "VALUES (@p0, '1', 'A', '01', @p1, 'FACTURA', 'ACTUALIZAD', getdate(), @p2, @p2, @p2, @p3, @p4)", Doc, Cliente, Total, Guid.NewGuid.ToString, Moneda)
         Return Doc
     End Function
 
@@ -119,7 +119,7 @@ Public Class CobranzaTests
 
     <Fact>
     Public Sub NuevoPagoEnDolaresGuardaPolizaYCfdiRelacionados()
-        Dim Factura1 = Factura(5000), Factura2 = Factura(800)
+        Dim Factura1 = Factura(5000, "USD"), Factura2 = Factura(800, "USD"), EnPesos = Factura(300)
         Clic("cmdNuevo")
         F.cboSucursal.Text = "01"
         AlAbrir(Of frmSelCliente)(Sub(d)
@@ -141,13 +141,16 @@ Public Class CobranzaTests
         F.TxtTotalDepositoDolares.Text = "100"
         Llamar(F, "TxtTotalDepositoDolares_LostFocus", F, EventArgs.Empty)
         Assert.Equal(2000D, CDec(F.TxtTotalDepositoPesos.Text))
+        Dim Ofrecidas As New List(Of String)
         For Each Doc In {Factura1, Factura2}
             AlAbrir(Of frmSelCFDiaRelacionar)(Sub(d)
+                                                  Ofrecidas = d.Grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Cve_Documento").Value)).ToList
                                                   d.Grid.CurrentCell = d.Grid.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("Cve_Documento").Value) = Doc).Cells(0)
                                                   d.cmdAceptar.PerformClick()
                                               End Sub)
             Clic("btnAdd")
         Next
+        Assert.DoesNotContain(EnPesos, Ofrecidas)
         F.listCfdiRelacionados.SelectedIndex = 1
         Clic("btnDel")
         Assert.Equal(1, F.listCfdiRelacionados.Items.Count)
@@ -161,6 +164,9 @@ Public Class CobranzaTests
         Assert.Equal("1105-001 0.00 2000.00", String.Join(" ", Lineas.Rows(1).ItemArray))
         Assert.Equal(Factura1, Escalar("SELECT Cve_Documento_Rel FROM CLI_CFDI_Relacionados WHERE Cve_Documento = @p0 AND c_TipoRelacion = '04'", Movimiento))
         Assert.True(F.FrameArticulos.Enabled)
+        'Cancelar, Nuevo: the next payment carries no related CFDI of this one
+        Clic("CmdCancela")
+        Assert.Equal(0, CInt(Escalar("SELECT count(*) FROM CLI_CFDI_Relacionados WHERE Cve_Documento = @p0", Pago(50))))
     End Sub
 
     <Fact>

@@ -91,7 +91,7 @@ Public Class CompensacionTests
         Assert.Equal(3, f.Grid.Rows.Count)
         Assert.Equal(Uno, f.Grid.Rows(0).Cells("ColMovimiento").Value)
         Assert.Equal("ACTUALIZAR", f.Grid.Rows(0).Cells("ColAccion").Value)
-        Assert.Equal("350.50", f.Grid.Rows(2).Cells("ColTC").Value)
+        Assert.Equal("350.50", f.Grid.Rows(2).Cells("ColTotal").Value)
         Assert.Empty(Dialogos.Mensajes)
 
         Dim Ruta = Path.Combine(Path.GetTempPath(), Clave("comp") & ".xlsx")
@@ -101,7 +101,7 @@ Public Class CompensacionTests
             Dim h = p.Workbook.Worksheets(1)
             Assert.Equal("Movimiento", h.Cells(1, 6).Value)
             Assert.Equal(Uno, h.Cells(2, 6).Value)
-            Assert.Equal("350.50", h.Cells(4, 14).Value)
+            Assert.Equal("350.50", h.Cells(4, 15).Value)
         End Using
         f.MdiParent.Close()
     End Sub
@@ -160,6 +160,13 @@ Public Class CompensacionTests
                                           End Sub)
         Clic(f, "cmdAgregaaOC_Click")
         Assert.Equal(1, Quedan)
+        'Cancelar, Nuevo: neither the supplier nor its orders carry over to the next compensation
+        Clic(f, "CmdCancela_Click")
+        Clic(f, "cmdNuevo_Click")
+        Assert.Equal("", f.TxtProovedor.Text & f.TxtNombreProveedor.Text & f.txtCtaPro1.Text & f.txtCtaPro2.Text)
+        f.TxtCliente.Text = Cli : f.TxtProovedor.Text = Prov : f.cboSucursal.Text = "01" : f.TxtConcepto.Text = "sin oc" : f.CboCuentas.SelectedValue = 2
+        Clic(f, "CmdAceptar_Click")
+        Assert.Equal(0, CInt(Escalar("SELECT count(*) FROM CLI_CompensacionOC WHERE Cve_Documento = @p0", f.txtMovimiento.Text)))
         f.MdiParent.Close()
     End Sub
 
