@@ -104,6 +104,11 @@ Partial Module Conexiones
         Dim Tr As SqlTransaction = Nothing
         Try
             Tr = Glb_cnnServer.BeginTransaction()
+            ' The signed pictures (FacturaFirmada) of the claimed invoices outlive the recalculation.
+            Dim Firmadas As New DataTable
+            Using da As New SqlDataAdapter(ComandoRbt("SELECT Factura, Periodo, FacturaFirmada FROM rbt.RbtRebateReclamado WHERE NumeroContrato = @Numero AND FacturaFirmada IS NOT NULL", Tr, "@Numero", Numero))
+                da.Fill(Firmadas)
+            End Using
             ComandoRbt("DELETE FROM rbt.RbtRebateReclamado WHERE NumeroContrato = @Numero", Tr, "@Numero", Numero).ExecuteNonQuery()
             ComandoRbt("INSERT INTO rbt.RbtRebateReclamado (NumeroContrato, Factura, Periodo, articulo_proveedor, articulo_interno, descripcion, dscto, dscto_interno, " &
                        "cantidad_interno, facturado, reclamado, Importe, IVA, Total) " &
@@ -120,6 +125,10 @@ Partial Module Conexiones
                        "JOIN rbt.rbtConfiguracionRebate C ON C.NumeroContrato = R.NumeroContrato AND C.Id_Sucursal = F.id_sucursal AND C.Id_cliente = F.id_cliente " &
                        "WHERE R.NumeroContrato = @Numero AND CAST(F.fecha AS date) BETWEEN CAST(R.fechainicio AS date) AND CAST(R.fechafin AS date)) X", Tr,
                        "@Numero", Numero, "@Tasa", TasaIvaRebate).ExecuteNonQuery()
+            For Each Fila As DataRow In Firmadas.Rows
+                ComandoRbt("UPDATE rbt.RbtRebateReclamado SET FacturaFirmada = @Imagen WHERE NumeroContrato = @Numero AND Factura = @Factura AND Periodo = @Periodo", Tr,
+                           "@Imagen", Fila("FacturaFirmada"), "@Numero", Numero, "@Factura", Fila("Factura"), "@Periodo", Fila("Periodo")).ExecuteNonQuery()
+            Next
             Tr.Commit()
             Return True
         Catch ex As Exception

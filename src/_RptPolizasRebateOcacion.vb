@@ -228,7 +228,7 @@ Error_Datos:
             If OBJ_OPEN.ShowDialog = DialogResult.OK Then
                 imgFactura.Image = Image.FromFile(OBJ_OPEN.FileName)
                 imgFactura.SizeMode = PictureBoxSizeMode.StretchImage
-                Dim miNumeroContrato As String = NumeroContrato
+                Dim miNumeroContrato As String = rebate
                 Dim miFactura As String = dgvFacturasFirmadas.Rows(iRow).Cells("ColFactura").Value
                 Dim miPeriodoF As Integer = dgvFacturasFirmadas.Rows(iRow).Cells("ColPeriodoF").Value
                 Dim miImagen As Byte()
@@ -375,6 +375,8 @@ Error_Datos:
             Acciones(2)
             TabGeneral.Parent = Nothing
             TabFacturasFirmadas.Parent = Nothing
+            ' Taken off first, so a page already on SSTAB is shown again as it is put back.
+            TabCalculo.Parent = Nothing
             TabCalculo.Parent = SSTAB
         ElseIf iOpc = 4 Then
             Acciones(2)

@@ -30,8 +30,9 @@ Partial Public Class frmAbcRebates
                 Dim myPdfDocFactura As New Document(PageSize.A4)
                 Dim _filenameFND As String = Path.Combine(rutaorigen, NumeroContrato & ".pdf")
                 ' FileMode.Create overwrites an earlier PDF for the same contract. The file is
-                ' only complete after the document is closed.
-                Dim myPdfWriterFac As PdfWriter = PdfWriter.GetInstance(myPdfDocFactura, New FileStream(_filenameFND, FileMode.Create))
+                ' only complete after the document and its stream are closed.
+                Dim myPdfStream As New FileStream(_filenameFND, FileMode.Create)
+                Dim myPdfWriterFac As PdfWriter = PdfWriter.GetInstance(myPdfDocFactura, myPdfStream)
 
                 miBackWorker.IniciarModal(2)
 
@@ -84,6 +85,7 @@ Partial Public Class frmAbcRebates
                 ' The document must be closed before opening it, or the viewer gets an unfinished
                 ' file.
                 myPdfDocFactura.Close()
+                myPdfStream.Close()
 
                 AbrirEnNavegador(_filenameFND)
                 miBackWorker.CancelarModal()

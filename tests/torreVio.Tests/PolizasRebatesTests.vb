@@ -124,6 +124,7 @@ Public Class PolizasRebatesTests
         Using f = Abrir(Numero)
             Llamar(f, "btnDetalle_Click", Nothing, EventArgs.Empty)
             Assert.Same(f.SSTAB, f.TabCalculo.Parent)
+            Assert.True(f.lblTotImporteRebate.Visible)
             Assert.Null(f.TabGeneral.Parent)
             Assert.Equal("$ " & 150D.ToString("N2"), f.lblTotImporteRebate.Text)
             Assert.Equal("$ " & 174D.ToString("N2"), f.lblTotTotalRebate.Text)
@@ -232,7 +233,10 @@ Public Class PolizasRebatesTests
         Dim Numero = Contrato("FINALIZADO", New Date(2023, 3, 1))
         Dim Norte = Reclamo(Numero, "02", New Date(2023, 3, 10), 80D)
         Dim Matriz = Reclamo(Numero, "01", New Date(2023, 3, 12), 20D)
-        Using f = Abrir(Numero)
+        Using f = Abrir(Contrato("FINALIZADO", New Date(2023, 3, 1)))
+            ' another contract chosen (Póliza Provisión answered No): the tab still lists every claim
+            Dialogos.Respuestas.Enqueue(MsgBoxResult.No)
+            Llamar(f, "BtnGenerarNota_Click", Nothing, EventArgs.Empty)
             f.SSTAB.SelectedTab = f.TabFacturasFirmadas
             f.cmbperiodofactura.Text = "202303"
             f.chkSinImagen.Checked = True

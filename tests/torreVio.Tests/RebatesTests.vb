@@ -201,10 +201,12 @@ Public Class RebatesTests
         Assert.Equal({Num & "-1", Num & "-2"}, f.dgvDetalleRebates.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("Cold_Factura").Value)))
         Assert.Equal({"202402", "202403"}, Consultar("SELECT Periodo FROM rbt.RbtRebateReclamado WHERE NumeroContrato = @p0 ORDER BY Periodo", Num).Rows.Cast(Of DataRow).Select(Function(r) CStr(r(0))))
 
+        Ejecutar("UPDATE rbt.RbtRebateReclamado SET FacturaFirmada = @p1 WHERE Factura = @p0", Num & "-1", New Byte() {1, 2})
         Clic(f, "btnRegresar")
         Elegir(f, Num)
         Clic(f, "btnDetalle")
         Assert.Equal(2, Cuenta("rbt.RbtRebateReclamado", Num))
+        Assert.Equal(New Byte() {1, 2}, Escalar("SELECT FacturaFirmada FROM rbt.RbtRebateReclamado WHERE Factura = @p0", Num & "-1"))
 
         Dim Ruta = Path.Combine(Path.GetTempPath(), Num & ".xlsx")
         AlPedirArchivo(Ruta)
@@ -289,6 +291,14 @@ Public Class RebatesTests
         Clic(f, "BtnXML")
         Assert.Equal("<Comprobante Folio=""" & Num & "-3""/>", File.ReadAllText(Path.Combine(Carpeta, Num & "-3.xml")))
         Assert.Equal(4, Directory.GetFiles(Carpeta, "*.xml").Length)
+        'a second PDF in the session (another period) rewrites the file
+        Ejecutar("INSERT INTO Facturas_Evidencias (Movimiento, RutaArchivo) SELECT @p0, RutaArchivo FROM Facturas_Evidencias WHERE Movimiento = @p1", Num & "-2", Num & "-1")
+        f.cmbperiodofactura.SelectedItem = "202402"
+        Clic(f, "btnConsltarFacturas")
+        Dialogos.Mensajes.Clear()
+        Clic(f, "btnPdf")
+        Assert.True(Hasta(Function() Dialogos.Mensajes.Any(Function(m) m.Contains("Se Genero el archivo PDF"))))
+        Assert.StartsWith("%PDF", File.ReadAllText(Path.Combine(Carpeta, Num & ".pdf"), Text.Encoding.ASCII))
         Directory.Delete(Carpeta, True)
         f.Close()
     End Sub
