@@ -1,6 +1,7 @@
 ' Plain stand-in for SAP Crystal Reports (CrystalDecisions.CrystalReports.Engine), not a renderer.
 ' Load only records the .rpt name (no .rpt file is read); the data given to SetDataSource and the
-' formula texts are kept, and ExportToStream writes them as a plain text PDF (PdfSencillo).
+' formula texts are kept, and ExportToStream writes them as a plain text PDF (PdfSencillo), with
+' the pictures (Byte() values) of each row drawn under its line.
 Imports System.Collections.Generic
 Imports System.Data
 Imports System.IO
@@ -43,7 +44,7 @@ Namespace CrystalDecisions.CrystalReports.Engine
         Public Function ExportToStream(formatType As ExportFormatType) As Stream
             Dim nombre = _fileName.Split("\"c, "/"c).Last()
             If nombre.EndsWith(".rpt", StringComparison.OrdinalIgnoreCase) Then nombre = nombre.Substring(0, nombre.Length - 4)
-            Dim lineas As New List(Of String) From {nombre, ""}
+            Dim lineas As New List(Of Object) From {nombre, ""}
             For Each f In _definicion.FormulaFields.Campos
                 lineas.Add(f.Nombre & ": " & f.Text)
             Next
@@ -51,7 +52,8 @@ Namespace CrystalDecisions.CrystalReports.Engine
                 lineas.Add("")
                 lineas.Add(String.Join("  ", t.Columns.Cast(Of DataColumn)().Select(Function(c) c.ColumnName)))
                 For Each r As DataRow In t.Rows
-                    lineas.Add(String.Join("  ", r.ItemArray.Select(Function(v) Convert.ToString(v))))
+                    lineas.Add(String.Join("  ", r.ItemArray.Select(Function(v) If(TypeOf v Is Byte(), "", Convert.ToString(v)))))
+                    lineas.AddRange(r.ItemArray.OfType(Of Byte())())
                 Next
             Next
             Return New MemoryStream(PdfSencillo.Genera(lineas))

@@ -164,7 +164,13 @@ Public Class ReportesTests
         Assert.Equal(UUID & " 2 617.25", Filas(1).Cells("uuid").Value & " " & Filas.Select(Function(r) r.Cells("uuid_Fact").Value).Distinct.Count & " " & CDec(Filas(1).Cells("MontoPago_Fact").Value).ToString(CultureInfo.InvariantCulture))
         For Each Imagen In {"qr", "logo"}
             Assert.Equal(&H89, DirectCast(DirectCast(Reporte.DataSource, DataTable).Rows(0)(Imagen), Byte())(0))
+            Assert.IsAssignableFrom(Of Image)(Filas(0).Cells(Imagen).FormattedValue)
         Next
+        'the exported PDF (the one mailed) draws the pictures
+        Dim Documento = DirectCast(Application.OpenForms.OfType(Of FrmReporte).Last.Visor.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument)
+        Dim Pdf = New StreamReader(Documento.ExportToStream(CrystalDecisions.[Shared].ExportFormatType.PortableDocFormat), Text.Encoding.ASCII).ReadToEnd
+        Assert.Contains("/Subtype /Image", Pdf)
+        Assert.DoesNotContain("System.Byte[]", Pdf)
     End Sub
 
     <Fact>
