@@ -462,12 +462,12 @@ CREATE TABLE rbt.RbtNotasRebate (
   Fum            timestamp NOT NULL DEFAULT localtimestamp
 );
 
--- == issue 5 conciliación ==
+-- == conciliación ==
 -- frmMovConciliados unions TesMovLibros.Fecha_Banco with '' (SQL Server turns '' into a date,
 -- PostgreSQL refuses it for timestamp): the column holds the bank date as text.
 ALTER TABLE TesMovLibros ALTER COLUMN Fecha_Banco TYPE varchar(30);
 
--- == issue 6 cobranza ==
+-- == cobranza ==
 -- Action buttons each user may use per screen (VOficina.EvaluarAcciones): NUEVO, MODIFICAR,
 -- CONSULTAR, ELIMINAR.
 CREATE TABLE UsuariosAcciones (
@@ -496,7 +496,7 @@ CREATE TABLE CLI_SolicitudAutorizacion (
   Estatus          varchar(15) NOT NULL DEFAULT 'PENDIENTE'
 );
 
--- == issue 7 reportes, timbrado y correo ==
+-- == reportes, timbrado y correo ==
 -- The stamped CFDI of a payment: XML as the PAC returned it and its stamp (TimbreFiscalDigital).
 ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_XML text DEFAULT '';
 ALTER TABLE CLI_EdoCta ADD COLUMN CFDI_FechaTimbrado timestamp;
@@ -514,7 +514,7 @@ CREATE TABLE Contactos (
   PRIMARY KEY (Tipo, Codigo, Numero)
 );
 
--- == issue 8 compensación ==
+-- == compensación ==
 -- Suppliers (compensación: TraeProveedor, frmSelProveedor); Estatus NORMAL lets them be compensated
 CREATE TABLE Proveedores (
   Id_Proveedor int PRIMARY KEY,
@@ -558,11 +558,11 @@ CREATE TABLE AsistentesPolizas (
   PRIMARY KEY (Id_Empresa, Asistente, Renglon)
 );
 
--- == issue 9 rebates ==
--- The invoice's CFDI XML (rbt_GetXMLRebate). RBT_CalcularCobroRebate claims the lines of FacturasDet (issue 12).
+-- == rebates ==
+-- The invoice's CFDI XML (rbt_GetXMLRebate). RBT_CalcularCobroRebate claims the lines of FacturasDet (carta porte section).
 ALTER TABLE Facturas ADD COLUMN Xml text;
 
--- == issue 10 pólizas de rebate ==
+-- == pólizas de rebate ==
 -- Total of an imported credit note (the CFDI's Total)
 ALTER TABLE rbt.RbtNotasRebate ADD COLUMN Total numeric(18,2) NOT NULL DEFAULT 0;
 
@@ -595,11 +595,11 @@ CREATE FUNCTION rbt.spr_GetXML_NCR(numerocontrato text, uuid text, OUT sxml text
 $$;
 
 
--- == issue 11 comisiones ==
+-- == comisiones ==
 -- frmComisiones: the salesperson of each invoice, salespeople with their region (NORTE, OCCIDENTE,
 -- GENERAL), the three factor tables, the litre objectives and the lists of what earns no
--- commission. The litres and cost of each invoice line are added to FacturasDet in seed.sql
--- (issue 12 creates it further down).
+-- commission. The litres and cost of each invoice line are added to FacturasDet after the carta
+-- porte section creates it further down.
 ALTER TABLE Facturas ADD COLUMN Id_Vendedor varchar(15) NOT NULL DEFAULT '';
 CREATE TABLE com.Vendedores (
   Id_Vendedor varchar(15) PRIMARY KEY,
@@ -625,7 +625,7 @@ CREATE TABLE com.VendedoresSCOM (Id_Vendedor varchar(15) PRIMARY KEY, Nombre var
 CREATE TABLE com.ClientesSCOM (Id_Cliente varchar(15) PRIMARY KEY, Nombre varchar(150) NOT NULL DEFAULT '', UsuarioAlta varchar(25) NOT NULL DEFAULT '', FechaAlta timestamp NOT NULL DEFAULT localtimestamp);
 CREATE TABLE com.ArticulosSCOM (Articulo varchar(30) PRIMARY KEY, Nombre varchar(150) NOT NULL DEFAULT '', UsuarioAlta varchar(25) NOT NULL DEFAULT '', FechaAlta timestamp NOT NULL DEFAULT localtimestamp);
 
--- == issue 12 carta porte ==
+-- == carta porte ==
 -- Invoice lines: the goods a carta porte takes from its invoice (Facturas.Movimiento)
 CREATE TABLE FacturasDet (
   Movimiento    varchar(20),
@@ -677,5 +677,5 @@ CREATE TABLE CartaPorteMercancias (
   Importe            numeric(18,2) NOT NULL DEFAULT 0
 );
 
--- Issue 11: what the commission reads of each invoice line (FacturasDet is created just above).
+-- Comisiones: what the commission reads of each invoice line (FacturasDet is created just above).
 ALTER TABLE FacturasDet ADD COLUMN Litros numeric(18,4) NOT NULL DEFAULT 0, ADD COLUMN Costo numeric(18,2) NOT NULL DEFAULT 0;

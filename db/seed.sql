@@ -46,9 +46,7 @@ INSERT INTO Parametros (Parametro, Llave1, Modulo, Descripcion, Valor) VALUES
   ('ARTICULO_ACTIVIDAD', 'UNIDAD', 'CLIENTES', 'Clave de unidad de los pagos', 'ACT');
 
 
--- == issue 5 conciliación ==
-
--- == issue 6 cobranza ==
+-- == cobranza ==
 -- Ledger accounts of the payments' vouchers: each bank account's and the customers' one.
 INSERT INTO CuentasCtb (Id_Empresa, Id_CuentaCtb, Nombre) VALUES
   ('1', '1102-001', 'BANCOS BANAMEX PESOS'),
@@ -61,12 +59,10 @@ INSERT INTO Parametros (Parametro, Modulo, Descripcion, Valor) VALUES
 -- Series of the payments (SERIE 'TESO') and their vouchers.
 INSERT INTO Series (Id_Empresa, Serie, Nombre) VALUES ('1', 'TESO', 'COBRANZA') ON CONFLICT DO NOTHING;
 
--- == issue 7 reportes, timbrado y correo ==
-
--- == issue 8 compensación ==
+-- == compensación ==
 INSERT INTO Catalogos (Catalogo, Clave, Descripcion) VALUES ('METODOPAGO_COMPENSACION', '17', 'Compensación');
 
--- The dollar assistant credits foreign customers (the bank accounts' ledger accounts come from issue 6)
+-- The dollar assistant credits foreign customers (the bank accounts' ledger accounts are in the cobranza section)
 INSERT INTO CuentasCtb (Id_Empresa, Id_CuentaCtb, Nombre) VALUES ('1', '1105-002', 'CLIENTES EXTRANJEROS') ON CONFLICT DO NOTHING;
 
 INSERT INTO AsistentesPolizas (Id_Empresa, Asistente, Renglon, Tipo, Id_CuentaCtb, Movimiento, Concepto) VALUES
@@ -75,9 +71,7 @@ INSERT INTO AsistentesPolizas (Id_Empresa, Asistente, Renglon, Tipo, Id_CuentaCt
   ('1', 'COMP_DLLS', 1, 'Depositos', 'BANCO', 'D', 'COMPENSACION'),
   ('1', 'COMP_DLLS', 2, 'Depositos', '1105-002', 'H', 'COMPENSACION CLIENTE');
 
--- == issue 9 rebates ==
-
--- == issue 10 pólizas de rebate ==
+-- == pólizas de rebate ==
 -- Accounts of the rebate provision voucher (RBT_Genera_Nota_Provision)
 INSERT INTO CuentasCtb (Id_Empresa, Id_CuentaCtb, Nombre) VALUES
   ('1', '1150-001', 'REBATES POR COBRAR'),
@@ -89,9 +83,7 @@ INSERT INTO Parametros (Parametro, Llave1, Modulo, Descripcion, Valor) VALUES
   ('CTA_REBATE', 'IVA', 'REBATES', 'Cuenta de IVA pendiente del rebate (abono de la provision)', '2160-001');
 
 
--- == issue 11 comisiones ==
-
--- == issue 12 carta porte ==
+-- == carta porte ==
 
 INSERT INTO Catalogos (Catalogo, Clave, Descripcion) VALUES
   ('ESTATUS_CARTAPORTE', 'PENDIENTE', 'Importada de la factura, por timbrar'),

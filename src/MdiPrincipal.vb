@@ -22,7 +22,7 @@ Public Class MdiPrincipal
     End Sub
 
     Private Sub mnuPolizasRebates_Click(sender As Object, e As EventArgs) Handles mnuPolizasRebates.Click
-        AbrirPantalla(New frmPolizasRebates) ' issue 10
+        AbrirPantalla(New frmPolizasRebates)
     End Sub
 
     Private Sub mnuRegistroCobranza_Click(sender As Object, e As EventArgs) Handles mnuRegistroCobranza.Click
