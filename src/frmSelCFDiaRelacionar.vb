@@ -2,8 +2,8 @@ Imports System.Data.SqlClient
 
 ''' <summary>
 ''' The customer's stamped documents of the type in txtTipoDoctoDefault (invoices) and the currency
-''' in txtMonedaDefault, to relate to a payment. Aceptar or a double click returns the chosen one in Glb_sUUIDRel and
-''' Glb_sCveDocumentoFacturaRel; both stay empty when nothing is chosen.
+''' in txtMonedaDefault, to relate to a payment. Aceptar or a double click returns the chosen one in
+''' Glb_sUUIDRel and Glb_sCveDocumentoFacturaRel; both stay empty when nothing is chosen.
 ''' </summary>
 Public Class frmSelCFDiaRelacionar
     Inherits Form
