@@ -6,14 +6,6 @@ Imports System.Data.SqlClient
 ''' </summary>
 Partial Module Conexiones
 
-    Private Function ComandoPol(ByVal Sql As String, ByVal Tr As SqlTransaction, ParamArray Valores() As Object) As SqlCommand
-        Dim Cmd As New SqlCommand(Sql, Glb_cnnServer, Tr)
-        For i As Integer = 0 To Valores.Length - 1
-            Cmd.Parameters.AddWithValue("@p" & i, If(Valores(i), DBNull.Value))
-        Next
-        Return Cmd
-    End Function
-
     ''' <summary>
     ''' Opcion 1: the provision voucher (serie RBT) of the contract's claimed total: debit rebates
     ''' receivable for the total, credit rebate income for the amount and IVA pending for the IVA
@@ -26,7 +18,7 @@ Partial Module Conexiones
         Try
             Tr = Glb_cnnServer.BeginTransaction()
             Dim R As New DataTable
-            Using da As New SqlDataAdapter(ComandoPol("SELECT NombreContrato, Coalesce(Poliza, '') AS Poliza, Coalesce(CPoliza, '') AS CPoliza FROM rbt.RbtRebates " &
+            Using da As New SqlDataAdapter(CobComando("SELECT NombreContrato, Coalesce(Poliza, '') AS Poliza, Coalesce(CPoliza, '') AS CPoliza FROM rbt.RbtRebates " &
                                                       "WHERE NumeroContrato = @p0 AND Id_Empresa = @p1", Tr, Numero, Glb_Id_Empresa))
                 da.Fill(R)
             End Using
@@ -41,29 +33,29 @@ Partial Module Conexiones
                 Return False
             End If
 
-            Dim Folio As Integer = CInt(ComandoPol("SELECT Coalesce(Max(Numero), 0) + 1 FROM Polizas WHERE Id_Empresa = @p0 AND Serie = 'RBT'", Tr, Glb_Id_Empresa).ExecuteScalar())
+            Dim Folio As Integer = CInt(CobComando("SELECT Coalesce(Max(Numero), 0) + 1 FROM Polizas WHERE Id_Empresa = @p0 AND Serie = 'RBT'", Tr, Glb_Id_Empresa).ExecuteScalar())
             Dim Poliza As String = "RBT" & Folio.ToString("000000")
             Dim Concepto As String = If(Opcion = 1, "PROVISION REBATE ", "CANCELACION PROVISION REBATE ") & Numero & " " & R.Rows(0)("NombreContrato").ToString.Trim
             Dim T As New DataTable
-            Using da As New SqlDataAdapter(ComandoPol("SELECT Coalesce(Sum(Importe), 0) AS Importe, Coalesce(Sum(IVA), 0) AS IVA, Coalesce(Sum(Total), 0) AS Total " &
+            Using da As New SqlDataAdapter(CobComando("SELECT Coalesce(Sum(Importe), 0) AS Importe, Coalesce(Sum(IVA), 0) AS IVA, Coalesce(Sum(Total), 0) AS Total " &
                                                       "FROM rbt.RbtRebateReclamado WHERE NumeroContrato = @p0", Tr, Numero))
                 da.Fill(T)
             End Using
-            ComandoPol("INSERT INTO Polizas (Id_Empresa, Poliza, Serie, Numero, Fecha, FechaCap, Estatus, NomCheque, ImpCheque, Cifra, Concepto, Referencia, Usuario) " &
+            CobComando("INSERT INTO Polizas (Id_Empresa, Poliza, Serie, Numero, Fecha, FechaCap, Estatus, NomCheque, ImpCheque, Cifra, Concepto, Referencia, Usuario) " &
                        "VALUES (@p0, @p1, 'RBT', @p2, @p3, getdate(), 'ACTUALIZAD', @p4, 0, @p5, @p6, @p7, @p8)", Tr,
                        Glb_Id_Empresa, Poliza, Folio, Date.Today, R.Rows(0)("NombreContrato"), CDec(T.Rows(0)("Total")), Concepto, Numero, Glb_Usuario).ExecuteNonQuery()
             If Opcion = 1 Then
                 Dim Linea As String = "INSERT INTO PolizasDet (Id_Empresa, Poliza, Renglon, Fecha, Serie, Numero, Id_CuentaCtb, Concepto, Referencia, Debe, Haber) " &
                     "SELECT @p0, @p1, @p2, @p3, 'RBT', @p4, Valor, @p5, @p6, @p7, @p8 FROM Parametros WHERE Parametro = 'CTA_REBATE' AND Llave1 = @p9"
-                ComandoPol(Linea, Tr, Glb_Id_Empresa, Poliza, 1, Date.Today, Folio, Concepto, Numero, CDec(T.Rows(0)("Total")), 0D, "POR_COBRAR").ExecuteNonQuery()
-                ComandoPol(Linea, Tr, Glb_Id_Empresa, Poliza, 2, Date.Today, Folio, Concepto, Numero, 0D, CDec(T.Rows(0)("Importe")), "INGRESO").ExecuteNonQuery()
-                ComandoPol(Linea, Tr, Glb_Id_Empresa, Poliza, 3, Date.Today, Folio, Concepto, Numero, 0D, CDec(T.Rows(0)("IVA")), "IVA").ExecuteNonQuery()
-                ComandoPol("UPDATE rbt.RbtRebates SET Poliza = @p1 WHERE NumeroContrato = @p0", Tr, Numero, Poliza).ExecuteNonQuery()
+                CobComando(Linea, Tr, Glb_Id_Empresa, Poliza, 1, Date.Today, Folio, Concepto, Numero, CDec(T.Rows(0)("Total")), 0D, "POR_COBRAR").ExecuteNonQuery()
+                CobComando(Linea, Tr, Glb_Id_Empresa, Poliza, 2, Date.Today, Folio, Concepto, Numero, 0D, CDec(T.Rows(0)("Importe")), "INGRESO").ExecuteNonQuery()
+                CobComando(Linea, Tr, Glb_Id_Empresa, Poliza, 3, Date.Today, Folio, Concepto, Numero, 0D, CDec(T.Rows(0)("IVA")), "IVA").ExecuteNonQuery()
+                CobComando("UPDATE rbt.RbtRebates SET Poliza = @p1 WHERE NumeroContrato = @p0", Tr, Numero, Poliza).ExecuteNonQuery()
             Else
-                ComandoPol("INSERT INTO PolizasDet (Id_Empresa, Poliza, Renglon, Id_Sucursal, Fecha, Serie, Numero, Id_CuentaCtb, Concepto, Referencia, Debe, Haber) " &
+                CobComando("INSERT INTO PolizasDet (Id_Empresa, Poliza, Renglon, Id_Sucursal, Fecha, Serie, Numero, Id_CuentaCtb, Concepto, Referencia, Debe, Haber) " &
                            "SELECT Id_Empresa, @p1, Renglon, Id_Sucursal, @p3, 'RBT', @p4, Id_CuentaCtb, @p5, Referencia, Haber, Debe FROM PolizasDet " &
                            "WHERE Id_Empresa = @p0 AND Poliza = @p2", Tr, Glb_Id_Empresa, Poliza, Provision, Date.Today, Folio, Concepto).ExecuteNonQuery()
-                ComandoPol("UPDATE rbt.RbtRebates SET CPoliza = @p1 WHERE NumeroContrato = @p0", Tr, Numero, Poliza).ExecuteNonQuery()
+                CobComando("UPDATE rbt.RbtRebates SET CPoliza = @p1 WHERE NumeroContrato = @p0", Tr, Numero, Poliza).ExecuteNonQuery()
             End If
             Tr.Commit()
             Return True
@@ -81,7 +73,7 @@ Partial Module Conexiones
     Public Function RBT_Actualiza_Img_Facturas(ByVal Contrato As String, ByVal Factura As String, ByVal Periodo As Integer, ByVal Imagen As Byte()) As Boolean
         Dim Tr As SqlTransaction = Glb_cnnServer.BeginTransaction()
         Try
-            Dim Cmd = ComandoPol("UPDATE rbt.RbtRebateReclamado SET FacturaFirmada = @p3, Fum = getdate() " &
+            Dim Cmd = CobComando("UPDATE rbt.RbtRebateReclamado SET FacturaFirmada = @p3, Fum = getdate() " &
                                  "WHERE Factura = @p1 AND Periodo = @p2 AND (@p0 = '' OR NumeroContrato = @p0)", Tr, If(Contrato, "").Trim, Factura, CStr(Periodo), Imagen)
             Cmd.Parameters("@p3").SqlDbType = SqlDbType.VarBinary
             Cmd.ExecuteNonQuery()
