@@ -20,7 +20,7 @@ Public Class frmComisiones
 #Region "setea fecha actualal "
     Private Sub CargarFechas()
         Dim anio As Integer = Year(Date.Now)
-        Dim mes As Integer = Month(Date.Now) - 1
+        Dim mes As Integer = Month(Date.Now.AddMonths(-1))
 
 
         ' The year lists always start at 2023 and end at the current year.
@@ -29,14 +29,13 @@ Public Class frmComisiones
             cmb_Ejercicio_Princ.Items.Add(i.ToString)
         Next
 
-        ' The month number minus one gives the previous month, and one more minus one turns it
-        ' into a zero-based index. In April, Month is 4, mes is 3 and index 2 selects "Marzo". In
-        ' January the index is -1, which leaves no month selected while the year still shows the
-        ' current year.
+        ' mes is the previous month, and minus one turns it into a zero-based index. In April,
+        ' mes is 3 and index 2 selects "Marzo"; in January, mes is 12 and the year shown is the
+        ' previous one, so December of last year is selected.
         cmb_Perido_Obj.SelectedIndex = mes - 1
         cmb_periodo_Princ.SelectedIndex = mes - 1
-        cmb_Ejercicio_Princ.Text = anio.ToString
-        cmb_Ejercicio_Obj.Text = anio.ToString
+        cmb_Ejercicio_Princ.Text = Year(Date.Now.AddMonths(-1)).ToString
+        cmb_Ejercicio_Obj.Text = Year(Date.Now.AddMonths(-1)).ToString
     End Sub
 #End Region
 
@@ -233,6 +232,8 @@ Public Class frmComisiones
         On Error GoTo errores
         Dim archivo As OpenFileDialog = New OpenFileDialog()
         Dim sArchivo = ""
+        Dim oExcel As Microsoft.Office.Interop.Excel.Application
+        Dim oBook As Microsoft.Office.Interop.Excel.Workbook
         With archivo
             .Filter = "Excel Files |*.xlsx"
             .Title = "Open File"
@@ -242,8 +243,6 @@ Public Class frmComisiones
         If archivo.FileName.ToString() <> "" Then
             BackgroundWorker1.RunWorkerAsync()
             Dim path As String = archivo.FileName.ToString()
-            Dim oExcel As Microsoft.Office.Interop.Excel.Application
-            Dim oBook As Microsoft.Office.Interop.Excel.Workbook
             Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
             Dim libro As Integer = 0
             Dim fila As Integer = 2
@@ -268,14 +267,18 @@ Public Class frmComisiones
                     fila = fila + 1
                 End If
             End While
+            oBook.Close(False)
+            oExcel.Quit()
             BackgroundWorker1.ReportProgress(100)
 
+            MsgBox("Se han cargado los objetivos correctamente", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Importado con exito")
         End If
-        MsgBox("Se han cargado los objetivos correctamente", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Importado con exito")
 
         Exit Sub
 errores:
 
+        If Not oBook Is Nothing Then oBook.Close(False)
+        If Not oExcel Is Nothing Then oExcel.Quit()
         BackgroundWorker1.ReportProgress(100)
         MsgBox(Err.Description & " Asegúrese que el formato del archivo Excel es correcto. ", MsgBoxStyle.OkOnly, "Error ")
     End Sub
@@ -410,6 +413,8 @@ errores:
         On Error GoTo errores
         Dim archivo As OpenFileDialog = New OpenFileDialog()
         Dim sArchivo = ""
+        Dim oExcel As Microsoft.Office.Interop.Excel.Application
+        Dim oBook As Microsoft.Office.Interop.Excel.Workbook
         With archivo
             .Filter = "Excel Files |*.xlsx"
             .Title = "Open File"
@@ -418,8 +423,6 @@ errores:
         If archivo.FileName.ToString() <> "" Then
             BackgroundWorker1.RunWorkerAsync()
             Dim path As String = archivo.FileName.ToString()
-            Dim oExcel As Microsoft.Office.Interop.Excel.Application
-            Dim oBook As Microsoft.Office.Interop.Excel.Workbook
             Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
             Dim libro As Integer = 0
             Dim fila As Integer = 2
@@ -448,14 +451,18 @@ errores:
                     fila = fila + 1
                 End If
             End While
+            oBook.Close(False)
+            oExcel.Quit()
             BackgroundWorker1.ReportProgress(100)
 
+            MsgBox("Se han cargado los factores correctamente", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Importado con exito")
         End If
-        MsgBox("Se han cargado los factores correctamente", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "Importado con exito")
 
         Exit Sub
 errores:
 
+        If Not oBook Is Nothing Then oBook.Close(False)
+        If Not oExcel Is Nothing Then oExcel.Quit()
         BackgroundWorker1.ReportProgress(100)
         MsgBox(Err.Description & " Asegúrese que el formato del archivo Excel es correcto. ", MsgBoxStyle.OkOnly, "Error ")
     End Sub
@@ -506,6 +513,7 @@ errores:
 
     Private Sub btn_recalcular_Click(sender As Object, e As EventArgs) Handles btn_recalcular.Click
         BackgroundWorker1.RunWorkerAsync()
+        On Error GoTo errores
         Dim region As Integer = 0
         Dim idVend As String = ""
         ' An empty id is passed when no salesperson has been picked.
@@ -547,6 +555,11 @@ errores:
         End If
 
         BackgroundWorker1.ReportProgress(100)
+        Exit Sub
+errores:
+
+        BackgroundWorker1.ReportProgress(100)
+        MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( Recalcular )")
     End Sub
 
     Private Sub btn_exportar_Click(sender As Object, e As EventArgs) Handles btn_exportar.Click

@@ -124,6 +124,7 @@ Public Class ExtraccionDatosXml
         etdRow.Item("fechaTimbrado") = filaTraslado.Item("fechaTimbrado")
         ' The QR is stored as a byte array so the report can draw it from the DataTable.
         etdRow.Item("qr") = Conexiones.ImageToByteArray(imagenQr)
+        imagenQr.Dispose()
         etdRow.Item("total") = filaTraslado.Item("total")
 
         etdRow.Item("certificadoSAT") = certificadoSat

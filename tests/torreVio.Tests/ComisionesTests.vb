@@ -141,6 +141,27 @@ Public Class ComisionesTests
     End Sub
 
     <Fact>
+    Public Sub Errores_ImportarCanceladoNoSeDaPorCargadoYRecalcularSinEjercicioTermina()
+        Datos()
+        Dim f = Abrir()
+        For Each Importa In {New With {.Tab = 3, .Boton = f.btnF_Importar}, New With {.Tab = 4, .Boton = f.Button1}}
+            Llamar(f, "CambioTab", Importa.Tab)
+            AlAbrir(Of Form)(Sub(d)
+                                 Esperar(400)
+                                 d.Controls.OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick()
+                             End Sub, "DialogForm")
+            Importa.Boton.PerformClick()
+        Next
+        Assert.DoesNotContain(Mensajes, Function(m) m.StartsWith("Se han cargado"))
+
+        ' A year that is no number ends in the error message, and the loading notice closes.
+        Llamar(f, "CambioTab", 1)
+        f.cmb_Ejercicio_Princ.Text = ""
+        Recalcular(f)
+        Assert.Single(Mensajes)
+    End Sub
+
+    <Fact>
     Public Sub Objetivos_SeImportanGuardanYRecarganConRealYAlcance()
         Datos()
         Ejecutar("DELETE FROM com.ObjetivosVendedor")
