@@ -224,8 +224,6 @@ CREATE TABLE CLI_EdoCta (
   Operacion          varchar(100) DEFAULT '',
   ChkPagoDls         int DEFAULT 0,
   Id_CuentaBancos    int,
-  -- compensación filters on s.id_cuenta, everything else on id_cuentabancos: one value
-  Id_Cuenta          int GENERATED ALWAYS AS (Id_CuentaBancos) STORED,
   CFDI_UUID          varchar(40) DEFAULT '',
   CFDI_Canc_Acuse    text DEFAULT '',
   c_ClaveCancelacion varchar(2) DEFAULT '',

@@ -199,7 +199,7 @@ Partial Public Class frmRegistroCompensasion
         End If
         ' A SelectedValue of zero or less adds no account filter.
         If CboCuentasConsultas.SelectedValue > 0 Then
-            Sql = Sql + " And s.id_cuenta     = " & CboCuentasConsultas.SelectedValue
+            Sql = Sql + " And s.id_cuentabancos     = " & CboCuentasConsultas.SelectedValue
         End If
         ' TODAS or an empty text means all branches.
         If CboSucursalesConsultas.Text.Trim.ToUpper <> "TODAS" And CboSucursalesConsultas.Text.Trim.Length > 0 Then
@@ -260,8 +260,7 @@ Partial Public Class frmRegistroCompensasion
 
                 End If
 
-                ' The hh in the Fum format is a 12-hour clock with no AM/PM marker, so 15:30 is
-                ' written 03:30.
+                ' Fum is shown on a 24-hour clock, so 15:30 is written 15:30.
                 Grid.Rows.Add(Estatus,
                               sEstatus,
                               myReader.Item("id_cuenta"),
@@ -280,7 +279,7 @@ Partial Public Class frmRegistroCompensasion
                               Trim(myReader.Item("Concepto")),
                               Trim(myReader.Item("Poliza")),
                               Trim(myReader.Item("CPoliza")),
-                              Format(myReader.Item("Fum"), "dd/MM/yyyy hh:mm:ss"),
+                              Format(myReader.Item("Fum"), "dd/MM/yyyy HH:mm:ss"),
                               Trim(myReader.Item("id_Usuario"))
                              )
 
@@ -309,9 +308,9 @@ Partial Public Class frmRegistroCompensasion
                 Grid.Rows(Grid.Rows.Count - 1).Cells("ColConcepto").Style.BackColor = Color.White
                 Grid.Rows(Grid.Rows.Count - 1).Cells("ColConcepto").Style.ForeColor = Color.Black
 
-                ' This adds the raw Total of every row without applying tcambio. With no currency
-                ' filter the sum mixes currencies.
-                Total = Total + myReader.Item("Total")
+                ' A row in the currency filtered on, or in pesos, adds its Total as it is. With no
+                ' currency filter a foreign Total is taken at its tcambio, so the sum is in pesos.
+                Total = Total + myReader.Item("Total") * IIf(UCase(Trim(myReader.Item("Moneda"))) = "PESOS" Or UCase(Trim(myReader.Item("Moneda"))) = cboMonedaConsulta.Text.Trim.ToUpper, 1, myReader.Item("tcambio"))
                 Renglon = Renglon + 1
                 ' The row count isn't known ahead of time, so Maximum is kept one step above Value
                 ' before each increment. This way Value never exceeds Maximum.
@@ -339,6 +338,7 @@ L0:
         ' On error the cursor is restored and the message names this routine.
         Cursor = Cursors.Default
         myCommand = Nothing
+        If Not myReader Is Nothing Then myReader.Close()
         myReader = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenaGrid )")
     End Sub
@@ -492,8 +492,8 @@ L0:
             FrmCliSolicitaAutorizacion.txtTabla.Text = "CLI_EdoCta"
             FrmCliSolicitaAutorizacion.txtMovimiento.Text = MovimientoCob
             FrmCliSolicitaAutorizacion.txtConcepto.Text = Grid.Rows(FilaActual).Cells("ColConcepto").Value
-            ' This uses the same 12-hour format with no AM/PM marker, as in the grid's Fum column.
-            FrmCliSolicitaAutorizacion.txtFechaSolicitud.Text = Format(Date.Now, "dd/MM/yyyy hh:mm:ss")
+            ' This uses the same 24-hour format as the grid's Fum column.
+            FrmCliSolicitaAutorizacion.txtFechaSolicitud.Text = Format(Date.Now, "dd/MM/yyyy HH:mm:ss")
 
             FrmCliSolicitaAutorizacion.BackColor = Color.Maroon
             FrmCliSolicitaAutorizacion.Opacity = 0.9

@@ -119,6 +119,7 @@ Partial Public Class frmRegistroCompensasion
 
 Falso:
         Cmd = Nothing
+        If Not Rs Is Nothing Then Rs.Close()
         Rs = Nothing
         TraerDatosMovimientoCobranza = False
         MsgBox(Err.Description, vbOKOnly, "Error ( TraerDatosMovimientoCobranza )")
@@ -164,7 +165,7 @@ Falso:
             Do While Rs.Read
                 Barra.Value = Renglon
 
-                GridAplicaciones.Rows.Add(Trim(Rs!MovimientoAplicacion).Trim, Format(Rs!Fecha_Documento, "dd/MMM/yyyy"), Format(Rs!Fecha_Vence, "dd/MMM/yyyy"), Format(If(IsDBNull(Rs!Fecha_Pago), Nothing, Rs!Fecha_Pago), "dd/MMM/yyyy"), Rs!DiasVencidos, Trim(Rs!Documento), Format(Rs!Fecha_Aplicacion, "dd/MMM/yyyy"), Trim(Rs!Movimiento), Rs!NoAplicacion, Rs!Estatus, FormatNumber(Rs!Cargo, 2, , , ), FormatNumber(Rs!Abono, 2, , , ), Trim(Rs!id_Usuario), Format(Rs!Fum, "dd/MM/yyyy hh:mm:ss"))
+                GridAplicaciones.Rows.Add(Trim(Rs!MovimientoAplicacion).Trim, Format(Rs!Fecha_Documento, "dd/MMM/yyyy"), Format(Rs!Fecha_Vence, "dd/MMM/yyyy"), Format(If(IsDBNull(Rs!Fecha_Pago), Nothing, Rs!Fecha_Pago), "dd/MMM/yyyy"), Rs!DiasVencidos, Trim(Rs!Documento), Format(Rs!Fecha_Aplicacion, "dd/MMM/yyyy"), Trim(Rs!Movimiento), Rs!NoAplicacion, Rs!Estatus, FormatNumber(Rs!Cargo, 2, , , ), FormatNumber(Rs!Abono, 2, , , ), Trim(Rs!id_Usuario), Format(Rs!Fum, "dd/MM/yyyy HH:mm:ss"))
                 If Rs!Estatus.ToString().Trim().ToUpper() = "ACTUALIZAD" Then
                     GridAplicaciones.Rows(GridAplicaciones.Rows.Count - 1).DefaultCellStyle.BackColor = Color.LightSkyBlue
                     GridAplicaciones.Rows(GridAplicaciones.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.Black
@@ -214,6 +215,7 @@ ErrorConsulta:
         Me.Cursor = Cursors.Default
 
         Cmd = Nothing
+        If Not Rs Is Nothing Then Rs.Close()
         Rs = Nothing
         MsgBox(Err.Description, vbOKOnly, "Error ( RellenaGridDetalle )")
 
@@ -296,6 +298,7 @@ ErrorConsulta:
         Me.Cursor = Cursors.Default
 
         Cmd = Nothing
+        If Not Rs Is Nothing Then Rs.Close()
         Rs = Nothing
         MsgBox(Err.Description, vbOKOnly, "Error ( RellenaGridDetalle )")
 
@@ -317,7 +320,7 @@ ErrorConsulta:
 
             If TxtProovedor.Text.Trim.Length <= 0 Then
                 MsgBox("No es posible registrar una compensacion sin haber especificado el proveedor, Verifica Codigo de Proveedor Para Continuar", vbCritical, "Proveedor Incorrecto para Cotizacion")
-                TxtCliente.Focus()
+                TxtProovedor.Focus()
                 Exit Sub
             End If
 
@@ -408,8 +411,9 @@ ErrorConsulta:
                     ' Switching to mode 2 means the next Aceptar modifies the record just created
                     ' instead of inserting a duplicate. Exit Sub skips the reset below.
                     AccionMovimientoCob = 2
-                    ' Nothing has been applied yet, so the whole peso total is still pending.
-                    TxtImporteXaplicar.Text = TxtTotalDepositoPesos.Text
+                    ' Nothing has been applied yet, so the whole total in the movement's own currency
+                    ' is still pending.
+                    TxtImporteXaplicar.Text = Total
                     ActivaControles()
                     Exit Sub
                 Else

@@ -241,6 +241,7 @@ L0:
         Exit Function
 L0:
         cmd = Nothing
+        If Not dr Is Nothing Then dr.Close()
         dr = Nothing
         ActualizaDatosMovimientoCobranza = False
         MsgBox(Err.Description, vbOKOnly, "Error ( ActualizaDatosMovimientoCobranza )")
@@ -306,6 +307,7 @@ L0:
         Dim dr As SqlClient.SqlDataReader
         Dim sSql As String
         Dim iRenglon As Integer
+        On Error GoTo L0
 
         ' Returns True only when the voucher has at least one line.
         GeneraReportePolizaCob = False
@@ -356,6 +358,11 @@ L0:
         dr = Nothing
         cmd = Nothing
         Cursor = Cursors.Default
+        Exit Function
+L0:
+        If Not dr Is Nothing Then dr.Close()
+        Cursor = Cursors.Default
+        MsgBox(Err.Description, vbOKOnly, "Error ( GeneraReportePolizaCob )")
     End Function
     Private Sub TxtTotalDepositoDolares_LostFocus(sender As Object, e As EventArgs) Handles TxtTotalDepositoDolares.LostFocus
         Dim Dt As DataTable
