@@ -306,15 +306,17 @@ Public Class CompensacionTests
 
         'posted: only through an authorization request
         Elegir(f, Publicar)
-        Dim Pedido As String = ""
+        Dim Pedido As String = "", Solicitud As String = ""
         AlAbrir(Of FrmCliSolicitaAutorizacion)(Sub(d)
                                                    Pedido = d.txtMovimiento.Text & " " & d.txtTipoAutorizacion.Text
+                                                   Solicitud = d.txtFechaSolicitud.Text
                                                    d.cboMotivo.SelectedIndex = 1
                                                    d.txtRazon.Text = "NO PROCEDE"
                                                    d.cmdEnviar.PerformClick()
                                                End Sub)
         Clic(f, "cmdEliminar_Click")
         Assert.Equal(Publicar & " CANCELAR", Pedido)
+        Assert.InRange(Date.ParseExact(Solicitud, "dd/MM/yyyy HH:mm:ss", Globalization.CultureInfo.InvariantCulture), Date.Now.AddMinutes(-5), Date.Now)
         Assert.Equal("ACTUALIZAD", Campo(Publicar, "sEstatus"))
 
         'authorized: the CANCELAR action cancels it with a reason
@@ -342,6 +344,76 @@ Public Class CompensacionTests
                                     End Sub)
         ClicCelda(f, "ColPoliza")
         Assert.Equal(Mov & " ACTUALIZAD 2", Visto)
+        f.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ListaSumaEnPesosFiltraPorCuentaYSeRecuperaDeUnNulo()
+        Dim f = Abrir()
+        Dim Cli = Cliente("CLIENTE MONEDAS")
+        Compensacion(Cli, "CAPTURA", 250)
+        Dim Dls = Compensacion(Cli, "CAPTURA", 100)
+        Ejecutar("UPDATE CLI_EdoCta SET Moneda = 'DOLARES', TCambio = 20, Id_CuentaBancos = 2, Fum = '2026-01-05 15:30:00' WHERE Cve_Documento = @p0", Dls)
+        f.TxtClienteConsulta.Text = Cli
+        Elegir(f, Dls)
+        'every currency listed: the dollars count at their rate; Fum on a 24-hour clock
+        Assert.Equal(2250D, CDec(f.Grid.Rows(2).Cells("ColTotal").Value))
+        Assert.EndsWith("15:30:00", CStr(f.Grid.CurrentRow.Cells("ColFum").Value))
+        f.CboCuentasConsultas.SelectedValue = 2
+        Clic(f, "CmdRefrescar_Click")
+        Assert.Equal({Dls, ""}, f.Grid.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("ColMovimiento").Value)))
+        Assert.Empty(Dialogos.Mensajes)
+        'a row that can't be shown leaves the connection free
+        Ejecutar("UPDATE CLI_EdoCta SET Concepto = NULL WHERE Cve_Documento = @p0", Dls)
+        Clic(f, "CmdRefrescar_Click")
+        Ejecutar("UPDATE CLI_EdoCta SET Concepto = 'X' WHERE Cve_Documento = @p0", Dls)
+        Clic(f, "CmdRefrescar_Click")
+        Assert.Equal(1, Dialogos.Mensajes.Count)
+        Assert.Equal(2, f.Grid.Rows.Count)
+        f.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub NuevaEnDolaresQuedaPorAplicarEnDolares()
+        Dim f = Abrir()
+        Dim Prov = Proveedor("PROVEEDOR DOLARES", "NORMAL")
+        Clic(f, "cmdNuevo_Click")
+        f.TxtCliente.Text = Cliente("CLIENTE DOLARES")
+        'no supplier: the focus goes to the supplier
+        Clic(f, "CmdAceptar_Click")
+        Application.DoEvents()
+        Assert.True(f.TxtProovedor.Focused)
+        f.TxtProovedor.Text = Prov
+        Clic(f, "TxtProovedor_LostFocus")
+        Assert.Equal("2101-001 2101-002", f.txtCtaPro1.Text & " " & f.txtCtaPro2.Text)
+        f.TxtConcepto.Text = "en dolares"
+        f.CboMoneda.Text = "DOLARES"
+        f.txtTipoCambio.Text = "20"
+        f.CboCuentas.SelectedValue = 2
+        f.TxtTotalDepositoDolares.Text = "100"
+        Clic(f, "TxtTotalDepositoDolares_LostFocus")
+        'saved: the pending amount is in the compensation's dollars
+        Clic(f, "CmdAceptar_Click")
+        Assert.Equal(100D, CDec(f.TxtImporteXaplicar.Text))
+        f.MdiParent.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ConsultaConNulosDejaLibreLaConexion()
+        Dim f = Abrir()
+        Dim Cli = Cliente("CLIENTE NULOS")
+        Dim Mov = Compensacion(Cli, "CAPTURA", 500)
+        Ejecutar("INSERT INTO CliAplicacion (Cve_Movimiento, Numero, Cve_Documento, Cve_Aplico, Abono) VALUES (@p0, 1, @p1, @p0, 100)", Mov, Factura(Cli, 800))
+        Elegir(f, Mov)
+        'the detail grid (an application without its date), the header reload (no Total_MN) and the
+        'load (no Apl_Contable) each fail on a NULL and leave the connection free for the next query
+        Clic(f, "cmdConsultar_Click")
+        Ejecutar("UPDATE CLI_EdoCta SET Total_MN = NULL WHERE Cve_Documento = @p0", Mov)
+        Assert.False(Llamar(f, "ActualizaDatosMovimientoCobranza", Mov))
+        Ejecutar("UPDATE CLI_EdoCta SET Apl_Contable = NULL WHERE Cve_Documento = @p0", Mov)
+        Clic(f, "cmdConsultar_Click")
+        Assert.Equal("CAPTURA", Campo(Mov, "sEstatus"))
+        Assert.Equal(4, Dialogos.Mensajes.Count)
         f.MdiParent.Close()
     End Sub
 End Class
