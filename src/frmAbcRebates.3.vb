@@ -237,6 +237,7 @@ Partial Public Class frmAbcRebates
 L0:
         Me.Cursor = Cursors.Default
         Sql = Nothing
+        If Not rs Is Nothing Then rs.Close()
         rs = Nothing
 
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenadgvRebates )")

@@ -125,7 +125,7 @@ Partial Public Class frmAbcRebates
 
     ''' <summary>
     ''' Returns False only when opening the sheet or reading it raises an error. In that case the
-    ''' message has already been shown here, and the caller just stops.
+    ''' message has already been shown here, and the caller releases Excel and stops.
     ''' </summary>
     Private Function ImportaExcel() As Boolean
         On Error GoTo OpenFileError
@@ -223,6 +223,7 @@ ErrorImportar:
         'Valida si el archivo que solicita realmente si existe
         If System.IO.File.Exists(RutaArchivo) = False Then
             RutaArchivo = ""
+            XlApp.Quit()
             Exit Sub
         End If
 
@@ -249,6 +250,7 @@ ErrorImportar:
         ' The sheet read is the one shown in CboNombreHoja, which is the first sheet at this
         ' point.
         If ImportaExcel() = False Then
+            releaseObject()
             Exit Sub
         End If
 
@@ -358,6 +360,8 @@ ErrorImportar:
 
         command = New SqlCommand(sSql, Glb_cnnServer)
         command.Parameters.AddWithValue("@NumeroContrato", If(NumeroContrato, ""))
+        command.Parameters.AddWithValue("@FechaInicio", FechaInicio.Date)
+        command.Parameters.AddWithValue("@FechaFin", FechaFin.Date)
         dr = command.ExecuteReader()
 
         Dim Contador As Integer = 0
@@ -388,6 +392,7 @@ ErrorImportar:
 ErrFound:
         Me.Cursor = Cursors.Default
         command = Nothing
+        If Not dr Is Nothing Then dr.Close()
         dr = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenaAplicaRebate )")
     End Sub
@@ -404,7 +409,7 @@ ErrFound:
         sSql = sSql & " Join facturas  F on Ar.Factura=F.movimiento "
         ' Only lines with a nonzero remaining quantity are listed.
         sSql = sSql & " Where Ar.NumeroContrato = @NumeroContrato and ar.CantidadRestante<>0 "
-        sSql = sSql & " and F.fecha between '2022-01-01 00:00:00.000' and 	'2022-01-31 23:59:59.000'"
+        sSql = sSql & " and CAST(F.fecha AS date) between @FechaInicio and @FechaFin "
         sSql = sSql & "  order by F.id_sucursal,F.movimiento,F.folio,Ar.articulo "
         Return sSql
 
@@ -474,6 +479,7 @@ ErrFound:
 ErrFound:
         Me.Cursor = Cursors.Default
         command = Nothing
+        If Not dr Is Nothing Then dr.Close()
         dr = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenarGridConfiguracionRebate )")
     End Sub
@@ -514,6 +520,7 @@ ErrFound:
 ErrFound:
         Me.Cursor = Cursors.Default
         command = Nothing
+        If Not dr Is Nothing Then dr.Close()
         dr = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenarGridConfiguracionRebate )")
     End Sub
@@ -579,6 +586,7 @@ ErrFound:
 ErrFound:
         Me.Cursor = Cursors.Default
         command = Nothing
+        If Not dr Is Nothing Then dr.Close()
         dr = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenadgvRebates )")
     End Sub
