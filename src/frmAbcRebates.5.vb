@@ -112,6 +112,7 @@ Partial Public Class frmAbcRebates
 ErrorRellenarGridFacturas:
         Cursor = Cursors.Default
         cmdTmp = Nothing
+        If Not drSetTmp Is Nothing Then drSetTmp.Close()
         drSetTmp = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenarGridFacturas )")
     End Sub
@@ -151,6 +152,7 @@ ErrorRellenarGridFacturas:
 ErrorAsignaFechasPeriodo:
         Cursor = Cursors.Default
         cmdTmp = Nothing
+        If Not drSetTmp Is Nothing Then drSetTmp.Close()
         drSetTmp = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( AsignaFechasPeriodo )")
     End Sub
@@ -161,9 +163,10 @@ ErrorAsignaFechasPeriodo:
         CboPeriodoD.Items.Clear()
 
         ' This loop advances fechainicioFacturas itself, so the two combos can only be rebuilt
-        ' after AsignaFechasPeriodo reloads the dates. A month is listed only while the moving
-        ' date is still on or before fechafinFacturas. For example, a start on day 20 and an end
-        ' on day 10 of the third month lists months one and two only.
+        ' after AsignaFechasPeriodo reloads the dates. The moving date starts on the first day of
+        ' the start month, so every month up to and including the end month is listed. For
+        ' example, a start on day 20 and an end on day 10 of the third month lists all three.
+        fechainicioFacturas = New Date(fechainicioFacturas.Year, fechainicioFacturas.Month, 1)
         While fechainicioFacturas <= fechafinFacturas
             cmbperiodofactura.Items.Add(Year(fechainicioFacturas).ToString & Month(fechainicioFacturas).ToString("00"))
             CboPeriodoD.Items.Add(Year(fechainicioFacturas).ToString & Month(fechainicioFacturas).ToString("00"))
@@ -250,7 +253,11 @@ ErrorAsignaFechasPeriodo:
             dlgGuardar.Filter = "Excel Workbook|*.xls|Excel Workbook 2011|*.xlsx"
             dlgGuardar.Title = "Save Excel File"
             dlgGuardar.FileName = "Export " & Now.ToShortDateString & ".xlsx"
-            dlgGuardar.ShowDialog()
+            If dlgGuardar.ShowDialog() <> DialogResult.OK Then
+                objApp.Quit()
+                releaseObject(objApp)
+                Exit Sub
+            End If
             dlgGuardar.InitialDirectory = "C:/"
 
             If dlgGuardar.FileName <> "" Then
@@ -263,13 +270,16 @@ ErrorAsignaFechasPeriodo:
 
             Dim blnFileOpen As Boolean = False
             ' If the path cannot be opened for writing, for example while the file is open in
-            ' Excel, the export ends here without saving or a message.
+            ' Excel, the export ends here without saving, telling the user why.
             Try
                 Dim fileTemp As System.IO.FileStream =
                 System.IO.File.OpenWrite(strFilePath)
                 fileTemp.Close()
             Catch ex As Exception
                 blnFileOpen = False
+                MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Exportar a Excel")
+                objApp.Quit()
+                releaseObject(objApp)
                 Exit Sub
             End Try
 
@@ -321,10 +331,10 @@ COPIAR:
 
     Public Function ValidarFirmas() As Boolean
         On Error GoTo ErrorRellenadgvRebates
-        ' Per contract and period, this counts distinct claimed invoices and evidence rows with a
-        ' non-empty path. An invoice with two such files counts twice.
+        ' Per contract and period, this counts distinct claimed invoices and those with at least
+        ' one evidence row with a non-empty path. An invoice with two such files counts once.
         Dim sqlSTR As String = " Select  Count(distinct(r.Factura)) FacturasTotales,  "
-        sqlSTR &= "(Select count(*) FacturasFirmadas From Facturas_Evidencias  E "
+        sqlSTR &= "(Select count(distinct E.Movimiento) FacturasFirmadas From Facturas_Evidencias  E "
         sqlSTR &= "Inner Join "
         sqlSTR &= "(Select RE.Factura From  rbt.RbtRebateReclamado RE "
         sqlSTR &= "			where RE.NumeroContrato = R.NumeroContrato And RE.Periodo = R.Periodo "
@@ -348,11 +358,11 @@ COPIAR:
 
         If drSetTmp.HasRows Then
 
-            ' Without a period filter, several groups return and only the last group's counts are
-            ' kept. With no rows, 0 = 0 makes the result True.
+            ' Without a period filter, several groups return and their counts are added up. With
+            ' no rows, 0 = 0 makes the result True.
             While drSetTmp.Read
-                FacturasTotales = Trim(drSetTmp("FacturasTotales"))
-                FacturasFirmadas = Trim(drSetTmp("FacturasFirmadas"))
+                FacturasTotales += Trim(drSetTmp("FacturasTotales"))
+                FacturasFirmadas += Trim(drSetTmp("FacturasFirmadas"))
 
             End While
         End If
@@ -376,6 +386,7 @@ COPIAR:
 ErrorRellenadgvRebates:
         Cursor = Cursors.Default
         cmdTmp = Nothing
+        If Not drSetTmp Is Nothing Then drSetTmp.Close()
         drSetTmp = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( Valida Datos )")
         ' On error this returns False, the function's default.
@@ -503,8 +514,10 @@ ErrorRellenadgvRebates:
 
     Private Sub btnFinalizarRebate_Click(sender As Object, e As EventArgs) Handles btnFinalizarRebate.Click
 
-        ' NumeroContrato is not refreshed here. It holds whatever AsignarDatosRebate last assigned
-        ' from another button.
+        If dgvRebates.Rows.Count <= 0 Then Exit Sub
+
+        ' The contract is taken from the selected row, as the other buttons do.
+        AsignarDatosRebate()
         If MsgBox("Deseas Finalizar el registro de Rebate : " & Trim(NumeroContrato) & " ?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "Confirmar") = MsgBoxResult.No Then
             Exit Sub
         End If
@@ -517,6 +530,7 @@ ErrorRellenadgvRebates:
 
     Private Sub BtnXML_Click(sender As Object, e As EventArgs) Handles BtnXML.Click
         If dgvFacturasFirmadas.Rows.Count <= 0 Then Exit Sub
+        On Error GoTo ErrorXML
 
         Dim PathXML As String = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)
         ' Files go to Documents\Rebates\<contract>, one per Cve_Documento.
@@ -529,7 +543,10 @@ ErrorRellenadgvRebates:
         ' reports this count.
         TotalRegistros = ds.Tables(0).Rows.Count
 
-        If TotalRegistros <= 0 Then Exit Sub
+        If TotalRegistros <= 0 Then
+            miBackWorker.CancelarModal()
+            Exit Sub
+        End If
 
         If Not System.IO.Directory.Exists(PathXML) Then
             System.IO.Directory.CreateDirectory(PathXML)
@@ -558,6 +575,10 @@ ErrorRellenadgvRebates:
         miBackWorker.CancelarModal()
         MsgBox("Proceso finalizado!!." + Chr(13) + " Se descargaron " & Str$(TotalRegistros) & " archivos " & PathXML, MsgBoxStyle.Information, "Descarga terminada")
 
+        Exit Sub
+ErrorXML:
+        miBackWorker.CancelarModal()
+        MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( BtnXML )")
     End Sub
 
     Private Sub dgvFacturasFirmadas_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvFacturasFirmadas.CellContentClick
