@@ -36,55 +36,66 @@ Partial Public Class frmAbcRebates
 
                 miBackWorker.IniciarModal(2)
 
-                myPdfDocFactura.Open()
-                Dim urlImagenBlob As String = ""
+                Try
+                    myPdfDocFactura.Open()
+                    Dim urlImagenBlob As String = ""
 
-                'Primero mostrar imagenes agregadas a continuación
-                ' Usar ABC_Blobs para descargar el blob
-                Dim objRebatesBlobs As New ABC_Blobs()
+                    'Primero mostrar imagenes agregadas a continuación
+                    ' Usar ABC_Blobs para descargar el blob
+                    Dim objRebatesBlobs As New ABC_Blobs()
 
-                ' Iterar por cada fila en el DataGridView dgvFacturasFirmadas
-                For Each row As DataGridViewRow In dgvFacturasFirmadas.Rows
-                    urlImagenBlob = row.Cells("ColImg").Value.ToString() ' Obtener el valor de la columna ColImg
+                    ' Iterar por cada fila en el DataGridView dgvFacturasFirmadas
+                    For Each row As DataGridViewRow In dgvFacturasFirmadas.Rows
+                        urlImagenBlob = row.Cells("ColImg").Value.ToString() ' Obtener el valor de la columna ColImg
 
-                    ' Verificar si la URL del blob no está vacía
-                    If Not String.IsNullOrEmpty(urlImagenBlob) Then
-                        ' Rows are processed one at a time in grid order, so page order follows
-                        ' the grid. A failed download shows a message and skips that row, and the
-                        ' PDF is still produced.
-                        Dim blobContent As Byte() = Await objRebatesBlobs.GetBlobContentAsyncFacturas(urlImagenBlob)
+                        ' Verificar si la URL del blob no está vacía
+                        If Not String.IsNullOrEmpty(urlImagenBlob) Then
+                            ' Rows are processed one at a time in grid order, so page order follows
+                            ' the grid. A failed download shows a message and skips that row, and the
+                            ' PDF is still produced.
+                            Dim blobContent As Byte() = Await objRebatesBlobs.GetBlobContentAsyncFacturas(urlImagenBlob)
 
-                        ' Verificar si se obtuvo el contenido del blob
-                        If blobContent IsNot Nothing Then
+                            ' Verificar si se obtuvo el contenido del blob
+                            If blobContent IsNot Nothing Then
 
 
-                            Using ms As New MemoryStream(blobContent)
-                                Dim myImage As System.Drawing.Image = System.Drawing.Image.FromStream(ms)
-                                ' Rotar la imagen si es horizontal (ancho > alto)
-                                If myImage.Width > myImage.Height Then
-                                    ' RotateFlip changes the bitmap in place. Square images are
-                                    ' not rotated, and only landscape ones are turned to portrait
-                                    ' to fit the portrait page.
-                                    myImage.RotateFlip(RotateFlipType.Rotate90FlipNone) ' Rota 90 grados
-                                End If
-                                ' Convertir System.Drawing.Image a iTextSharp.text.Image
-                                Dim pdfImage As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(Conexiones.ImageToByteArray(myImage))
-                                ' Ajustar el tamaño de la imagen en el PDF
-                                pdfImage.ScaleToFit(myPdfDocFactura.PageSize.Width - 10, myPdfDocFactura.PageSize.Height - 10) ' Ajustar al tamaño del PDF
-                                pdfImage.Alignment = Element.ALIGN_MIDDLE
-                                ' Agregar la imagen al PDF
-                                myPdfDocFactura.Add(pdfImage)
-                            End Using
-                        Else
-                            ' Manejar el caso en que el blob no se encuentre o haya un error
-                            MsgBox("El blob no se encontró o hubo un error al obtenerlo.")
+                                Using ms As New MemoryStream(blobContent)
+                                    Dim myImage As System.Drawing.Image = System.Drawing.Image.FromStream(ms)
+                                    ' Rotar la imagen si es horizontal (ancho > alto)
+                                    If myImage.Width > myImage.Height Then
+                                        ' RotateFlip changes the bitmap in place. Square images are
+                                        ' not rotated, and only landscape ones are turned to portrait
+                                        ' to fit the portrait page.
+                                        myImage.RotateFlip(RotateFlipType.Rotate90FlipNone) ' Rota 90 grados
+                                    End If
+                                    ' Convertir System.Drawing.Image a iTextSharp.text.Image
+                                    Dim pdfImage As iTextSharp.text.Image = iTextSharp.text.Image.GetInstance(Conexiones.ImageToByteArray(myImage))
+                                    myImage.Dispose()
+                                    ' Ajustar el tamaño de la imagen en el PDF
+                                    pdfImage.ScaleToFit(myPdfDocFactura.PageSize.Width - myPdfDocFactura.LeftMargin - myPdfDocFactura.RightMargin,
+                                                        myPdfDocFactura.PageSize.Height - myPdfDocFactura.TopMargin - myPdfDocFactura.BottomMargin) ' Ajustar al área imprimible del PDF
+                                    pdfImage.Alignment = Element.ALIGN_MIDDLE
+                                    ' Agregar la imagen al PDF
+                                    myPdfDocFactura.Add(pdfImage)
+                                End Using
+                            Else
+                                ' Manejar el caso en que el blob no se encuentre o haya un error
+                                MsgBox("El blob no se encontró o hubo un error al obtenerlo.")
+                            End If
                         End If
-                    End If
-                Next
+                    Next
 
-                ' The document must be closed before opening it, or the viewer gets an unfinished
-                ' file.
-                myPdfDocFactura.Close()
+                    ' The document must be closed before opening it, or the viewer gets an unfinished
+                    ' file.
+                    myPdfDocFactura.Close()
+                Catch ex As Exception
+                    ' An image that cannot be read or added ends the PDF here: the file is released,
+                    ' the wait dialog closed and the error shown instead of the success message.
+                    myPdfStream.Close()
+                    miBackWorker.CancelarModal()
+                    MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Error ( btnPdf )")
+                    Exit Sub
+                End Try
                 myPdfStream.Close()
 
                 AbrirEnNavegador(_filenameFND)
