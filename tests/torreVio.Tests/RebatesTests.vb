@@ -304,6 +304,70 @@ Public Class RebatesTests
     End Sub
 
     <Fact>
+    Public Sub PeriodosFirmasPdfYXmlConFallas()
+        Dim Num = Nuevo()
+        Contrato(Num, "AUTORIZADO", #1/20/2024#, #3/10/2024#)   ' ends on an earlier day than it starts
+        Factura(Num, 1, #2/10/2024#, "01", "A-1", 12)
+        Factura(Num, 2, #2/20/2024#, "01", "A-1", 12)
+        Factura(Num, 3, #3/5/2024#, "01", "A-2", 6)
+        Conexiones.RBT_CalcularCobroRebate(Num)
+        ' Invoice 1 has two files and 2 none; the file of invoice 3 is not a picture.
+        Dim Imagen As New Bitmap(60, 40)
+        Dim Contenedor As New BlobContainerClient(Environment.GetEnvironmentVariable("TORREVIO_BLOBS"), "facturas")
+        Contenedor.CreateIfNotExists()
+        Dim Foto = Contenedor.GetBlobClient(Num & "/1.png"), Otro = Contenedor.GetBlobClient(Num & "/3.png")
+        Foto.Upload(New BinaryData(Conexiones.ImageToByteArray(Imagen)))
+        Otro.Upload(New BinaryData(Text.Encoding.ASCII.GetBytes("no es imagen")))
+        For Each Mov In {"-1", "-1", "-3"}
+            Ejecutar("INSERT INTO Facturas_Evidencias (Movimiento, RutaArchivo) VALUES (@p0, @p1)", Num & Mov, If(Mov = "-1", Foto, Otro).Uri.ToString())
+        Next
+        Dim Carpeta = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments), "Rebates", Num), Pdf = Path.Combine(Carpeta, Num & ".pdf")
+        Dim Espera = Function() Hasta(Function() Not Application.OpenForms.Cast(Of Form).Any(Function(v) v.Text = "Procesando"))
+        Dim f = Abrir()
+        Elegir(f, Num)
+        Clic(f, "btnFacturas")
+        Assert.Equal({"202401", "202402", "202403"}, f.cmbperiodofactura.Items.Cast(Of String))
+
+        f.cmbperiodofactura.SelectedItem = "202402"
+        Clic(f, "btnPdf")
+        Assert.Contains(Dialogos.Mensajes, Function(m) m.Contains("Existen 1 Facturas sin imagen"))
+        Ejecutar("INSERT INTO Facturas_Evidencias (Movimiento, RutaArchivo) VALUES (@p0, @p1)", Num & "-2", Foto.Uri.ToString())
+        Clic(f, "btnConsltarFacturas")
+        Clic(f, "btnPdf")
+        Assert.True(Hasta(Function() Dialogos.Mensajes.Any(Function(m) m.Contains("Se Genero el archivo PDF"))))
+        ' The picture fits inside A4's default margins of 36 points.
+        Dim Lector As New iTextSharp.text.pdf.PdfReader(Pdf)
+        Dim Medida = Text.RegularExpressions.Regex.Match(Text.Encoding.ASCII.GetString(Lector.GetPageContent(1)), "([\d.]+) 0 0 ([\d.]+) [\d.]+ [\d.]+ cm")
+        Lector.Close()
+        Assert.InRange(Val(Medida.Groups(1).Value), 1.0, 595.0 - 72)
+        Assert.InRange(Val(Medida.Groups(2).Value), 1.0, 842.0 - 72)
+
+        f.cmbperiodofactura.SelectedItem = "202403"
+        Clic(f, "btnConsltarFacturas")
+        Clic(f, "btnPdf")
+        Assert.True(Espera())
+        File.Open(Pdf, FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
+
+        Directory.CreateDirectory(Path.Combine(Carpeta, Num & "-3.xml"))
+        Clic(f, "BtnXML")
+        Assert.True(Espera())
+
+        ' Cancelling the save dialog of the detail's export saves nothing.
+        Clic(f, "btnRegresar")
+        Elegir(f, Num)
+        Clic(f, "btnDetalle")
+        Dialogos.Mensajes.Clear()
+        AlAbrir(Of Form)(Sub(d)
+                             Esperar(400)
+                             d.Controls.OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick()
+                         End Sub, "DialogForm")
+        Clic(f, "btnExportarExcel")
+        Assert.Single(Dialogos.Mensajes)
+        Directory.Delete(Carpeta, True)
+        f.Close()
+    End Sub
+
+    <Fact>
     Public Sub EliminaSoloEnCapturaYFinalizaElAutorizado()
         Dim A = Nuevo(), C = Nuevo()
         Contrato(A, "AUTORIZADO")
