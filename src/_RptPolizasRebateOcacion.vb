@@ -41,15 +41,16 @@ Partial Public Class frmPolizasRebates
 Error_Datos:
         Cursor = Cursors.Default
         cmd = Nothing
+        If Not dr Is Nothing Then dr.Close()
         dr = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( AsignaFechasPeriodo )")
     End Sub
     ''' <summary>
     ''' Lists every month from fechainicioFacturas to fechafinFacturas as yyyyMM text, in both
     ''' period combos. It moves fechainicioFacturas forward as it goes, so a second call without
-    ''' reloading the dates gives empty lists. Example: 15/11/2023 to 10/02/2024 gives 202311,
-    ''' 202312 and 202401. February is left out because 15/02 is after 10/02. If the start is after
-    ''' the end, both lists stay empty and nothing is selected.
+    ''' reloading the dates gives empty lists. Months are compared, not days: 15/11/2023 to
+    ''' 10/02/2024 gives 202311, 202312, 202401 and 202402. If the start month is after the end
+    ''' month, both lists stay empty and nothing is selected.
     ''' </summary>
     Sub CalcularPeriodo()
 
@@ -58,7 +59,7 @@ Error_Datos:
         CboPeriodoD.Items.Clear()
         dfechaarmadaCB = ""
 
-        While Not fechainicioFacturas > fechafinFacturas
+        While Not Format(fechainicioFacturas, "yyyyMM") > Format(fechafinFacturas, "yyyyMM")
             ' The month is padded to two digits so every period is six characters. For example,
             ' 2024 and 3 give 202403.
             dfechaarmadaCB = (Year(fechainicioFacturas).ToString & Month(fechainicioFacturas).ToString("00"))
@@ -155,7 +156,10 @@ Error_Datos:
             sfd.Filter = "Excel Workbook|*.xls|Excel Workbook 2011|*.xlsx"
             sfd.Title = "Save Excel File"
             sfd.FileName = "Export " & Now.ToShortDateString & ".xlsx"
-            sfd.ShowDialog()
+            If sfd.ShowDialog() <> DialogResult.OK Then
+                oExcel.Quit()
+                Return
+            End If
             sfd.InitialDirectory = "C:/"
             If sfd.FileName <> "" Then
                 ' Opening the stream creates the chosen file on disk.
@@ -217,8 +221,8 @@ Error_Datos:
     Private Sub dgvFacturasFirmadas_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgvFacturasFirmadas.CellClick
         Dim iRow As Integer
         iRow = e.RowIndex
-        ' Clicks on the header row come with a negative index and are ignored.
-        If Not (iRow >= 0) Then
+        ' Clicks on a header come with a negative row or column index and are ignored.
+        If Not (iRow >= 0 And e.ColumnIndex >= 0) Then
             Exit Sub
         End If
         Cursor = Cursors.WaitCursor
@@ -320,13 +324,13 @@ Error_Datos:
         lTotales = 0
         lFirmadas = 0
 
-        ' The query returns one row per period. Only the last row read is compared, so with no
-        ' period chosen the check covers a single period. With no rows, both counts stay 0 and the
+        ' The query returns one row per period and the counts of every row are added, so with no
+        ' period chosen the check covers all periods. With no rows, both counts stay 0 and the
         ' check passes.
         If dr.HasRows Then
             While dr.Read
-                lTotales = Trim(dr("Total"))
-                lFirmadas = Trim(dr("Firmadas"))
+                lTotales = lTotales + dr("Total")
+                lFirmadas = lFirmadas + dr("Firmadas")
             End While
         End If
 
@@ -345,6 +349,7 @@ Error_Datos:
 Error_Datos:
         Cursor = Cursors.Default
         cmd = Nothing
+        If Not dr Is Nothing Then dr.Close()
         dr = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( Valida Datos )")
         ' Returns whatever was assigned before the error, which is False if the comparison had not

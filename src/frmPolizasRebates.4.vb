@@ -163,6 +163,7 @@ Partial Public Class frmPolizasRebates
 ErrRellenadgvRebates:
         Cursor = Cursors.Default
         cmd = Nothing
+        If Not rs Is Nothing Then rs.Close()
         rs = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenadgvRebates )")
     End Sub
@@ -281,6 +282,7 @@ ErrRellenadgvRebates:
 ErrRellenaAplicaRebate:
         Cursor = Cursors.Default
         cmd = Nothing
+        If Not rs Is Nothing Then rs.Close()
         rs = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenaAplicaRebate )")
     End Sub
@@ -295,7 +297,6 @@ ErrRellenaAplicaRebate:
         swSQL += " From rbt.rbtAplicaRebate Ar "
         swSQL += " Join facturas  F on Ar.Factura=F.movimiento "
         swSQL += " Where Ar.NumeroContrato ='" & Replace(NumeroContrato, "'", "''") & "' and ar.CantidadRestante<>0 "
-        swSQL += " and F.fecha between '2022-01-01 00:00:00.000' and " & vbTab & "'2022-01-31 23:59:59.000'"
         swSQL += "  order by F.id_sucursal,F.movimiento,F.folio,Ar.articulo "
         Return (swSQL)
     End Function
@@ -367,8 +368,8 @@ ErrRellenaAplicaRebate:
     Private Sub dgvRebates_CellDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgvRebates.CellDoubleClick
         Dim i As Integer
         i = e.RowIndex
-        ' A negative row index is a header click, so there is no contract to load.
-        If i < 0 Then
+        ' A negative row or column index is a header click, so there is no contract to load.
+        If i < 0 Or e.ColumnIndex < 0 Then
             Exit Sub
         End If
 
@@ -600,6 +601,7 @@ ErrDescargarXML_NCR:
 ErrRellenarGridFacturas:
         Cursor = Cursors.Default
         cmd = Nothing
+        If Not rs Is Nothing Then rs.Close()
         rs = Nothing
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenarGridFacturas )")
     End Sub

@@ -267,4 +267,64 @@ Public Class PolizasRebatesTests
             File.Delete(Imagen)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CubreTodosLosPeriodosYLasLineasPendientesDelContrato()
+        Preparar()
+        Dim Numero = Contrato("FINALIZADO", New Date(2024, 1, 15))
+        For Each Dia In {New Date(2024, 1, 20), New Date(2024, 1, 25), New Date(2024, 3, 5)}
+            Reclamo(Numero, "01", Dia, 10D)
+        Next
+        Using f = Abrir(Numero)
+            ' 15/01 to 14/03: March is offered, and with no period chosen every period is checked
+            Llamar(f, "btnDetalle_Click", Nothing, EventArgs.Empty)
+            Assert.Equal({"202401", "202402", "202403"}, f.cmbperiodofactura.Items.Cast(Of String).ToArray())
+            f.cmbperiodofactura.SelectedIndex = -1
+            f.cmbperiodofactura.Text = ""
+            Assert.False(CBool(Llamar(f, "ValidarFirmas")))
+            Assert.Contains("Existen 3 Facturas", Dialogos.Mensajes.Last())
+        End Using
+
+        Dim Otro = Contrato("FINALIZADO", New Date(2023, 5, 1))
+        Dim Cliente = "PR" & Guid.NewGuid.ToString("N").Substring(0, 8)
+        Ejecutar("INSERT INTO Clientes (Id_Cliente, Nombre) VALUES (@p0, 'CLIENTE')", Cliente)
+        Ejecutar("INSERT INTO rbt.RbtRebatesDet (NumeroContrato, Articulo_Proveedor, Articulo_Interno, Descripcion) VALUES (@p0, 'P-1', 'A-1', 'ACEITE')", Otro)
+        Dim Aplica = Function(Id_Cliente As String) As String
+                         Dim Factura = Reclamo(Otro, "01", New Date(2023, 5, 10), 10D)
+                         Ejecutar("UPDATE Facturas SET Id_Cliente = @p1 WHERE Movimiento = @p0", Factura, Id_Cliente)
+                         Ejecutar("INSERT INTO rbt.RbtAplicaRebate (NumeroContrato, Factura, Articulo, CantidadFactura, CantidadRestante) VALUES (@p0, @p1, 'A-1', 10, 4)", Otro, Factura)
+                         Return Factura
+                     End Function
+        Aplica(Cliente)
+        Using f = Abrir(Otro)
+            Llamar(f, "AsignarDatosRebate")
+            Llamar(f, "RellenaAplicaRebate")
+            Assert.Equal(1, f.dgvResumenRebate.Rows.Count)
+            ' A client missing from the catalogue stops the load; the next query still runs
+            Dim Huerfana = Aplica("SIN" & Cliente)
+            Llamar(f, "RellenaAplicaRebate")
+            Assert.Contains(Dialogos.Mensajes, Function(m) m.Contains("DBNull"))
+            Assert.Equal(1, CInt(Escalar("SELECT count(*) FROM rbt.RbtAplicaRebate WHERE Factura = @p0", Huerfana)))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub EncabezadosYExportacionCanceladaNoHacenNada()
+        Preparar()
+        Dim Numero = Contrato("FINALIZADO", New Date(2024, 1, 1))
+        Reclamo(Numero, "01", New Date(2024, 1, 10), 100D)
+        Using f = Abrir(Numero)
+            Llamar(f, "dgvRebates_CellDoubleClick", f.dgvRebates, New DataGridViewCellEventArgs(-1, 0))
+            Llamar(f, "dgvFacturasFirmadas_CellClick", f.dgvFacturasFirmadas, New DataGridViewCellEventArgs(-1, 0))
+            Assert.Equal(Cursors.Default, f.Cursor)
+
+            Llamar(f, "btnDetalle_Click", Nothing, EventArgs.Empty)
+            AlAbrir(Of Form)(Sub(d)
+                                 Esperar(400)
+                                 d.Controls.Cast(Of Control).OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick()
+                             End Sub, "DialogForm")
+            Llamar(f, "btnExportarExcel_Click", Nothing, EventArgs.Empty)
+            Assert.Single(Dialogos.Mensajes)
+        End Using
+    End Sub
 End Class
