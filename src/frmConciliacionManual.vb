@@ -19,7 +19,7 @@ Public Class frmConciliacionManual
 
     ''' <summary>
     ''' Selections pending conciliation, one row per marked grid row. They live until a conciliation
-    ''' succeeds or a refresh clears them.
+    ''' succeeds or a refresh or Limpiar clears them.
     ''' </summary>
     Dim dtBancosTemp As DataTable = Nothing
     Dim dtLibrosTemp As DataTable = Nothing
@@ -250,6 +250,7 @@ L0:     MsgBox(Err.Description, MsgBoxStyle.Critical, "Error ( FormateaGrid )")
         Me.Cursor = Cursors.Default
         Exit Sub
 L0:     Me.Cursor = Cursors.Default
+        If Not rsTemp Is Nothing Then rsTemp.Close()
         MsgBox(Err.Description, MsgBoxStyle.Critical, "Error ( RellenaGrid )")
 
     End Sub
@@ -306,11 +307,16 @@ L0:     Me.Cursor = Cursors.Default
 
 
     ''' <summary>
-    ''' Re-enables the account combo that a refresh locks.
+    ''' Re-enables the account combo that a refresh locks, and drops the selection and its filters.
     ''' </summary>
     Private Sub Limpiar()
         GridLibros.Rows.Clear()
         GridBancos.Rows.Clear()
+        dtLibrosTemp.Rows.Clear()
+        dtBancosTemp.Rows.Clear()
+        sel_Id_Cliente = ""
+        sel_FormaPago = ""
+        sel_ClaveMovto = ""
         MostrarTotales()
         CboCuentaConsulta.Enabled = True
         CboCuentaConsulta.Focus()
@@ -427,6 +433,7 @@ L0:     Me.Cursor = Cursors.Default
     Private Sub frmConciliacionManual_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         FormateaGrid()
         pubRellenarCboCtaBancos(CboCuentaConsulta, Glb_Usuario, False, "", "")
+        DpFechaFin.Value = Format(DateAdd(DateInterval.Day, -1, Date.Today), "yyyy/MM/dd")
 
         If CboCuentaConsulta.Items.Count >= 1 Then
             CboCuentaConsulta.SelectedIndex = 0
@@ -435,7 +442,6 @@ L0:     Me.Cursor = Cursors.Default
         ' Id_Cuenta is the number in the first four characters of the account text. "0012 ..."
         ' gives 12, and non-numeric text gives 0.
         Id_Cuenta = Val(Mid(Trim(CboCuentaConsulta.Text), 1, 4))
-        DpFechaFin.Value = Format(DateAdd(DateInterval.Day, -1, Date.Today), "yyyy/MM/dd")
 
         Forzada = PubParametro("CONCILIACION_FORZADA", Nothing, Format(Id_Cuenta, "0000"), "", "", "")
         CrearDtTemp()
@@ -572,6 +578,7 @@ L0:     Me.Cursor = Cursors.Default
         GoTo salida
 L0:
         Me.Cursor = Cursors.Default
+        If Not rsTemp Is Nothing Then rsTemp.Close()
         MsgBox(Err.Description, MsgBoxStyle.Critical, "Error ( TraerDatosCuenta )")
 salida:
     End Sub

@@ -508,16 +508,19 @@ L0:
 
     Private Sub Grid_RowsAdded(sender As Object, e As DataGridViewRowsAddedEventArgs) Handles Grid.RowsAdded
         ' The books and bank colors match the Bisque and LemonChiffon totals boxes. The charge and
-        ' credit cells are tinted on every row, whatever its origin.
-        If Grid.Rows(e.RowIndex).Cells.Item("ColClaveBanco").Value = 1 Then
-            Grid.Rows(e.RowIndex).DefaultCellStyle.BackColor = Color.Bisque
-        Else
-            Grid.Rows(e.RowIndex).DefaultCellStyle.BackColor = Color.LemonChiffon
-        End If
-        Grid.Rows(e.RowIndex).Cells.Item("ColFolioCon").Style.BackColor = Color.White
-        Grid.Rows(e.RowIndex).Cells.Item("ColFecha").Style.BackColor = Color.White
-        Grid.Rows(e.RowIndex).Cells.Item("ColCargo").Style.BackColor = Color.LightCoral
-        Grid.Rows(e.RowIndex).Cells.Item("ColAbono").Style.BackColor = Color.LightGreen
+        ' credit cells are tinted on every row, whatever its origin. One event can cover several
+        ' rows, so each row of the batch is colored.
+        For i As Integer = e.RowIndex To e.RowIndex + e.RowCount - 1
+            If Grid.Rows(i).Cells.Item("ColClaveBanco").Value = 1 Then
+                Grid.Rows(i).DefaultCellStyle.BackColor = Color.Bisque
+            Else
+                Grid.Rows(i).DefaultCellStyle.BackColor = Color.LemonChiffon
+            End If
+            Grid.Rows(i).Cells.Item("ColFolioCon").Style.BackColor = Color.White
+            Grid.Rows(i).Cells.Item("ColFecha").Style.BackColor = Color.White
+            Grid.Rows(i).Cells.Item("ColCargo").Style.BackColor = Color.LightCoral
+            Grid.Rows(i).Cells.Item("ColAbono").Style.BackColor = Color.LightGreen
+        Next
     End Sub
 
     Private Sub BtnExporta_a_Excel_Click(sender As Object, e As EventArgs) Handles BtnExporta_a_Excel.Click
@@ -526,6 +529,7 @@ L0:
         SaveFileDialog1.Filter = "Excel Worksheets|*.xls"
 
         If SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+            Dim Excel As Microsoft.Office.Interop.Excel.Application = Nothing
             Try
 
                 Me.Cursor = Cursors.WaitCursor
@@ -556,7 +560,6 @@ L0:
                     Data.Tables(0).Rows.Add(Row)
                 Next
 
-                Dim Excel As Microsoft.Office.Interop.Excel.Application
                 Dim Workbook As Microsoft.Office.Interop.Excel.Workbook
                 Dim WorkSheet As Microsoft.Office.Interop.Excel.Worksheet
                 Dim dt As DataTable = Data.Tables(0)
@@ -604,7 +607,7 @@ L0:
 
                 ' Any existing file is deleted before SaveAs so Excel does not stop on its
                 ' overwrite prompt. If the file is locked, File.Delete raises and the outer Catch
-                ' shows the message, so nothing is saved.
+                ' shows the message and quits Excel, so nothing is saved.
                 Dim fichero As String = SaveFileDialog1.FileName
                 Dim yaExiste As Boolean = False
                 Try
@@ -625,8 +628,8 @@ L0:
                 Me.Cursor = Cursors.Default
 
 
-                MessageBox.Show("El documento fue exportado correctamente.", "Mensaje", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1)
                 Workbook.SaveAs(fichero)
+                MessageBox.Show("El documento fue exportado correctamente.", "Mensaje", MessageBoxButtons.OK, MessageBoxIcon.Asterisk, MessageBoxDefaultButton.Button1)
                 ' The saved file is reopened in the same Excel instance, which is then made
                 ' visible and left open for the user.
                 Excel.Workbooks.Open(fichero)
@@ -635,6 +638,7 @@ L0:
             Catch ex As Exception
 
                 Me.Cursor = Cursors.Default
+                If Not Excel Is Nothing Then Excel.Quit()
                 MessageBox.Show(ex.Message, "SISTEMA INTEGRADO DE ADMINISTRACION DE PERSONAL", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
         Else

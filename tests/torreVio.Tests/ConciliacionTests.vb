@@ -271,4 +271,54 @@ Public Class ConciliacionTests
         Assert.Equal({"B1"}, Movs(c.GridBancos))
         c.Close()
     End Sub
+
+    <Fact>
+    Public Sub CargaLaFechaDeConciliacionYLimpiarSueltaLaSeleccion()
+        Cuenta(58)
+        Mov("TesMovLibros", 58, "L1", 5, 100, 0)
+        Mov("TesMovBancos", 58, "B1", 6, 100, 0)
+        ' The first account, chosen at load, has today as its conciliation date
+        Ejecutar("DELETE FROM Parametros WHERE Parametro = 'FECHA_CONC' AND Llave1 = '0001'")
+        Ejecutar("INSERT INTO Parametros (Parametro, Llave1, Valor) VALUES ('FECHA_CONC', '0001', @p0)", Format(Today, "yyyy/MM/dd"))
+        Dim f = Abrir(58)
+        Ejecutar("DELETE FROM Parametros WHERE Parametro = 'FECHA_CONC' AND Llave1 = '0001'")
+        Assert.Equal(Today, f.DpFechaFin.Value.Date)
+
+        Doble(f, f.GridLibros, "L1")
+        Doble(f, f.GridBancos, "B1")
+        Llamar(f, "Cmd_Limpiar_Click", Nothing, EventArgs.Empty)
+        Assert.Equal("0.00", f.Txt_TotalLibros.Text)
+        Llamar(f, "Cmd_Conciliar_Click", Nothing, EventArgs.Empty)
+        Assert.Equal(0, CInt(Escalar("SELECT COUNT(*) FROM TesMovLibros WHERE Id_Cuenta = 58 AND Folio_Conc <> '-'")))
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub MovConciliadosPintaCadaRenglonYSoloAvisaLoGuardado()
+        Cuenta(59)
+        Mov("TesMovLibros", 59, "L1", 5, 100, 0, Folio:="5901")
+        Mov("TesMovBancos", 59, "B1", 6, 100, 0, Folio:="5901")
+        Mov("TesMovLibros", 59, "L2", 5, 0, 20, Folio:="5902")
+        Dim Cultura = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
+        Try
+            Dim f As New frmMovConciliados
+            f.Show()
+            Esperar()
+            f.CboCuentaConsulta.SelectedValue = 59
+            Llamar(f, "CmdRefrescar_Click", Nothing, EventArgs.Empty)
+            ' Binding raises one event for all the rows, as .NET does
+            Llamar(f, "Grid_RowsAdded", f.Grid, New DataGridViewRowsAddedEventArgs(0, 3))
+            Assert.All(f.Grid.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.Equal(Color.LightCoral, r.Cells("ColCargo").Style.BackColor))
+
+            ' A name too long to be saved: only the error is shown
+            AlPedirArchivo(Path.Combine(Path.GetTempPath(), New String("x"c, 300) & ".xls"))
+            Llamar(f, "BtnExporta_a_Excel_Click", Nothing, EventArgs.Empty)
+            Assert.DoesNotContain("El documento fue exportado correctamente.", Mensajes)
+            Assert.Single(Mensajes)
+            f.Close()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Cultura
+        End Try
+    End Sub
 End Class
