@@ -289,19 +289,19 @@ Public Class PolizasRebatesTests
         Dim Cliente = "PR" & Guid.NewGuid.ToString("N").Substring(0, 8)
         Ejecutar("INSERT INTO Clientes (Id_Cliente, Nombre) VALUES (@p0, 'CLIENTE')", Cliente)
         Ejecutar("INSERT INTO rbt.RbtRebatesDet (NumeroContrato, Articulo_Proveedor, Articulo_Interno, Descripcion) VALUES (@p0, 'P-1', 'A-1', 'ACEITE')", Otro)
-        Dim Aplica = Function(Id_Cliente As String) As String
-                         Dim Factura = Reclamo(Otro, "01", New Date(2023, 5, 10), 10D)
+        Dim Aplica = Function(Id_Cliente As String, Sucursal As String) As String
+                         Dim Factura = Reclamo(Otro, Sucursal, New Date(2023, 5, 10), 10D)
                          Ejecutar("UPDATE Facturas SET Id_Cliente = @p1 WHERE Movimiento = @p0", Factura, Id_Cliente)
                          Ejecutar("INSERT INTO rbt.RbtAplicaRebate (NumeroContrato, Factura, Articulo, CantidadFactura, CantidadRestante) VALUES (@p0, @p1, 'A-1', 10, 4)", Otro, Factura)
                          Return Factura
                      End Function
-        Aplica(Cliente)
+        Aplica(Cliente, "01")
         Using f = Abrir(Otro)
             Llamar(f, "AsignarDatosRebate")
             Llamar(f, "RellenaAplicaRebate")
             Assert.Equal(1, f.dgvResumenRebate.Rows.Count)
-            ' A client missing from the catalogue stops the load; the next query still runs
-            Dim Huerfana = Aplica("SIN" & Cliente)
+            ' A client missing from the catalogue (its line listed first) stops the load; the next query still runs
+            Dim Huerfana = Aplica("SIN" & Cliente, "00")
             Llamar(f, "RellenaAplicaRebate")
             Assert.Contains(Dialogos.Mensajes, Function(m) m.Contains("DBNull"))
             Assert.Equal(1, CInt(Escalar("SELECT count(*) FROM rbt.RbtAplicaRebate WHERE Factura = @p0", Huerfana)))
