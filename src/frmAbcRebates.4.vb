@@ -360,8 +360,6 @@ ErrorImportar:
 
         command = New SqlCommand(sSql, Glb_cnnServer)
         command.Parameters.AddWithValue("@NumeroContrato", If(NumeroContrato, ""))
-        command.Parameters.AddWithValue("@FechaInicio", FechaInicio.Date)
-        command.Parameters.AddWithValue("@FechaFin", FechaFin.Date)
         dr = command.ExecuteReader()
 
         Dim Contador As Integer = 0
@@ -409,7 +407,6 @@ ErrFound:
         sSql = sSql & " Join facturas  F on Ar.Factura=F.movimiento "
         ' Only lines with a nonzero remaining quantity are listed.
         sSql = sSql & " Where Ar.NumeroContrato = @NumeroContrato and ar.CantidadRestante<>0 "
-        sSql = sSql & " and CAST(F.fecha AS date) between @FechaInicio and @FechaFin "
         sSql = sSql & "  order by F.id_sucursal,F.movimiento,F.folio,Ar.articulo "
         Return sSql
 
