@@ -20,6 +20,7 @@ instalar() {
   [ -x "$PGBIN/initdb" ] || faltan="$faltan postgresql"
   command -v xauth >/dev/null || faltan="$faltan xauth"
   command -v npm >/dev/null || faltan="$faltan npm"
+  command -v openssl >/dev/null || faltan="$faltan openssl"
   if [ -n "$faltan" ]; then
     apt-get update -qq
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $faltan >/dev/null
@@ -65,11 +66,23 @@ iniciar_standin() {
 }
 
 # The SMTP sink (npm maildev, installed once into .var/npm): what it receives is listed as JSON
-# at http://127.0.0.1:$MAILDEV_WEB/email.
+# at http://127.0.0.1:$MAILDEV_WEB/email. It offers STARTTLS with a certificate for 127.0.0.1 made
+# once into .var/smtp, which Mono's user trust store (new-certs, read by its TLS) is given, so a
+# client that checks the certificate accepts the sink. Mono's SmtpClient speaks TLS 1.0, which
+# Node's OpenSSL accepts only at security level 0.
 iniciar_maildev() {
   [ -x "$VAR/npm/node_modules/.bin/maildev" ] || npm install --prefix "$VAR/npm" --no-audit --no-fund -s maildev@2 >"$VAR/npm.log" 2>&1 || { cat "$VAR/npm.log"; return 1; }
   if [ -f "$VAR/maildev.pid" ]; then kill "$(cat "$VAR/maildev.pid")" 2>/dev/null || true; fi
-  "$VAR/npm/node_modules/.bin/maildev" -s "$SMTP_PORT" -w "$MAILDEV_WEB" --ip 127.0.0.1 >"$VAR/maildev.log" 2>&1 &
+  local tls="$VAR/smtp" confianza="${XDG_CONFIG_HOME:-$HOME/.config}/.mono/new-certs/Trust"
+  if [ ! -s "$tls/cert.pem" ]; then
+    mkdir -p "$tls"
+    openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -keyout "$tls/key.pem" -out "$tls/cert.pem" \
+      -subj "/CN=127.0.0.1/OU=torreVio $(echo "$RAIZ" | md5sum | cut -c1-12)" -addext "subjectAltName=IP:127.0.0.1" >/dev/null 2>&1
+  fi
+  mkdir -p "$confianza"
+  cp "$tls/cert.pem" "$confianza/$(openssl x509 -hash -noout -in "$tls/cert.pem").0"
+  NODE_OPTIONS="--tls-cipher-list=DEFAULT@SECLEVEL=0" "$VAR/npm/node_modules/.bin/maildev" -s "$SMTP_PORT" -w "$MAILDEV_WEB" --ip 127.0.0.1 \
+    --incoming-cert "$tls/cert.pem" --incoming-key "$tls/key.pem" >"$VAR/maildev.log" 2>&1 &
   echo $! >"$VAR/maildev.pid"
   for i in $(seq 1 100); do
     (exec 3<>/dev/tcp/127.0.0.1/$MAILDEV_WEB) 2>/dev/null && return 0

@@ -21,6 +21,7 @@ Partial Public Class frmRegistroCobranza
         Dim arrEstatus() As String
         Dim xStatusMovto_CFDi As String   ' "CANCELADO"
         Dim xTipoDoc As String '" TIP-  CTRL-DOC-VTA-METODO PAGO "
+        Dim LecturaPago As SqlClient.SqlDataReader
         fila = Grid.CurrentRow.Index
         If fila < 0 Then
             Exit Sub
@@ -38,7 +39,6 @@ Partial Public Class frmRegistroCobranza
             ' This comparison is exact, while the email path trims and uppercases the status
             ' first. A value with other casing or padding passes there but is refused here.
             If xStatusMovto_CFDi = "ACTUALIZAD" Then
-                Dim LecturaPago As SqlClient.SqlDataReader
                 LecturaPago = SP_ReporteCFDI_33_C(SER)  'Consulta Stored Procedure para mostrar el reporte CFDI tanto Clientes como Proveedores
                 ' dtRptCFDI_PAGO is shared with DameReportePago, so it is emptied first to keep
                 ' rows from an earlier print or email out of this report.
@@ -76,9 +76,8 @@ Partial Public Class frmRegistroCobranza
                     drRptCfdi.Item("tipodocto") = LecturaPago("tipodocto").ToString
                     drRptCfdi.Item("seriefiscal") = LecturaPago("seriefiscal").ToString
                     drRptCfdi.Item("folio") = LecturaPago("folio").ToString
-                    ' "hh" is a 12-hour clock with no AM/PM marker, so 14:05:09 prints as
-                    ' 02:05:09.
-                    drRptCfdi.Item("fecha") = Format(LecturaPago("fecha"), "dd/MM/yyyy hh:mm:ss")
+                    ' "HH" is the 24-hour clock, so 14:05:09 prints as 14:05:09.
+                    drRptCfdi.Item("fecha") = Format(LecturaPago("fecha"), "dd/MM/yyyy HH:mm:ss")
                     drRptCfdi.Item("movimiento") = SER
                     ''Datos del Cliente CFDi
                     drRptCfdi.Item("id_cliente") = LecturaPago("id_cliente").ToString
@@ -167,6 +166,7 @@ Partial Public Class frmRegistroCobranza
         End If
         Exit Sub
 Err_:
+        If Not LecturaPago Is Nothing Then LecturaPago.Close()
         MsgBox(Err().Description, MsgBoxStyle.Exclamation, "Error al intentar generar el reporte")
     End Sub
 
@@ -220,7 +220,7 @@ Err_:
         Dim strCliente As String
         Dim arrEstatus() As String
         Dim xStatusMovto_CFDi As String   ' "CTRL-DOC-VTA-CF-CANCELADO"
-        If Grid.Rows.Count < 1 Then
+        If Grid.Rows.Count < 1 OrElse Grid.Rows(Grid.CurrentCell.RowIndex).Cells("ColMovimiento").Value Is Nothing Then
             MsgBox("Selecciona Una Celda Valida e Intenta de Nuevo La Funcion", MsgBoxStyle.Information, "Celda Invalida")
             Exit Sub
         End If
@@ -324,7 +324,7 @@ Err_:
         email.Attachments.Add(New Net.Mail.Attachment(FileStream, MovimientoCob & ".XML"))
 
         '//GENERAMOS EL REPORTE
-        DameReportePago()
+        If Not DameReportePago() Then Exit Sub
         Dim frmRpt As FrmReporte
         frmRpt = New FrmReporte
         NombreReporteCrystal = "CFDI33_C.rpt"
@@ -335,6 +335,8 @@ Err_:
 
         Dim Smtp_Server As New Net.Mail.SmtpClient(sDominioMail)
         Smtp_Server.Port = 26
+        ' STARTTLS: the login and the message go encrypted, to a server whose certificate is trusted.
+        Smtp_Server.EnableSsl = True
         email.IsBodyHtml = True
 
         ' The SMTP login uses these configured credentials, not the user's own account.
@@ -349,7 +351,7 @@ Err_:
 
 
     '//LLENA EL DATASET EN BASE AL NUMERO DE COMPLEMENTOS DE PAGO
-    Sub DameReportePago()
+    Function DameReportePago() As Boolean
         On Error GoTo Err_
         Dim LecturaPago As SqlClient.SqlDataReader
         LecturaPago = SP_ReporteCFDI_33_C(MovimientoCob)
@@ -384,7 +386,7 @@ Err_:
             drRptCfdi.Item("tipodocto") = LecturaPago("tipodocto").ToString
             drRptCfdi.Item("seriefiscal") = LecturaPago("seriefiscal").ToString
             drRptCfdi.Item("folio") = LecturaPago("folio").ToString
-            drRptCfdi.Item("fecha") = Format(LecturaPago("fecha"), "dd/MM/yyyy hh:mm:ss")
+            drRptCfdi.Item("fecha") = Format(LecturaPago("fecha"), "dd/MM/yyyy HH:mm:ss")
             drRptCfdi.Item("movimiento") = MovimientoCob
             ''Datos del Cliente CFDi
             drRptCfdi.Item("id_cliente") = LecturaPago("id_cliente").ToString
@@ -448,10 +450,12 @@ Err_:
 
         End While
         LecturaPago.Close()
-        Exit Sub
+        DameReportePago = True
+        Exit Function
 Err_:
+        If Not LecturaPago Is Nothing Then LecturaPago.Close()
         MsgBox(Err().Description, MsgBoxStyle.Exclamation, "Error al intentar generar el reporte")
-    End Sub
+    End Function
 
 #End Region
 

@@ -157,9 +157,11 @@ Public Class ReportesTests
         Dim Movimiento = Pago(1234.5D, Facturas:=2)
         Dim UUID = Timbrado(Movimiento)
         Fila(Movimiento)
+        Ejecutar("UPDATE CLI_EdoCta SET Fecha = '2026-03-05 14:05:09' WHERE Cve_Documento = @p0", Movimiento)
         Clic("BtnPDF")
         Dim Filas = Reporte.Rows.Cast(Of DataGridViewRow).ToList
         Assert.Equal(2, Filas.Count)
+        Assert.Equal("05/03/2026 14:05:09", Filas(0).Cells("fecha").Value)
         Assert.Equal("MIL DOSCIENTOS TREINTA Y CUATRO PESOS 50/100 M.N.", Filas(0).Cells("ImporteconLetra").Value)
         Assert.Equal(UUID & " 2 617.25", Filas(1).Cells("uuid").Value & " " & Filas.Select(Function(r) r.Cells("uuid_Fact").Value).Distinct.Count & " " & CDec(Filas(1).Cells("MontoPago_Fact").Value).ToString(CultureInfo.InvariantCulture))
         For Each Imagen In {"qr", "logo"}
@@ -218,9 +220,12 @@ Public Class ReportesTests
 
         Preparar()
         Correos(True)
+        Ejecutar("UPDATE CLI_EdoCta SET Fecha = '2026-03-05 14:05:09' WHERE Cve_Documento = @p0", Movimiento)
         AlAbrir(Of FrmSelContactos)(Elegir)
         Clic("cmdEnviarEmailContactos")
         Assert.Contains("Se envió el Complemento", Mensajes.Last)
+        Dim Pdf = DirectCast(F.GetType.GetField("dtRptCFDI_PAGO", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(F), DataTable)
+        Assert.Equal("05/03/2026 14:05:09", Pdf.Rows(0)("fecha"))
         Dim Json = Correos()
         Assert.Contains("""subject"":""PDF y XML de Complemento Pago " & Movimiento & """", Json)
         Assert.Matches("""to"":\[\{""address"":""compras@cliente.test"",""name"":""""\},\{""address"":""pagos@cliente.test""", Json)
