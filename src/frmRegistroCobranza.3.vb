@@ -46,7 +46,7 @@ Partial Public Class frmRegistroCobranza
     ''' and CboMoneda already have items; only CboFormaPago is checked first.
     ''' </summary>
     Private Sub Reset()
-        DpFecha.Value = Format(Date.Today, "dd/MM/yyyy")
+        DpFecha.Value = Date.Today
         TxtNombreCliente.Text = ""
         TxtConcepto.Text = ""
         TxtCliente.Text = ""

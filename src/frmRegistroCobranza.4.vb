@@ -60,7 +60,7 @@ Partial Public Class frmRegistroCobranza
                               Trim(Dr.Item("Concepto")),
                                Trim(Dr.Item("Poliza")),
                               Trim(Dr.Item("CPoliza")),
-                              Format(Dr.Item("Fum"), "dd/MM/yyyy hh:mm:ss"),
+                              Format(Dr.Item("Fum"), "dd/MM/yyyy HH:mm:ss"),
                                Trim(Dr.Item("id_Usuario")),
                                Trim(Dr.Item("RFC")),
                                Trim(Dr.Item("c_ClaveCancelacion")),
@@ -120,6 +120,7 @@ Partial Public Class frmRegistroCobranza
 FalloGrid:
         Me.Cursor = Cursors.Default
         Cmd = Nothing
+        If Not Dr Is Nothing Then Dr.Close()
         Dr = Nothing
         MsgBox(Err.Description, vbOKOnly, "Error ( RellenaGrid )")
     End Sub
@@ -149,7 +150,7 @@ FalloGrid:
     End Sub
     Private Sub cmdModificar_Click(sender As System.Object, e As System.EventArgs) Handles cmdModificar.Click
 
-        If Grid.Rows.Count < 1 Then
+        If Grid.Rows.Count < 1 OrElse Grid.Rows(Grid.CurrentCell.RowIndex).Cells("ColMovimiento").Value Is Nothing Then
             MsgBox("Selecciona Una Celda Valida e Intenta de Nuevo La Funcion", vbInformation, "Celda Invalida")
             Exit Sub
         End If
@@ -188,7 +189,7 @@ FalloGrid:
     End Sub
 
     Private Sub cmdConsultar_Click(sender As System.Object, e As System.EventArgs) Handles cmdConsultar.Click
-        If Grid.Rows.Count < 1 Then
+        If Grid.Rows.Count < 1 OrElse Grid.Rows(Grid.CurrentCell.RowIndex).Cells("ColMovimiento").Value Is Nothing Then
             MsgBox("Selecciona Una Celda Valida e Intenta de Nuevo La Funcion", vbInformation, "Celda Invalida")
             Exit Sub
         End If
@@ -272,8 +273,7 @@ FalloGrid:
                 .txtTabla.Text = "CLI_EdoCta"
                 .txtMovimiento.Text = MovimientoCob
                 .txtConcepto.Text = Grid.Rows(IndexRow).Cells("ColConcepto").Value
-                ' "hh" is a 12-hour clock with no AM/PM marker.
-                .txtFechaSolicitud.Text = Format(Date.Now, "dd/MM/yyyy hh:mm:ss")
+                .txtFechaSolicitud.Text = Format(Date.Now, "dd/MM/yyyy HH:mm:ss")
                 .BackColor = Color.Maroon
                 .Opacity = 0.9
                 .ShowDialog()
@@ -336,10 +336,9 @@ FalloEliminar:
                 TxtConcepto.Text = Dr.Item("Concepto").ToString.Trim
 
                 CboBancos.SelectedValue = Dr.Item("id_banco")
-                ' The dd/MM/yyyy round trip drops the time of day, and CDate reads the text back
-                ' in the current culture.
-                DpFecha.Value = CDate(Format(Dr.Item("Fecha"), "dd/MM/yyyy"))
-                dpFContable.Value = CDate(Format(Dr.Item("FechaPoliza"), "dd/MM/yyyy"))
+                ' Only the date part is kept; the time of day is dropped.
+                DpFecha.Value = CDate(Dr.Item("Fecha")).Date
+                dpFContable.Value = CDate(Dr.Item("FechaPoliza")).Date
                 Cuenta = Trim(Dr.Item("id_sucursal"))
                 cboSucursal.Text = Cuenta
                 txtMovimiento.Text = Trim(Dr.Item("Movimiento"))
@@ -399,6 +398,7 @@ FalloEliminar:
         Exit Function
 FalloTraerDatos:
         Cmd = Nothing
+        If Not Dr Is Nothing Then Dr.Close()
         Dr = Nothing
         TraerDatosMovimientoCobranza = False
         MsgBox(Err.Description, vbOKOnly, "Error ( TraerDatosMovimientoCobranza )")

@@ -119,7 +119,7 @@ ErrorTrae:
                     FormatNumber(LDreDatos("Cargo"), 2),
                     FormatNumber(LDreDatos("Abono"), 2),
                     Trim(LDreDatos("id_Usuario")),
-                    Format(LDreDatos("Fum"), "dd/MM/yyyy hh:mm:ss"))
+                    Format(LDreDatos("Fum"), "dd/MM/yyyy HH:mm:ss"))
 
 
                 If LDreDatos("Estatus").ToString.Trim.ToUpper = "ACTUALIZAD" Then
@@ -164,6 +164,7 @@ ErrorRe:
 
         cmmd = Nothing
 
+        If Not LDreDatos Is Nothing Then LDreDatos.Close()
         LDreDatos = Nothing
 
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenaGridDetalle )")
@@ -258,6 +259,7 @@ ErrorRe:
 
         cmmd = Nothing
 
+        If Not LDreDatos Is Nothing Then LDreDatos.Close()
         LDreDatos = Nothing
 
         MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( RellenaGridPoliza )")
@@ -323,12 +325,12 @@ ErrorRe:
         Dim Importe As Double
 
         If UCase(Trim(CboMoneda.SelectedValue)) <> "MXN" Then
-            Importe = TxtTotalDepositoDolares.Text
+            If TxtTotalDepositoDolares.Text.Trim.Length > 0 Then Importe = TxtTotalDepositoDolares.Text
         Else
-            Importe = TxtTotalDepositoPesos.Text
+            If TxtTotalDepositoPesos.Text.Trim.Length > 0 Then Importe = TxtTotalDepositoPesos.Text
         End If
-        ' Only zero is rejected. The amount comes from the dollar field when the currency is not
-        ' MXN, otherwise from the peso field, and both must hold numeric text to convert.
+        ' Only zero is rejected, and an empty field counts as zero. The amount comes from the
+        ' dollar field when the currency is not MXN, otherwise from the peso field.
         If Importe = 0 Then
             MsgBox("Debes especificar el monto del Registro de Cobranza", MsgBoxStyle.Critical, "Monto Incorrecto")
             Exit Sub

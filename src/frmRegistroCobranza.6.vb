@@ -185,7 +185,7 @@ Err1:
             ' The amount is formatted first, and CDbl then parses that currency text back.
             ' Example: 1,850.00 pesos at a rate of 18.50 gives 100.00 dollars.
             TxtTotalDepositoPesos.Text = FormatCurrency(TxtTotalDepositoPesos.Text)
-            TxtTotalDepositoDolares.Text = FormatCurrency(CDbl(TxtTotalDepositoPesos.Text) / CDbl(txtTipoCambio.Text))
+            If Val(txtTipoCambio.Text) <> 0 Then TxtTotalDepositoDolares.Text = FormatCurrency(CDbl(TxtTotalDepositoPesos.Text) / CDbl(txtTipoCambio.Text))
         End If
 
     End Sub
@@ -239,7 +239,7 @@ Err1:
             Exit Sub
         End If
 
-        If SP_Desaplicar_TesoCaptura(cveMovimientoApl.Trim, Numero) Then MsgBox("La aplicacion de saldos a sido aplicada satisfactoriamente ", vbInformation, "Actualizacion de Cotizacion")
+        If SP_Desaplicar_TesoCaptura(cveMovimientoApl.Trim, Numero) Then MsgBox("La aplicacion de saldos a sido cancelada satisfactoriamente ", vbInformation, "Actualizacion de Cotizacion")
 
         RellenaGridDetalle(txtMovimiento.Text.Trim)
         RellenaGridPoliza(lblPoliza.Text)
@@ -316,6 +316,7 @@ Err1:
 ErrorTraerDatosMovimientoCobranza:
 
         Cmd = Nothing
+        If Not dr Is Nothing Then dr.Close()
         dr = Nothing
         ActualizaDatosMovimientoCobranza = False
 
@@ -325,7 +326,7 @@ ErrorTraerDatosMovimientoCobranza:
 
     Private Sub CmdReporte_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CmdReporte.Click
         Dim FrmDR As FrmReporte
-        If Grid.Rows.Count < 1 Then
+        If Grid.Rows.Count < 1 OrElse Grid.Rows(Grid.CurrentCell.RowIndex).Cells("ColMovimiento").Value Is Nothing Then
             MsgBox("Selecciona Una Celda Valida e Intenta de Nuevo La Funcion", MsgBoxStyle.Information, "Celda Invalida")
             Exit Sub
         End If
@@ -396,6 +397,7 @@ ErrorTraerDatosMovimientoCobranza:
         Dim dr As SqlDataReader
         Dim iRegistrosTotales As Integer
         Dim iRowCont As Integer
+        On Error GoTo ErrorGeneraReportePolizaCob
         GeneraReportePolizaCob = False
 
         Me.Cursor = Cursors.WaitCursor
@@ -454,6 +456,12 @@ ErrorTraerDatosMovimientoCobranza:
         Cmd = Nothing
 
         Me.Cursor = Cursors.Default
+        Exit Function
+
+ErrorGeneraReportePolizaCob:
+        If Not dr Is Nothing Then dr.Close()
+        Me.Cursor = Cursors.Default
+        MsgBox(Err.Description, MsgBoxStyle.OkOnly, "Error ( GeneraReportePolizaCob )")
 
     End Function
 
@@ -466,7 +474,7 @@ ErrorTraerDatosMovimientoCobranza:
         If TxtTotalDepositoDolares.Text.Trim.Length > 0 Then
             TxtTotalDepositoDolares.Text = FormatCurrency(TxtTotalDepositoDolares.Text)
             ' Dollars times exchange rate, for example 100.00 x 18.50 = 1,850.00 pesos.
-            TxtTotalDepositoPesos.Text = FormatCurrency(CDbl(TxtTotalDepositoDolares.Text) * CDbl(txtTipoCambio.Text))
+            If Val(txtTipoCambio.Text) <> 0 Then TxtTotalDepositoPesos.Text = FormatCurrency(CDbl(TxtTotalDepositoDolares.Text) * CDbl(txtTipoCambio.Text))
             GridPoliza.DataSource = dtResumenPoliza
         End If
 
@@ -475,11 +483,11 @@ ErrorTraerDatosMovimientoCobranza:
     Private Sub txtTipoCambio_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtTipoCambio.LostFocus
 
         ' Recalculates the currency that was not entered, based on the selected currency. It only
-        ' does so when the entered amount is above zero.
+        ' does so when the entered amount is above zero and an exchange rate is given.
         If UCase(Trim(CboMoneda.Text)) = "DOLARES" Then
-            If CDbl(TxtTotalDepositoDolares.Text) > 0 Then TxtTotalDepositoPesos.Text = FormatCurrency(CDbl(TxtTotalDepositoDolares.Text) * CDbl(txtTipoCambio.Text))
+            If TxtTotalDepositoDolares.Text.Trim.Length > 0 AndAlso CDbl(TxtTotalDepositoDolares.Text) > 0 AndAlso Val(txtTipoCambio.Text) <> 0 Then TxtTotalDepositoPesos.Text = FormatCurrency(CDbl(TxtTotalDepositoDolares.Text) * CDbl(txtTipoCambio.Text))
         Else
-            If CDbl(TxtTotalDepositoPesos.Text) > 0 Then TxtTotalDepositoDolares.Text = FormatCurrency(CDbl(TxtTotalDepositoPesos.Text) / CDbl(txtTipoCambio.Text))
+            If TxtTotalDepositoPesos.Text.Trim.Length > 0 AndAlso CDbl(TxtTotalDepositoPesos.Text) > 0 AndAlso Val(txtTipoCambio.Text) <> 0 Then TxtTotalDepositoDolares.Text = FormatCurrency(CDbl(TxtTotalDepositoPesos.Text) / CDbl(txtTipoCambio.Text))
         End If
 
     End Sub
@@ -502,7 +510,7 @@ ErrorTraerDatosMovimientoCobranza:
 
 
         Dim iDatagridRow As Integer = Grid.CurrentRow.Index
-        If iDatagridRow < 0 Then Exit Sub
+        If iDatagridRow < 0 OrElse Grid.Rows(iDatagridRow).Cells("ColMovimiento").Value Is Nothing Then Exit Sub
         IdMovimiento = Grid.Rows.Item(iDatagridRow).Cells.Item("ColMovimiento").Value.ToString.Trim
         Dim IdCliente As String = Grid.Rows.Item(iDatagridRow).Cells.Item("ColId_Cliente").Value.ToString.Trim
 
@@ -545,7 +553,7 @@ ErrorTraerDatosMovimientoCobranza:
         Dim AcuseCANC As String = ""
         Dim IdMovimiento As String
         Dim iDatagridRow As Integer = Grid.CurrentRow.Index
-        If iDatagridRow < 0 Then Exit Sub
+        If iDatagridRow < 0 OrElse Grid.Rows(iDatagridRow).Cells("ColMovimiento").Value Is Nothing Then Exit Sub
 
         IdMovimiento = Grid.Rows.Item(iDatagridRow).Cells.Item("ColMovimiento").Value.ToString.Trim
         Dim IdCliente As String = Grid.Rows.Item(iDatagridRow).Cells.Item("ColId_Cliente").Value.ToString.Trim
@@ -607,7 +615,7 @@ ErrorTraerDatosMovimientoCobranza:
     ''' </summary>
     Private Sub BtnXML_Click(sender As Object, e As EventArgs) Handles BtnXML.Click
         Dim iDatagridRow As Integer = Grid.CurrentRow.Index
-        If iDatagridRow < 0 Then Exit Sub
+        If iDatagridRow < 0 OrElse Grid.Rows(iDatagridRow).Cells("ColMovimiento").Value Is Nothing Then Exit Sub
 
         Dim Poliza, IdCliente As String
         Dim xmls As String

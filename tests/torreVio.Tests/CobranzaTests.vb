@@ -181,6 +181,9 @@ Public Class CobranzaTests
             Assert.Contains(Rechazos(i), Mensajes.Last)
             Llenar(i)()
         Next
+        F.TxtTotalDepositoPesos.Text = ""
+        Clic("CmdAceptar")
+        Assert.Contains("monto del Registro", Mensajes.Last)
         Assert.Equal("", F.txtMovimiento.Text)
     End Sub
 
@@ -254,6 +257,7 @@ Public Class CobranzaTests
 
         F.GridAplicaciones.CurrentCell = F.GridAplicaciones.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("Documento").Value) = Factura1).Cells(0)
         Clic("btnDesaplicar")
+        Assert.Contains("cancelada satisfactoriamente", Mensajes.Last)
         Assert.Equal(400D, CDec(F.TxtImporteAplicado.Text))
         Assert.Equal(600D, CDec(Escalar("SELECT Saldo FROM CLI_EdoCta WHERE Cve_Documento = @p0", Factura1)))
         Dim Cancelada = F.GridAplicaciones.Rows.Cast(Of DataGridViewRow).First(Function(r) CStr(r.Cells("Estatus").Value) = "CANCELADO")
@@ -372,6 +376,64 @@ Public Class CobranzaTests
         Finally
             Ejecutar("DELETE FROM UsuariosAcciones WHERE Id_Usuario = @p0", Glb_Usuario)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub FilaDeTotalYDatosNulosNoTumbanLaPantalla()
+        Dim SinVence = Factura(300)
+        Ejecutar("UPDATE CLI_EdoCta SET FechaVence = NULL WHERE Cve_Documento = @p0", SinVence)
+        Dim Movimiento = Pago(500)
+        Ejecutar("INSERT INTO CliAplicacion (Cve_Movimiento, Numero, Id_Empresa, Cve_Documento, Cve_Aplico, Fecha_Documento, Abono) VALUES (@p0, 1, '1', @p1, @p0, getdate(), 300)", Movimiento, SinVence)
+        F.RellenaGrid()
+        F.Grid.CurrentCell = F.Grid.Rows(F.Grid.Rows.Count - 1).Cells("ColMovimiento")
+        For Each Accion In {"cmdModificar", "cmdConsultar", "CmdReporte", "cmdEnviarEmailContactos"}
+            Clic(Accion)
+            Assert.Contains("Selecciona Una Celda Valida", Mensajes.Last)
+        Next
+        For Each Accion In {"btnTimbrar", "btnCancelaTimbre", "BtnXML"}
+            Clic(Accion)
+        Next
+        'an application to an invoice with no due date: its voucher lines still load
+        Fila(Movimiento)
+        Clic("cmdConsultar")
+        Assert.Equal(2, F.GridPoliza.Rows.Count)
+        'null amounts and dates fail the reads, which leave the shared connection free
+        Ejecutar("UPDATE CLI_EdoCta SET Total_Ext = NULL, FechaPoliza = NULL WHERE Cve_Documento = @p0", Movimiento)
+        Assert.False(F.ActualizaDatosMovimientoCobranza(Movimiento))
+        Clic("cmdConsultar")
+        F.RellenaGrid()
+        Assert.Equal(500D, CDec(Pagos("Total", Movimiento)))
+    End Sub
+
+    <Fact>
+    Public Sub FechasYHorasDelPagoSinAmbiguedad()
+        Dim Movimiento = Pago(500)
+        Ejecutar("UPDATE CLI_EdoCta SET Fecha = '2026-03-05 14:05:09', FechaPoliza = '2026-03-05', Fum = '2026-03-05 14:05:09' WHERE Cve_Documento = @p0", Movimiento)
+        Ejecutar("INSERT INTO CliAplicacion (Cve_Movimiento, Numero, Id_Empresa, Cve_Documento, Cve_Aplico, Fecha_Documento, Abono, Fum) VALUES (@p0, 1, '1', @p1, @p0, getdate(), 300, '2026-03-05 14:05:09')", Movimiento, Factura(300))
+        F.DpFechaIni.Value = #3/1/2026#
+        Assert.Equal("05/03/2026 14:05:09", F.Grid.Rows(Fila(Movimiento)).Cells("ColFum").Value)
+        Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("en-US")
+        Try
+            Clic("cmdConsultar")
+            Assert.Equal(#3/5/2026#, F.DpFecha.Value)
+            Assert.Equal("05/03/2026 14:05:09", F.GridAplicaciones.Rows(0).Cells("ColFum").Value)
+            Clic("CmdCancela")
+            Clic("cmdNuevo")
+            Assert.Equal(Date.Today, F.DpFecha.Value)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = New CultureInfo("es-MX")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ImportesSinTipoDeCambio()
+        Clic("cmdNuevo")
+        F.CboMoneda.SelectedValue = "USD"
+        Llamar(F, "txtTipoCambio_LostFocus", F, EventArgs.Empty)
+        F.txtTipoCambio.Text = ""
+        F.TxtTotalDepositoPesos.Text = "100"
+        Llamar(F, "TxtTotalDeposito_LostFocus", F, EventArgs.Empty)
+        Assert.Equal("", F.TxtTotalDepositoDolares.Text)
     End Sub
 
     <Fact>
