@@ -247,6 +247,16 @@ Public Class ConciliacionTests
             Assert.Equal(4, f.Grid.Rows.Count)
             Assert.Equal({"1", "100.00", "1", "20.00", "1", "100.00", "1", "20.00"},
                          {f.Txt_NumCargosL.Text, f.Txt_CargosL.Text, f.Txt_NumAbonosL.Text, f.Txt_AbonosL.Text, f.Txt_NumCargosB.Text, f.Txt_CargosB.Text, f.Txt_NumAbonosB.Text, f.Txt_AbonosB.Text})
+            ' Binding raises one event for all the rows, as .NET does
+            Llamar(f, "Grid_RowsAdded", f.Grid, New DataGridViewRowsAddedEventArgs(0, 4))
+            Assert.All(f.Grid.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.Equal(Color.LightCoral, r.Cells("ColCargo").Style.BackColor))
+
+            ' A name too long to be saved: only the error is shown
+            Dim Avisos = Mensajes.Count
+            AlPedirArchivo(Path.Combine(Path.GetTempPath(), New String("x"c, 300) & ".xls"))
+            Llamar(f, "BtnExporta_a_Excel_Click", Nothing, EventArgs.Empty)
+            Assert.DoesNotContain("El documento fue exportado correctamente.", Mensajes)
+            Assert.Equal(Avisos + 1, Mensajes.Count)
 
             Dim Ruta = Path.Combine(Path.GetTempPath(), "movconc" & Guid.NewGuid().ToString("N") & ".xls")
             AlPedirArchivo(Ruta)
@@ -291,34 +301,5 @@ Public Class ConciliacionTests
         Llamar(f, "Cmd_Conciliar_Click", Nothing, EventArgs.Empty)
         Assert.Equal(0, CInt(Escalar("SELECT COUNT(*) FROM TesMovLibros WHERE Id_Cuenta = 58 AND Folio_Conc <> '-'")))
         f.Close()
-    End Sub
-
-    <Fact>
-    Public Sub MovConciliadosPintaCadaRenglonYSoloAvisaLoGuardado()
-        Cuenta(59)
-        Mov("TesMovLibros", 59, "L1", 5, 100, 0, Folio:="5901")
-        Mov("TesMovBancos", 59, "B1", 6, 100, 0, Folio:="5901")
-        Mov("TesMovLibros", 59, "L2", 5, 0, 20, Folio:="5902")
-        Dim Cultura = Threading.Thread.CurrentThread.CurrentCulture
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-MX")
-        Try
-            Dim f As New frmMovConciliados
-            f.Show()
-            Esperar()
-            f.CboCuentaConsulta.SelectedValue = 59
-            Llamar(f, "CmdRefrescar_Click", Nothing, EventArgs.Empty)
-            ' Binding raises one event for all the rows, as .NET does
-            Llamar(f, "Grid_RowsAdded", f.Grid, New DataGridViewRowsAddedEventArgs(0, 3))
-            Assert.All(f.Grid.Rows.Cast(Of DataGridViewRow), Sub(r) Assert.Equal(Color.LightCoral, r.Cells("ColCargo").Style.BackColor))
-
-            ' A name too long to be saved: only the error is shown
-            AlPedirArchivo(Path.Combine(Path.GetTempPath(), New String("x"c, 300) & ".xls"))
-            Llamar(f, "BtnExporta_a_Excel_Click", Nothing, EventArgs.Empty)
-            Assert.DoesNotContain("El documento fue exportado correctamente.", Mensajes)
-            Assert.Single(Mensajes)
-            f.Close()
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = Cultura
-        End Try
     End Sub
 End Class
