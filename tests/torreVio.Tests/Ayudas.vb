@@ -87,6 +87,14 @@ Public Module Ayudas
                          End Sub, "DialogForm")
     End Sub
 
+    ''' <summary>Answers the next open or save file dialog with Cancel once it has settled.</summary>
+    Public Sub AlCancelarArchivo()
+        AlAbrir(Of Form)(Sub(d)
+                             Esperar(400)
+                             d.Controls.OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick()
+                         End Sub, "DialogForm")
+    End Sub
+
     ''' <summary>Lets pending window messages run (Load, Shown, timers).</summary>
     Public Sub Esperar(Optional ByVal Milisegundos As Integer = 100)
         Dim Fin As Date = Now.AddMilliseconds(Milisegundos)

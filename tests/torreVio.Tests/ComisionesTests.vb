@@ -146,10 +146,7 @@ Public Class ComisionesTests
         Dim f = Abrir()
         For Each Importa In {New With {.Tab = 3, .Boton = f.btnF_Importar}, New With {.Tab = 4, .Boton = f.Button1}}
             Llamar(f, "CambioTab", Importa.Tab)
-            AlAbrir(Of Form)(Sub(d)
-                                 Esperar(400)
-                                 d.Controls.OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick()
-                             End Sub, "DialogForm")
+            AlCancelarArchivo()
             Importa.Boton.PerformClick()
         Next
         Assert.DoesNotContain(Mensajes, Function(m) m.StartsWith("Se han cargado"))

@@ -319,10 +319,7 @@ Public Class PolizasRebatesTests
             Assert.Equal(Cursors.Default, f.Cursor)
 
             Llamar(f, "btnDetalle_Click", Nothing, EventArgs.Empty)
-            AlAbrir(Of Form)(Sub(d)
-                                 Esperar(400)
-                                 d.Controls.Cast(Of Control).OfType(Of Button).First(Function(b) b.Text = "Cancel").PerformClick()
-                             End Sub, "DialogForm")
+            AlCancelarArchivo()
             Llamar(f, "btnExportarExcel_Click", Nothing, EventArgs.Empty)
             Assert.Single(Dialogos.Mensajes)
         End Using
