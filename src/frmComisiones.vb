@@ -240,9 +240,9 @@ Public Class frmComisiones
             .ShowDialog()
         End With
         ' When the dialog is cancelled FileName is empty, so no workbook is opened.
-        If archivo.FileName.ToString() <> "" Then
+        If archivo.FileName <> "" Then
             BackgroundWorker1.RunWorkerAsync()
-            Dim path As String = archivo.FileName.ToString()
+            Dim path As String = archivo.FileName
             Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
             Dim libro As Integer = 0
             Dim fila As Integer = 2
@@ -420,9 +420,9 @@ errores:
             .Title = "Open File"
             .ShowDialog()
         End With
-        If archivo.FileName.ToString() <> "" Then
+        If archivo.FileName <> "" Then
             BackgroundWorker1.RunWorkerAsync()
-            Dim path As String = archivo.FileName.ToString()
+            Dim path As String = archivo.FileName
             Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
             Dim libro As Integer = 0
             Dim fila As Integer = 2
