@@ -338,7 +338,7 @@ errores:
     ''' busy and the next RunWorkerAsync raises.
     ''' </summary>
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As DoWorkEventArgs) Handles BackgroundWorker1.DoWork
-        Control.CheckForIllegalCrossThreadCalls = 0
+        Control.CheckForIllegalCrossThreadCalls = False
 
         _modalInicio.ShowDialog()
     End Sub
@@ -346,7 +346,7 @@ errores:
     Private Sub BackgroundWorker1_ProgressChanged(sender As Object, e As ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
         ' Only 100 closes the modal; other percentages are ignored.
         If e.ProgressPercentage = 100 Then
-            Control.CheckForIllegalCrossThreadCalls = 0
+            Control.CheckForIllegalCrossThreadCalls = False
             _modalInicio.Close()
         End If
 
