@@ -231,7 +231,6 @@ Public Class frmComisiones
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         On Error GoTo errores
         Dim archivo As OpenFileDialog = New OpenFileDialog()
-        Dim sArchivo = ""
         Dim oExcel As Microsoft.Office.Interop.Excel.Application
         Dim oBook As Microsoft.Office.Interop.Excel.Workbook
         With archivo
@@ -412,7 +411,6 @@ errores:
     Private Sub btnF_Importar_Click(sender As Object, e As EventArgs) Handles btnF_Importar.Click
         On Error GoTo errores
         Dim archivo As OpenFileDialog = New OpenFileDialog()
-        Dim sArchivo = ""
         Dim oExcel As Microsoft.Office.Interop.Excel.Application
         Dim oBook As Microsoft.Office.Interop.Excel.Workbook
         With archivo
