@@ -243,7 +243,7 @@ Public Class frmComisiones
             BackgroundWorker1.RunWorkerAsync()
             Dim path As String = archivo.FileName
             Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
-            Dim libro As Integer = 0
+            Dim lecturasVacias As Integer = 0
             Dim fila As Integer = 2
 
             oExcel = New Microsoft.Office.Interop.Excel.Application
@@ -258,9 +258,9 @@ Public Class frmComisiones
             ' first row whose column 2 is empty. Only columns 1 to 5 are read, filling Empresa
             ' through Objetivos Litros; Real and Alcance stay empty until the targets are saved
             ' and reloaded.
-            While libro <= 3
+            While lecturasVacias <= 3
                 If Len(Trim(oSheet.Cells(fila, 2).Value)) = 0 Then
-                    libro = libro + 1
+                    lecturasVacias = lecturasVacias + 1
                 Else
                     dgv_ObjetivosVendedor.Rows.Add(Trim(oSheet.Cells(fila, 1).Value), Trim(oSheet.Cells(fila, 2).Value), Trim(oSheet.Cells(fila, 3).Value), Trim(oSheet.Cells(fila, 4).Value), Trim(oSheet.Cells(fila, 5).Value))
                     fila = fila + 1
@@ -422,7 +422,7 @@ errores:
             BackgroundWorker1.RunWorkerAsync()
             Dim path As String = archivo.FileName
             Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
-            Dim libro As Integer = 0
+            Dim lecturasVacias As Integer = 0
             Dim fila As Integer = 2
 
             oExcel = New Microsoft.Office.Interop.Excel.Application
@@ -434,9 +434,9 @@ errores:
             ' The row counter only moves forward on a non-blank cell, so all four blank checks
             ' land on the same row. Reading therefore stops at the first row from row 2 down whose
             ' column 2 is empty; later rows are never read.
-            While libro <= 3
+            While lecturasVacias <= 3
                 If Len(Trim(oSheet.Cells(fila, 2).Value)) = 0 Then
-                    libro = libro + 1
+                    lecturasVacias = lecturasVacias + 1
                 Else
                     Select Case opc
                         Case 1
