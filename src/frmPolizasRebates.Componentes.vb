@@ -1,5 +1,5 @@
 ''' <summary>
-''' Controls of frmPolizasRebates (declared in its designer files and in frmPolizasRebates.3.vb):
+''' Controls of frmPolizasRebates (declared in its designer files and in frmPolizasRebates.Tablas.vb):
 ''' the action bar and the three tab pages, all in SSTAB at load (ResetTABS takes them off and
 ''' back). Grid columns follow the order of each Rows.Add and the names of the bound tables; their
 ''' names are spelt as FormateaGrid looks them up (Mono compares column names case-sensitively).
