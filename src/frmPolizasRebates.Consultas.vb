@@ -124,25 +124,25 @@ Partial Public Class frmPolizasRebates
 
                 ' Rows.Count - 1 is taken as the row just added; this holds only while the grid
                 ' has no new-row placeholder at the end.
-                If Trim(rs("Estatus")).ToString.ToUpper = "CAPTURA" Then
+                If Trim(rs("Estatus")).ToUpper = "CAPTURA" Then
                     Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).DefaultCellStyle.BackColor = Color.WhiteSmoke
                     Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.Black
                     Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).Cells("ColREstatus").Style.BackColor = Color.DarkGray
                     Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).Cells("ColREstatus").Style.ForeColor = Color.White
                 Else
-                    If Trim(rs("Estatus")).ToString.ToUpper = "AUTORIZADO" Then
+                    If Trim(rs("Estatus")).ToUpper = "AUTORIZADO" Then
                         Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).DefaultCellStyle.BackColor = Color.LightYellow
                         Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.Black
                         Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).Cells("ColREstatus").Style.BackColor = Color.LightGreen
                         Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).Cells("ColREstatus").Style.ForeColor = Color.DarkGreen
                     Else
-                        If Trim(rs("Estatus")).ToString.ToUpper = "FINALIZADO" Then
+                        If Trim(rs("Estatus")).ToUpper = "FINALIZADO" Then
                             Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).DefaultCellStyle.BackColor = Color.White
                             Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.Black
                             Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).Cells("ColREstatus").Style.BackColor = Color.White
                             Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).Cells("ColREstatus").Style.ForeColor = Color.Navy
                         Else
-                            If Trim(rs("Estatus")).ToString.ToUpper = "CANCELADO" Then
+                            If Trim(rs("Estatus")).ToUpper = "CANCELADO" Then
                                 Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).DefaultCellStyle.BackColor = Color.Maroon
                                 Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.White
                                 Me.dgvRebates.Rows(Me.dgvRebates.Rows.Count - 1).Cells("ColREstatus").Style.BackColor = Color.White
@@ -441,15 +441,14 @@ ErrRellenaAplicaRebate:
         On Error GoTo ErrDescargarXML_NCR
         Dim cmd2 As SqlCommand = Nothing
         cmd2 = New SqlCommand("rbt.spr_GetXML_NCR", Glb_cnnServer())
-        ' 4 is CommandType.StoredProcedure.
-        cmd2.CommandType = 4 ' storeprocedure
+        cmd2.CommandType = CommandType.StoredProcedure ' storeprocedure
 
         cmd2.Parameters.Add("@NumeroContrato", SqlDbType.NVarChar, 25)
-        cmd2.Parameters("@NumeroContrato").Value = CStr(NumeroContrato)
+        cmd2.Parameters("@NumeroContrato").Value = NumeroContrato
         cmd2.Parameters("@NumeroContrato").Direction = ParameterDirection.Input
 
         cmd2.Parameters.Add("@UUID", SqlDbType.NVarChar, 50)
-        cmd2.Parameters("@UUID").Value = CStr(UUID)
+        cmd2.Parameters("@UUID").Value = UUID
         cmd2.Parameters("@UUID").Direction = ParameterDirection.Input
 
         ' Size -1 maps to nvarchar(max), so the whole XML fits in the output parameter.
@@ -538,7 +537,7 @@ ErrDescargarXML_NCR:
             swSQL += " and R.Periodo = @Periodo"
         End If
 
-        If cmbSucursales.Text <> CStr("TODAS") Then
+        If cmbSucursales.Text <> "TODAS" Then
             swSQL += " And F.id_sucursal = @id_sucursal"
         End If
 
@@ -556,7 +555,7 @@ ErrDescargarXML_NCR:
         If Len(Trim(cmbperiodofactura.Text)) > 0 Then
             cmd.Parameters.AddWithValue("@Periodo", cmbperiodofactura.Text)
         End If
-        If cmbSucursales.Text <> CStr("TODAS") Then
+        If cmbSucursales.Text <> "TODAS" Then
             cmd.Parameters.AddWithValue("@id_sucursal", QuitaCaracterACadena(cmbSucursales.Text))
         End If
         Dim rs As SqlDataReader
@@ -581,7 +580,7 @@ ErrDescargarXML_NCR:
                                     rs("Periodo")
                                     )
                 ' "NO IMG" comes from the CASE in the query; keep both texts the same.
-                If Trim(rs("AccionIMG")).ToString.ToUpper = "NO IMG" Then
+                If Trim(rs("AccionIMG")).ToUpper = "NO IMG" Then
                     ' As in the contract grid, Rows.Count - 1 is taken as the row just added.
                     Me.dgvFacturasFirmadas.Rows(Me.dgvFacturasFirmadas.Rows.Count - 1).DefaultCellStyle.BackColor = Color.WhiteSmoke
                     Me.dgvFacturasFirmadas.Rows(Me.dgvFacturasFirmadas.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.Red
