@@ -83,7 +83,7 @@ Public Class frmMovConciliados
 
         Exit Sub
 L0:
-        MsgBox(Err.Description, 16, "Error ( FormateaGrid )")
+        MsgBox(Err.Description, MsgBoxStyle.Critical, "Error ( FormateaGrid )")
     End Sub
 
     Private Function EstableceSql2() As String
@@ -233,7 +233,6 @@ L0:
 
         Me.Cursor = Cursors.WaitCursor
 
-        Dim cCadSQL As String
         Dim cmdBusca As SqlCommand
         Dim drdBusca As SqlDataReader
         Dim xTotCargosLibros As Long
@@ -249,9 +248,7 @@ L0:
         Dim xTotAbonosBancos1 As Decimal
 
 
-        cCadSQL = EstableceSql2()
-
-        cmdBusca = New SqlCommand(cCadSQL, Glb_cnnServer)
+        cmdBusca = New SqlCommand(EstableceSql2(), Glb_cnnServer)
         cmdBusca.Parameters.AddWithValue("@id_cuenta", id_Cuenta)
         cmdBusca.Parameters.AddWithValue("@id_empresa", Glb_Id_Empresa & "")
         ' @folio is always added, even when the query has no folio filter. SqlClient accepts
@@ -267,7 +264,7 @@ L0:
         ' With no rows the message appears, the table stays empty, and every count and total shows
         ' 0.
         If Not (drdBusca.HasRows) Then
-            MsgBox("No se encontraron movimientos bajo la selección especificada.", 64, Text)
+            MsgBox("No se encontraron movimientos bajo la selección especificada.", MsgBoxStyle.Information, Text)
         Else
             While drdBusca.Read
 
@@ -376,7 +373,7 @@ L0:
     Private Sub CboCuentaConsulta_LostFocus(sender As Object, e As EventArgs) Handles CboCuentaConsulta.LostFocus
         id_Cuenta = Mid(Trim(CboCuentaConsulta.Text), 1, 4)
         If Len(Trim(id_Cuenta)) = 0 Then
-            MsgBox("Debe especificar el número de cuenta o seleccionar la cuenta.", 16, Text)
+            MsgBox("Debe especificar el número de cuenta o seleccionar la cuenta.", MsgBoxStyle.Critical, Text)
             CboCuentaConsulta.Focus()
             Exit Sub
         End If
@@ -395,7 +392,7 @@ L0:
         If Not (rs.HasRows) Then
             rs.Close()
             rs = Nothing
-            MsgBox("La Cuenta especificada " & id_Cuenta & " no existe.", 16, Text)
+            MsgBox("La Cuenta especificada " & id_Cuenta & " no existe.", MsgBoxStyle.Critical, Text)
             CboCuentaConsulta.Focus()
         Else
 
@@ -425,7 +422,7 @@ L0:
             If Not (rs.HasRows) Then
                 rs.Close()
                 rs = Nothing
-                MsgBox("El Usuario '" & Trim(Glb_Usuario) & "' no tiene acceso a la Cuenta especificada " & Trim(id_Cuenta) & " no existe.", 16, Text)
+                MsgBox("El Usuario '" & Trim(Glb_Usuario) & "' no tiene acceso a la Cuenta especificada " & Trim(id_Cuenta) & " no existe.", MsgBoxStyle.Critical, Text)
                 CboCuentaConsulta.Focus()
             Else
                 rs.Close()
@@ -443,7 +440,7 @@ L0:
         ' txtSelecFolio is hidden and filled only by a grid click, so after every refresh a row
         ' must be clicked again.
         If Len(Trim(txtSelecFolio.Text)) = 0 Then
-            MsgBox("Debe seleccionar un movimiento a desconciliar, haciendo clic en el renglón deseado.", 16, Text)
+            MsgBox("Debe seleccionar un movimiento a desconciliar, haciendo clic en el renglón deseado.", MsgBoxStyle.Critical, Text)
             Exit Sub
         End If
         If MsgBox("Desea desconciliar éste movimiento con Folio de Conciliacion  '" & Trim(txtSelecFolio.Text) & "' ?", vbYesNo, "Desconciliar") = vbNo Then
@@ -456,7 +453,7 @@ L0:
         End If
 
         Me.Cursor = Cursors.Default
-        MsgBox("Movimiento Desconciliado", 64, Text)
+        MsgBox("Movimiento Desconciliado", MsgBoxStyle.Information, Text)
         ' Reloading also clears txtSelecFolio, so the same folio cannot be undone twice without a
         ' new click.
         Rellena_Grid()
