@@ -840,9 +840,9 @@ salida:
             Exit Sub
         End If
 
-        If MsgBox("Deseas que el sistema realice el amarre de forma automatica " & Chr(13) +
-                  "de los movimientos en libros listos para la conciliacion ?" & Chr(13) +
-                  "Los movimientos seleccionados manualmente se resetearan" + Chr(13) +
+        If MsgBox("Deseas que el sistema realice el amarre de forma automatica " & vbCr +
+                  "de los movimientos en libros listos para la conciliacion ?" & vbCr +
+                  "Los movimientos seleccionados manualmente se resetearan" + vbCr +
                   "en las tablas para ser seleccionados automaticamente",
                   MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Confirmar amarre automatico de Movimientos a Conciliar") = MsgBoxResult.Yes Then
 
@@ -985,9 +985,9 @@ salida:
             Exit Sub
         End If
 
-        If MsgBox("Deseas que el sistema realice el amarre de forma automatica " & Chr(13) +
-                  "de los movimientos en libros listos para la conciliacion ?" & Chr(13) +
-                  "Los movimientos seleccionados manualmente se resetearan" + Chr(13) +
+        If MsgBox("Deseas que el sistema realice el amarre de forma automatica " & vbCr +
+                  "de los movimientos en libros listos para la conciliacion ?" & vbCr +
+                  "Los movimientos seleccionados manualmente se resetearan" + vbCr +
                   "en las tablas para ser seleccionados automaticamente",
                   MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Confirmar amarre automatico de Movimientos a Conciliar") = MsgBoxResult.Yes Then
 
