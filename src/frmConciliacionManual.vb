@@ -825,7 +825,7 @@ salida:
         Dim vEstadoBancos As String
 
         Dim vLibrosConciliado As String
-        Dim vBancosClave As String
+        Dim vLibrosClave As String
 
         ' Sorting both grids by date first fixes which candidate is found first.
         GridLibros.Sort(ColFechaLibros, System.ComponentModel.ListSortDirection.Descending)
@@ -868,7 +868,7 @@ salida:
             vEstadoBancos = ""
 
             vLibrosConciliado = ""
-            vBancosClave = ""
+            vLibrosClave = ""
 
         Else
             Exit Sub
@@ -881,7 +881,7 @@ salida:
 
             If vEstadoLibros = "SI" Or vEstadoLibros = "YA" Then
             Else
-                vBancosClave = Trim(GridLibros.Rows(vItemLibros).Cells.Item("ColClaveLibros").Value.ToString())
+                vLibrosClave = Trim(GridLibros.Rows(vItemLibros).Cells.Item("ColClaveLibros").Value.ToString())
                 vCargos = Trim(GridLibros.Rows(vItemLibros).Cells.Item("ColCargoLibros").Value.ToString())
                 vAbonos = Trim(GridLibros.Rows(vItemLibros).Cells.Item("ColAbonoLibros").Value.ToString())
                 vPoliza = Trim(GridLibros.Rows(vItemLibros).Cells.Item("ColPolizaLibros").Value.ToString())
