@@ -825,7 +825,7 @@ salida:
         Dim vEstadoBancos As String
 
         Dim vLibrosConciliado As String
-        Dim vBancosClave As String
+        Dim vLibrosClave As String
 
         ' Sorting both grids by date first fixes which candidate is found first.
         GridLibros.Sort(ColFechaLibros, System.ComponentModel.ListSortDirection.Descending)
@@ -840,9 +840,9 @@ salida:
             Exit Sub
         End If
 
-        If MsgBox("Deseas que el sistema realice el amarre de forma automatica " & Chr(13) +
-                  "de los movimientos en libros listos para la conciliacion ?" & Chr(13) +
-                  "Los movimientos seleccionados manualmente se resetearan" + Chr(13) +
+        If MsgBox("Deseas que el sistema realice el amarre de forma automatica " & vbCr +
+                  "de los movimientos en libros listos para la conciliacion ?" & vbCr +
+                  "Los movimientos seleccionados manualmente se resetearan" + vbCr +
                   "en las tablas para ser seleccionados automaticamente",
                   MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Confirmar amarre automatico de Movimientos a Conciliar") = MsgBoxResult.Yes Then
 
@@ -868,7 +868,7 @@ salida:
             vEstadoBancos = ""
 
             vLibrosConciliado = ""
-            vBancosClave = ""
+            vLibrosClave = ""
 
         Else
             Exit Sub
@@ -881,7 +881,7 @@ salida:
 
             If vEstadoLibros = "SI" Or vEstadoLibros = "YA" Then
             Else
-                vBancosClave = Trim(GridLibros.Rows(vItemLibros).Cells.Item("ColClaveLibros").Value.ToString())
+                vLibrosClave = Trim(GridLibros.Rows(vItemLibros).Cells.Item("ColClaveLibros").Value.ToString())
                 vCargos = Trim(GridLibros.Rows(vItemLibros).Cells.Item("ColCargoLibros").Value.ToString())
                 vAbonos = Trim(GridLibros.Rows(vItemLibros).Cells.Item("ColAbonoLibros").Value.ToString())
                 vPoliza = Trim(GridLibros.Rows(vItemLibros).Cells.Item("ColPolizaLibros").Value.ToString())
@@ -985,9 +985,9 @@ salida:
             Exit Sub
         End If
 
-        If MsgBox("Deseas que el sistema realice el amarre de forma automatica " & Chr(13) +
-                  "de los movimientos en libros listos para la conciliacion ?" & Chr(13) +
-                  "Los movimientos seleccionados manualmente se resetearan" + Chr(13) +
+        If MsgBox("Deseas que el sistema realice el amarre de forma automatica " & vbCr +
+                  "de los movimientos en libros listos para la conciliacion ?" & vbCr +
+                  "Los movimientos seleccionados manualmente se resetearan" + vbCr +
                   "en las tablas para ser seleccionados automaticamente",
                   MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Confirmar amarre automatico de Movimientos a Conciliar") = MsgBoxResult.Yes Then
 
