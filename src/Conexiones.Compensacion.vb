@@ -77,8 +77,7 @@ Partial Module Conexiones
             " '' AS referencia, A.Concepto AS concepto FROM AsistentesPolizas A LEFT JOIN CtaBancos B ON B.Id_Cuenta = @p2" &
             " LEFT JOIN CuentasCtb C ON C.Id_Empresa = A.Id_Empresa AND C.Id_CuentaCtb = " & Cta &
             " WHERE A.Id_Empresa = @p0 AND A.Asistente = @p1 ORDER BY A.Renglon"
-        Dim Dt As DataTable = LeerTablaComp(Sql, Glb_Id_Empresa, Asistente, Cuenta, Importe)
-        Return Dt
+        Return LeerTablaComp(Sql, Glb_Id_Empresa, Asistente, Cuenta, Importe)
     End Function
 
     ''' <summary>
