@@ -1,5 +1,5 @@
 ''' <summary>
-''' Controls of frmAbcRebates (declared in its designer files and in frmAbcRebates.3.vb): the
+''' Controls of frmAbcRebates (declared in its designer files and in frmAbcRebates.Lista.vb): the
 ''' action bar, and the four tab pages of which only the contract list starts in SSTAB
 ''' (ResetTABS parents the others). Grid columns follow the order of each Rows.Add and the
 ''' names of the bound tables; their names are spelt as FormateaGrid looks them up (Mono finds a
