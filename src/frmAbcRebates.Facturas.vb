@@ -90,7 +90,7 @@ Partial Public Class frmAbcRebates
                                             "Subir Factura",
                                             drSetTmp("Periodo"))
 
-                If Trim(drSetTmp("AccionIMG")).ToString().ToUpper = "NO IMG" Then
+                If Trim(drSetTmp("AccionIMG")).ToUpper = "NO IMG" Then
                     ' Rows.Count - 1 is the row just added.
                     dgvFacturasFirmadas.Rows.Item(dgvFacturasFirmadas.Rows.Count - 1).DefaultCellStyle.BackColor = Color.WhiteSmoke
                     dgvFacturasFirmadas.Rows.Item(dgvFacturasFirmadas.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.Red
@@ -573,7 +573,7 @@ ErrorRellenadgvRebates:
             End If
         Next
         miBackWorker.CancelarModal()
-        MsgBox("Proceso finalizado!!." + Chr(13) + " Se descargaron " & Str$(TotalRegistros) & " archivos " & PathXML, MsgBoxStyle.Information, "Descarga terminada")
+        MsgBox("Proceso finalizado!!." + vbCr + " Se descargaron " & Str$(TotalRegistros) & " archivos " & PathXML, MsgBoxStyle.Information, "Descarga terminada")
 
         Exit Sub
 ErrorXML:

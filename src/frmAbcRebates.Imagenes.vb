@@ -106,9 +106,7 @@ Partial Public Class frmAbcRebates
             End If
             Exit Sub
         Else
-            Dim mensaje As String = ""
-            mensaje = "Debes especificar un Periodo , Favor de verificar antes de continuar"
-            MsgBox(mensaje, MsgBoxStyle.Information, "Informacion")
+            MsgBox("Debes especificar un Periodo , Favor de verificar antes de continuar", MsgBoxStyle.Information, "Informacion")
             Exit Sub
         End If
     End Sub
@@ -156,11 +154,8 @@ Partial Public Class frmAbcRebates
                     File.WriteAllBytes(tempFilePath, blobContent)
 
                     ' Abrir el archivo desde la ubicación temporal
-                    Using Proceso As New System.Diagnostics.Process()
-                        Proceso.StartInfo.FileName = tempFilePath
-                        ' The file path opens through its Windows file association.
-                        AbrirEnNavegador(Proceso.StartInfo.FileName)
-                    End Using
+                    ' The file path opens through its Windows file association.
+                    AbrirEnNavegador(tempFilePath)
                 Else
                     ' Manejar el caso en que el blob no se encuentre o haya un error
                     MsgBox("El blob no se encontró o hubo un error al obtenerlo.")

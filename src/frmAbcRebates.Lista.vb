@@ -195,7 +195,7 @@ Partial Public Class frmAbcRebates
                 ' Rows.Count - 1 refers to the row just added only while the grid shows no new-row
                 ' placeholder at the end. Status is trimmed and upper-cased before comparing, and
                 ' any status outside these four keeps the grid's default colours.
-                If Trim(rs("Estatus")).ToString.ToUpper = "CAPTURA" Then
+                If Trim(rs("Estatus")).ToUpper = "CAPTURA" Then
                     ' Each status sets both the row colours and its own ColEstatus cell colours,
                     ' so the status cell stands out from the rest of its row.
                     dgvRebates.Rows(dgvRebates.Rows.Count - 1).DefaultCellStyle.BackColor = Color.WhiteSmoke
@@ -203,19 +203,19 @@ Partial Public Class frmAbcRebates
                     dgvRebates.Rows(dgvRebates.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.DarkGray
                     dgvRebates.Rows(dgvRebates.Rows.Count - 1).Cells("ColEstatus").Style.ForeColor = Color.White
                 Else
-                    If Trim(rs("Estatus")).ToString.ToUpper = "AUTORIZADO" Then
+                    If Trim(rs("Estatus")).ToUpper = "AUTORIZADO" Then
                         dgvRebates.Rows(dgvRebates.Rows.Count - 1).DefaultCellStyle.BackColor = Color.LightYellow
                         dgvRebates.Rows(dgvRebates.Rows.Count() - 1).DefaultCellStyle.ForeColor = Color.Black
                         dgvRebates.Rows(dgvRebates.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.LightGreen
                         dgvRebates.Rows(dgvRebates.Rows.Count - 1).Cells("ColEstatus").Style.ForeColor = Color.DarkGreen
                     Else
-                        If Trim(rs("Estatus")).ToString.ToUpper = "FINALIZADO" Then
+                        If Trim(rs("Estatus")).ToUpper = "FINALIZADO" Then
                             dgvRebates.Rows(dgvRebates.Rows.Count - 1).DefaultCellStyle.BackColor = Color.White
                             dgvRebates.Rows(dgvRebates.Rows.Count() - 1).DefaultCellStyle.ForeColor = Color.Black
                             dgvRebates.Rows(dgvRebates.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.White
                             dgvRebates.Rows(dgvRebates.Rows.Count - 1).Cells("ColEstatus").Style.ForeColor = Color.Navy
                         Else
-                            If Trim(rs("Estatus")).ToString.ToUpper = "CANCELADO" Then
+                            If Trim(rs("Estatus")).ToUpper = "CANCELADO" Then
                                 dgvRebates.Rows(dgvRebates.Rows.Count - 1).DefaultCellStyle.BackColor = Color.Maroon
                                 dgvRebates.Rows(dgvRebates.Rows.Count() - 1).DefaultCellStyle.ForeColor = Color.White
                                 dgvRebates.Rows(dgvRebates.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.White
