@@ -81,7 +81,7 @@ Partial Public Class frmRegistroCompensasion
         ds.Tables(0).Columns.Add("Total")
 
     End Sub
-    Private Sub frmRegistroCobranza_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
+    Private Sub frmRegistroCompensasion_SizeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SizeChanged
         ' Any failure while setting a size is skipped so the remaining lines still run.
         On Error Resume Next
         SSTab.Height = Me.Height - FrameAcciones.Height - 40
