@@ -36,7 +36,7 @@ Partial Public Class frmRegistroCompensasion
         Sql = Sql + " And s.Cve_Documento =@movimiento"
 
         Cmd = New SqlClient.SqlCommand(Sql, Glb_cnnServer())
-        Cmd.Parameters.AddWithValue("@id_empresa", Glb_Id_Empresa.ToString.Trim)
+        Cmd.Parameters.AddWithValue("@id_empresa", Glb_Id_Empresa.Trim)
         Cmd.Parameters.AddWithValue("@movimiento", MovimientoCob)
         Rs = Cmd.ExecuteReader
         TraerDatosMovimientoCobranza = False
@@ -150,7 +150,7 @@ Falso:
         Sql = Sql + " A.CVE_APLICO= @movimiento"
 
         Cmd = New SqlClient.SqlCommand(Sql, Glb_cnnServer())
-        Cmd.Parameters.AddWithValue("@movimiento", Movimiento.ToString.Trim())
+        Cmd.Parameters.AddWithValue("@movimiento", Movimiento.Trim())
         Rs = Cmd.ExecuteReader
 
         Renglon = 0
@@ -251,7 +251,7 @@ ErrorConsulta:
         End If
 
         Cmd = New SqlClient.SqlCommand(Sql, Glb_cnnServer())
-        Cmd.Parameters.AddWithValue("@poliza", sPoliza.ToString().Trim())
+        Cmd.Parameters.AddWithValue("@poliza", sPoliza.Trim())
         Rs = Cmd.ExecuteReader
 
         Renglon = 0
@@ -402,10 +402,7 @@ ErrorConsulta:
                 ' movement key.
                 If Val(Respuesta(2)) = 0 Then
                     txtMovimiento.Text = Respuesta(0)
-                    Dim msg As String
-
-                    msg = "El Registro de Cobranza " + Trim(txtMovimiento.Text) + "   Ha Sido Dado De Alta Correctamente"
-                    MsgBox(msg, vbOKOnly + vbInformation, "Registo Cobranza")
+                    MsgBox("El Registro de Cobranza " + Trim(txtMovimiento.Text) + "   Ha Sido Dado De Alta Correctamente", vbOKOnly + vbInformation, "Registo Cobranza")
                     Me.Cursor = Cursors.Default
                     FrameArticulos.Enabled = True
                     ' Switching to mode 2 means the next Aceptar modifies the record just created
@@ -450,9 +447,7 @@ ErrorConsulta:
                 ' The modify procedure reports its status in Respuesta(0), while the insert
                 ' reports it in Respuesta(2). Zero means success in both.
                 If Val(Respuesta(0)) = 0 Then
-                    Dim msg As String
-                    msg = "El Registro de Cobranza " + Trim(txtMovimiento.Text) + "   Ha Sido Modificado Correctamente"
-                    MsgBox(msg, vbOKOnly + vbInformation, "Registo Cobranza")
+                    MsgBox("El Registro de Cobranza " + Trim(txtMovimiento.Text) + "   Ha Sido Modificado Correctamente", vbOKOnly + vbInformation, "Registo Cobranza")
 
                     Me.Cursor = Cursors.Default
                     FrameArticulos.Enabled = True

@@ -187,7 +187,7 @@ Partial Public Class frmRegistroCompensasion
         Sql = Sql + " INNER JOIN Ctabancos B on S.id_cuentabancos=B.id_cuenta  "
 
         ' Every query is limited to the current company and to series COMP.
-        Sql = Sql + " Where s.id_empresa='" & Glb_Id_Empresa.ToString.Trim & "'"
+        Sql = Sql + " Where s.id_empresa='" & Glb_Id_Empresa.Trim & "'"
         Sql = Sql + " And s.SERIE ='COMP'"
         If cboMonedaConsulta.Text.Trim.ToUpper <> "TODOS" And cboMonedaConsulta.Text.Trim.ToUpper <> "TODAS" And cboMonedaConsulta.Text.Trim <> "" Then
 
@@ -284,20 +284,20 @@ Partial Public Class frmRegistroCompensasion
                              )
 
                 'Seleccionando Colores del Grid
-                If Trim(myReader.Item("Estatus")).ToString.ToUpper = "ACTUALIZAD" Then
+                If Trim(myReader.Item("Estatus")).ToUpper = "ACTUALIZAD" Then
 
                     ' Statuses are compared exactly as stored, for example ACTUALIZAD.
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.White
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.DarkBlue
                     Grid.Rows(Grid.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.LightGreen
 
-                ElseIf Trim(myReader.Item("Estatus")).ToString.ToUpper = "CAPTURA" Then
+                ElseIf Trim(myReader.Item("Estatus")).ToUpper = "CAPTURA" Then
 
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.LightGray
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.DarkRed
                     Grid.Rows(Grid.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.Gray
 
-                ElseIf Trim(myReader.Item("Estatus")).ToString.ToUpper = "CANCELADO" Then
+                ElseIf Trim(myReader.Item("Estatus")).ToUpper = "CANCELADO" Then
 
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.DarkRed
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.White

@@ -206,7 +206,7 @@ L0:
         sql = sql + " Where s.id_empresa=@id_empresa"
         sql = sql & " And s.Cve_Documento =@cve_documento"
         cmd = New SqlClient.SqlCommand(sql, Glb_cnnServer)
-        cmd.Parameters.AddWithValue("@id_empresa", Glb_Id_Empresa.ToString.Trim)
+        cmd.Parameters.AddWithValue("@id_empresa", Glb_Id_Empresa.Trim)
         cmd.Parameters.AddWithValue("@cve_documento", MovimientoCob)
         dr = cmd.ExecuteReader()
         ActualizaDatosMovimientoCobranza = False
@@ -449,8 +449,8 @@ L0:
         If sOC_Sel.Trim.Length > 0 Then
             ds.Tables(0).Rows.Add("OC : " & sOC_Sel & " Total : $ " & FormatCurrency(dTotal_OC_Sel, 2), dTotal_OC_Sel)
             LstListaOC.DataSource = ds.Tables(0)
-            LstListaOC.DisplayMember = ds.Tables(0).Columns(0).Caption.ToString           ' Indicamos que columna del
-            LstListaOC.ValueMember = ds.Tables(0).Columns(1).Caption.ToString.Trim      ' Indicamos las columnas que
+            LstListaOC.DisplayMember = ds.Tables(0).Columns(0).Caption           ' Indicamos que columna del
+            LstListaOC.ValueMember = ds.Tables(0).Columns(1).Caption.Trim      ' Indicamos las columnas que
         End If
         Dim dSumaOC As Decimal
         dSumaOC = 0

@@ -13,8 +13,8 @@ Partial Public Class frmRegistroCompensasion
 
             ' The bound view leaves out rows marked deleted, so the removed order disappears.
             LstListaOC.DataSource = ds.Tables(0)
-            LstListaOC.DisplayMember = ds.Tables(0).Columns(0).Caption.ToString
-            LstListaOC.ValueMember = ds.Tables(0).Columns(1).Caption.ToString.Trim
+            LstListaOC.DisplayMember = ds.Tables(0).Columns(0).Caption
+            LstListaOC.ValueMember = ds.Tables(0).Columns(1).Caption.Trim
 
             Dim total As Decimal = 0
 
@@ -26,7 +26,7 @@ Partial Public Class frmRegistroCompensasion
             Next
             TxtTotalDepositoPesos.Text = total
             ' -1 means the regional default number of decimal digits.
-            TxtTotalDepositoPesos.Text = FormatCurrency(CStr(TxtTotalDepositoPesos.Text), -1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
+            TxtTotalDepositoPesos.Text = FormatCurrency(TxtTotalDepositoPesos.Text, -1, TriState.UseDefault, TriState.UseDefault, TriState.UseDefault)
             ' Runs the same total-deposit update as leaving the field.
             TxtTotalDeposito_LostFocus(sender, e)
         End If
