@@ -285,7 +285,7 @@ ErrorRe:
 
         ' These checks run only for modes 1 and 2. Mode 10 sends the customer, branch, concept,
         ' account and payment method without checking them here.
-        If AccionMovimientoCob = 1 Or AccionMovimientoCob = 2 Then
+        If AccionMovimientoCob = Accion.Agregar Or AccionMovimientoCob = Accion.Actualizar Then
             If TxtCliente.Text.Trim.Length <= 0 Then
                 MsgBox("No es posible registrar una cotizacion sin haber especificado el cliente, Verifica Codigo de Cliente Para Continuar", MsgBoxStyle.Critical, "Cliente Incorrecto para Cotizacion")
                 TxtCliente.Focus()
@@ -336,7 +336,7 @@ ErrorRe:
             Exit Sub
         End If
         Select Case AccionMovimientoCob
-            Case 1  'Alta
+            Case Accion.Agregar  'Alta
                 ReDim Resultado(4)
                 strArg(0) = NetVariables.Glb_Id_Empresa.Trim
                 strArg(1) = cboSucursal.Text.Trim
@@ -380,7 +380,7 @@ ErrorRe:
                     FrameArticulos.Enabled = True
                     ' Exit Sub skips the reset at the end. The form stays open in modification
                     ' mode, and the pending amount starts at the peso total.
-                    AccionMovimientoCob = 2
+                    AccionMovimientoCob = Accion.Actualizar
                     TxtImporteXaplicar.Text = TxtTotalDepositoPesos.Text
                     ActivaControles()
                     Exit Sub
@@ -388,7 +388,7 @@ ErrorRe:
                     MsgBox("El Registro de Cobranza no pudo ingresarse Correctamente, verifique informacion e intente nuevamente ", MsgBoxStyle.Information, "Registo Cobranza")
                     Exit Sub
                 End If
-            Case 2 'Modificacion
+            Case Accion.Actualizar 'Modificacion
                 ReDim Resultado(2)
                 strArg(0) = NetVariables.Glb_Id_Empresa.Trim
                 strArg(1) = txtMovimiento.Text.Trim
@@ -430,7 +430,7 @@ ErrorRe:
                     ' through to the reset after the Select.
                     Me.Cursor = Cursors.Default
                     FrameArticulos.Enabled = True
-                    AccionMovimientoCob = 2
+                    AccionMovimientoCob = Accion.Actualizar
                     ' Importe is the dollar total when the currency is not MXN, so here the
                     ' pending amount may differ from the peso total used after an insert.
                     TxtImporteXaplicar.Text = Importe
@@ -491,7 +491,7 @@ ErrorRe:
 
         ' The lookup runs only during an insert or a modification, and it uses the branch
         ' currently chosen in the combo.
-        If AccionMovimientoCob = 1 Or AccionMovimientoCob = 2 Then
+        If AccionMovimientoCob = Accion.Agregar Or AccionMovimientoCob = Accion.Actualizar Then
             Conexiones.CLI_SP_TraerDatosxClientexSucursal(Trim(cboSucursal.Text), Trim(TxtCliente.Text))
             CargaDatosCliente()
         End If
@@ -555,7 +555,7 @@ ErrorTrae:
         ' Any error in the selection or lookup is ignored, so the customer fields may be left
         ' unchanged.
         On Error Resume Next
-        If AccionMovimientoCob = 1 Or AccionMovimientoCob = 2 Then
+        If AccionMovimientoCob = Accion.Agregar Or AccionMovimientoCob = Accion.Actualizar Then
             ' The selection dialog is limited to the chosen branch and lists customers of every
             ' status.
             frmSelCliente.chkValidaSucursal.Checked = True

@@ -139,7 +139,7 @@ FalloGrid:
 
     Private Sub cmdNuevo_Click(sender As System.Object, e As System.EventArgs) Handles cmdNuevo.Click
         ' The modes are 1 new, 2 modify, 3 consult, 4 delete and 10 CFDI correction.
-        AccionMovimientoCob = 1    ' Nuevo Documento 
+        AccionMovimientoCob = Accion.Agregar    ' Nuevo Documento 
         DesActivaAcciones()
         ActivaOpciones()
         ActivaControles()
@@ -155,7 +155,7 @@ FalloGrid:
             Exit Sub
         End If
 
-        AccionMovimientoCob = 2   ' Modifica Registro
+        AccionMovimientoCob = Accion.Actualizar   ' Modifica Registro
         Reset()
         ' The status is fetched again by DameEstatusDeposito rather than read from the ColEstatus
         ' cell, so a change since the last refresh is seen.
@@ -194,7 +194,7 @@ FalloGrid:
             Exit Sub
         End If
 
-        AccionMovimientoCob = 3   ' Consulta Registro
+        AccionMovimientoCob = Accion.Consultar   ' Consulta Registro
         MovimientoCob = Grid.Rows(Grid.CurrentCell.RowIndex).Cells("ColMovimiento").Value.ToString()
 
         If TraerDatosMovimientoCobranza(MovimientoCob) Then
@@ -209,7 +209,7 @@ FalloGrid:
     End Sub
     Private Sub cmdEliminar_Click(sender As System.Object, e As System.EventArgs) Handles cmdEliminar.Click
 
-        AccionMovimientoCob = 4 ' Eliminar Registro
+        AccionMovimientoCob = Accion.Borrar ' Eliminar Registro
         On Error GoTo FalloEliminar
 
         ' If there is no current row, CurrentRow is Nothing and the error goes to FalloEliminar.

@@ -171,7 +171,7 @@ Partial Public Class frmRegistroCobranza
     Private Sub ActivaControles()
         FrameEncabezados.Enabled = True
 
-        If AccionMovimientoCob = 1 Then
+        If AccionMovimientoCob = Accion.Agregar Then
             ' In mode 1 the applications frame stays disabled, so nothing can be applied while the
             ' header is captured.
             FrameArticulos.Enabled = False
@@ -186,7 +186,7 @@ Partial Public Class frmRegistroCobranza
             txtTipoCambio.Enabled = True
             CboUnidadVta.Enabled = True
 
-        ElseIf AccionMovimientoCob = 2 Then
+        ElseIf AccionMovimientoCob = Accion.Actualizar Then
             DpFecha.Enabled = True
             btnAdd.Enabled = True
             btnDel.Enabled = True
