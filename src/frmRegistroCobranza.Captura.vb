@@ -82,7 +82,7 @@ ErrorTrae:
         strSQL = strSQL & " A.CVE_APLICO= @Movimiento"
 
         Dim cmmd As New SqlClient.SqlCommand(strSQL, Conexiones.Glb_cnnServer())
-        cmmd.Parameters.AddWithValue("@Movimiento", Movimiento.ToString.Trim)
+        cmmd.Parameters.AddWithValue("@Movimiento", Movimiento.Trim)
 
         Dim LDreDatos As SqlDataReader = cmmd.ExecuteReader()
         Dim Renglones As Integer = 0
@@ -202,7 +202,7 @@ ErrorRe:
 
 
         Dim cmmd As New SqlClient.SqlCommand(strSQL, Conexiones.Glb_cnnServer())
-        cmmd.Parameters.AddWithValue("@Poliza", sPoliza.ToString.Trim)
+        cmmd.Parameters.AddWithValue("@Poliza", sPoliza.Trim)
         Dim LDreDatos As SqlDataReader = cmmd.ExecuteReader()
         Dim Renglones As Integer = 0
 

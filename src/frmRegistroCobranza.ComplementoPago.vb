@@ -247,7 +247,7 @@ Err_:
             Exit Sub
         End If
         With FrmSelContactos
-            .txtCodigoCliProv.Text = strCliente.ToString.Trim
+            .txtCodigoCliProv.Text = strCliente.Trim
             .chkTipo.Checked = True
             .ShowDialog()
         End With
@@ -270,7 +270,7 @@ Err_:
         Dim iEnvioMails As Integer = 0
         EmailDe = Glb_MailUsuario
         ' The user's own address is required because it is both the sender and the CC copy.
-        If EmailDe.ToString.Trim.Length <= 0 Then
+        If EmailDe.Trim.Length <= 0 Then
             MsgBox("El usuario actual no tiene una cuenta de correo asignada, no es posible enviar el Complemento y el XML por correo", MsgBoxStyle.Critical, "Imposible Continuar")
             Exit Sub
         End If

@@ -67,21 +67,21 @@ Partial Public Class frmRegistroCobranza
                                Trim(Dr.Item("UUID_RelCANC"))
                                )
 
-                If Trim(Dr.Item("Estatus")).ToString.ToUpper = "ACTUALIZAD" Then
+                If Trim(Dr.Item("Estatus")).ToUpper = "ACTUALIZAD" Then
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.White
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.DarkBlue
                     Grid.Rows(Grid.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.LightGreen
 
-                ElseIf Trim(Dr.Item("Estatus")).ToString.ToUpper = "CAPTURA" Then
+                ElseIf Trim(Dr.Item("Estatus")).ToUpper = "CAPTURA" Then
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.LightGray
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.DarkRed
                     Grid.Rows(Grid.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.Gray
-                ElseIf Trim(Dr.Item("Estatus")).ToString.ToUpper = "CANCELADO" Then
+                ElseIf Trim(Dr.Item("Estatus")).ToUpper = "CANCELADO" Then
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.DarkRed
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.White
                     Grid.Rows(Grid.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.White
 
-                ElseIf Trim(Dr.Item("Estatus")).ToString.ToUpper = "ELIMINADO" Then
+                ElseIf Trim(Dr.Item("Estatus")).ToUpper = "ELIMINADO" Then
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.Black
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.White
                     Grid.Rows(Grid.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.Red
@@ -321,7 +321,7 @@ FalloEliminar:
         Sql = Sql & " And s.Cve_Documento =@Movimiento"
 
         Dim Cmd As New SqlClient.SqlCommand(Sql, Glb_cnnServer)
-        Cmd.Parameters.AddWithValue("@Id_Empresa", Glb_Id_Empresa.ToString.Trim)
+        Cmd.Parameters.AddWithValue("@Id_Empresa", Glb_Id_Empresa.Trim)
         Cmd.Parameters.AddWithValue("@Movimiento", If(MovimientoCob, ""))
         Dim Dr As SqlClient.SqlDataReader
         Dr = Cmd.ExecuteReader

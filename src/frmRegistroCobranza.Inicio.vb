@@ -302,7 +302,7 @@ Partial Public Class frmRegistroCobranza
         vSql = vSql + " INNER JOIN Ctabancos B on S.id_cuentabancos=B.id_cuenta and B.Id_Empresa =S.Id_Empresa "
         ' Single quotes are doubled so the value stays inside the SQL string literal; the other
         ' text filters do the same.
-        vSql = vSql & " Where s.id_empresa='" & Replace(Glb_Id_Empresa.ToString.Trim, "'", "''") & "'"
+        vSql = vSql & " Where s.id_empresa='" & Replace(Glb_Id_Empresa.Trim, "'", "''") & "'"
         vSql = vSql + " And s.SERIE ='TESO'"
 
         If cboMonedaConsulta.Text.Trim.ToUpper <> "TODOS" And cboMonedaConsulta.Text.Trim.ToUpper <> "TODAS" And cboMonedaConsulta.Text.Trim <> "" Then

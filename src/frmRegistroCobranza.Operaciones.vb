@@ -276,7 +276,7 @@ Err1:
         sSql = sSql + " And s.Cve_Documento =@CveDocumento"
 
         Cmd = New SqlCommand(sSql, Glb_cnnServer)
-        Cmd.Parameters.AddWithValue("@IdEmpresa", Glb_Id_Empresa.ToString.Trim)
+        Cmd.Parameters.AddWithValue("@IdEmpresa", Glb_Id_Empresa.Trim)
         Cmd.Parameters.AddWithValue("@CveDocumento", If(MovimientoCob, ""))
         dr = Cmd.ExecuteReader
         ActualizaDatosMovimientoCobranza = False
