@@ -13,7 +13,6 @@ Partial Public Class frmRegistroCobranza
     Private Sub BtnPDF_Click(sender As System.Object, e As System.EventArgs) Handles BtnPDF.Click
         On Error GoTo Err_
         Dim fila As Integer
-        Dim SER As String
         Dim FOL As String
         Dim movimientoClienteCob As String = ""
         Dim strMovimiento As String = ""
@@ -27,9 +26,9 @@ Partial Public Class frmRegistroCobranza
             Exit Sub
         End If
 
-        SER = Grid.Rows(fila).Cells("ColMovimiento").Value  ' movimiento
+        strMovimiento = Grid.Rows(fila).Cells("ColMovimiento").Value  ' movimiento
         strCliente = Grid.Rows(fila).Cells("ColId_Cliente").Value
-        arrEstatus = DameEstatusCLI_EdoCta(SER)
+        arrEstatus = DameEstatusCLI_EdoCta(strMovimiento)
         ' Index 1 of the status array is the CFDI status and index 2 is the document type.
         xStatusMovto_CFDi = arrEstatus(1)
         xTipoDoc = arrEstatus(2)
@@ -39,7 +38,7 @@ Partial Public Class frmRegistroCobranza
             ' This comparison is exact, while the email path trims and uppercases the status
             ' first. A value with other casing or padding passes there but is refused here.
             If xStatusMovto_CFDi = "ACTUALIZAD" Then
-                LecturaPago = SP_ReporteCFDI_33_C(SER)  'Consulta Stored Procedure para mostrar el reporte CFDI tanto Clientes como Proveedores
+                LecturaPago = SP_ReporteCFDI_33_C(strMovimiento)  'Consulta Stored Procedure para mostrar el reporte CFDI tanto Clientes como Proveedores
                 ' dtRptCFDI_PAGO is shared with DameReportePago, so it is emptied first to keep
                 ' rows from an earlier print or email out of this report.
                 dtRptCFDI_PAGO.Rows.Clear()
@@ -78,7 +77,7 @@ Partial Public Class frmRegistroCobranza
                     drRptCfdi.Item("folio") = LecturaPago("folio").ToString
                     ' "HH" is the 24-hour clock, so 14:05:09 prints as 14:05:09.
                     drRptCfdi.Item("fecha") = Format(LecturaPago("fecha"), "dd/MM/yyyy HH:mm:ss")
-                    drRptCfdi.Item("movimiento") = SER
+                    drRptCfdi.Item("movimiento") = strMovimiento
                     ''Datos del Cliente CFDi
                     drRptCfdi.Item("id_cliente") = LecturaPago("id_cliente").ToString
                     drRptCfdi.Item("nombre") = LecturaPago("nombre").ToString

@@ -617,22 +617,22 @@ ErrorGeneraReportePolizaCob:
         Dim iDatagridRow As Integer = Grid.CurrentRow.Index
         If iDatagridRow < 0 OrElse Grid.Rows(iDatagridRow).Cells("ColMovimiento").Value Is Nothing Then Exit Sub
 
-        Dim Poliza, IdCliente As String
+        Dim IdMovimiento, IdCliente As String
         Dim xmls As String
 
-        Poliza = Grid.Rows.Item(iDatagridRow).Cells.Item("ColMovimiento").Value
+        IdMovimiento = Grid.Rows.Item(iDatagridRow).Cells.Item("ColMovimiento").Value
 
         IdCliente = Grid.Rows.Item(iDatagridRow).Cells.Item("ColId_Cliente").Value
 
-        Poliza = Poliza.Trim
+        IdMovimiento = IdMovimiento.Trim
 
-        xmls = CfdiTimbrar.DescargarXML(Poliza.Trim)
+        xmls = CfdiTimbrar.DescargarXML(IdMovimiento.Trim)
 
         If Len(xmls) > 0 Then
             Dim savefile As SaveFileDialog = SaveFileDialog1
             savefile.Reset()
             savefile.Filter = "Ficheros de texto (*.xml)|*.xml"
-            savefile.FileName = (Poliza.Trim & ".xml")
+            savefile.FileName = (IdMovimiento.Trim & ".xml")
             If savefile.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
                 If My.Computer.FileSystem.FileExists(savefile.FileName) Then
                     My.Computer.FileSystem.DeleteFile(savefile.FileName)
