@@ -128,17 +128,13 @@ Partial Public Class frmRegistroCobranza
                     drRptCfdi.Item("Cfdi_TipoRelacion") = LecturaPago("Cfdi_TipoRelacion").ToString
                     drRptCfdi.Item("CFDI_Rel") = LecturaPago("CFDI_Relacionados").ToString
 
-                    Dim sSello As String = ""
-                    Dim sImporteconLetra As String = ""
                     ' The amount in words uses the c_Moneda code column, not the "moneda" text
                     ' column stored above.
-                    sImporteconLetra = Conexiones.NumeroaPesos(LecturaPago("total"), LecturaPago("c_Moneda").ToString)
-                    drRptCfdi.Item("ImporteconLetra") = sImporteconLetra.Trim
+                    drRptCfdi.Item("ImporteconLetra") = Conexiones.NumeroaPesos(LecturaPago("total"), LecturaPago("c_Moneda").ToString).Trim
 
-                    sSello = LecturaPago("cbb").ToString
                     ' imgQR is only a holder for the generated image, which is then turned into
                     ' bytes. After the loop it shows the QR of the last row.
-                    imgQR.Image = GeneraQR(sSello)
+                    imgQR.Image = GeneraQR(LecturaPago("cbb").ToString)
 
                     drRptCfdi.Item("qr") = Conexiones.ImageToByteArray(imgQR.Image)
                     drRptCfdi.Item("logo") = Conexiones.ImageToByteArray(MdiPrincipal.PicLogo.Image)
@@ -204,10 +200,9 @@ Err_:
 
     Private Sub btnDel_Click(sender As Object, e As EventArgs) Handles btnDel.Click
         If listCfdiRelacionados.Items.Count > 0 Then
-            Dim sID = listCfdiRelacionados.SelectedIndex
             ' The list is bound to dtRelCfdi in row order, so the selected index is also the table
             ' row index.
-            dtRelCfdi.Rows.RemoveAt(sID)
+            dtRelCfdi.Rows.RemoveAt(listCfdiRelacionados.SelectedIndex)
             listCfdiRelacionados.DataSource = dtRelCfdi
         End If
     End Sub
@@ -434,13 +429,9 @@ Err_:
             drRptCfdi.Item("Cfdi_TipoRelacion") = LecturaPago("Cfdi_TipoRelacion").ToString
             drRptCfdi.Item("CFDI_Rel") = LecturaPago("CFDI_Relacionados").ToString
 
-            Dim sSello As String = ""
-            Dim sImporteconLetra As String = ""
-            sImporteconLetra = Conexiones.NumeroaPesos(LecturaPago("total"), LecturaPago("c_Moneda").ToString)
-            drRptCfdi.Item("ImporteconLetra") = sImporteconLetra.Trim
+            drRptCfdi.Item("ImporteconLetra") = Conexiones.NumeroaPesos(LecturaPago("total"), LecturaPago("c_Moneda").ToString).Trim
 
-            sSello = LecturaPago("cbb").ToString
-            imgQR.Image = GeneraQR(sSello)
+            imgQR.Image = GeneraQR(LecturaPago("cbb").ToString)
 
             drRptCfdi.Item("qr") = Conexiones.ImageToByteArray(imgQR.Image)
             drRptCfdi.Item("logo") = Conexiones.ImageToByteArray(MdiPrincipal.PicLogo.Image)

@@ -259,8 +259,7 @@ FalloGrid:
         ElseIf EstatusMovimientoCob = "ACTUALIZAD" Then
             ' ver si ya se ha enviado una solicitud 
             If ExisteCliSolicitudAutorizacion(MovimientoCob, "CLI_EdoCta", "CANCELAR") = True Then
-                Dim msgres As MsgBoxResult = MsgBox("Ya existe una Solicitud de Cancelacion previa pendiente de revisar. ¿Deseeas enviar otra nuevamente? ", vbQuestion + vbYesNo, "Solicitud de Autorizacion ")
-                If msgres = MsgBoxResult.No Then Exit Sub
+                If MsgBox("Ya existe una Solicitud de Cancelacion previa pendiente de revisar. ¿Deseeas enviar otra nuevamente? ", vbQuestion + vbYesNo, "Solicitud de Autorizacion ") = MsgBoxResult.No Then Exit Sub
             End If
             With FrmCliSolicitaAutorizacion
                 .txtTipoAutorizacion.Text = "CANCELAR"
@@ -298,7 +297,6 @@ FalloEliminar:
         iOpcEx1 = 0
 
         Dim Sql As String = ""
-        Dim Cuenta As String
         Sql = ""
 
         Sql = " Select C.id_cliente, C.nombre, "
@@ -339,8 +337,7 @@ FalloEliminar:
                 ' Only the date part is kept; the time of day is dropped.
                 DpFecha.Value = CDate(Dr.Item("Fecha")).Date
                 dpFContable.Value = CDate(Dr.Item("FechaPoliza")).Date
-                Cuenta = Trim(Dr.Item("id_sucursal"))
-                cboSucursal.Text = Cuenta
+                cboSucursal.Text = Trim(Dr.Item("id_sucursal"))
                 txtMovimiento.Text = Trim(Dr.Item("Movimiento"))
 
                 CboCuentas.SelectedValue = Dr.Item("Id_CuentaBancos")
