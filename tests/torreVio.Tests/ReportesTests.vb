@@ -188,9 +188,9 @@ Public Class ReportesTests
     ''' <summary>What the SMTP sink received, as maildev's JSON.</summary>
     Private Function Correos(Optional ByVal Borrar As Boolean = False) As String
         Dim Url = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("MAILDEV_WEB"), "1080") & "/email"
-        Using Cliente As New WebClient With {.Proxy = Nothing}
-            If Borrar Then Return Cliente.UploadString(Url & "/all", "DELETE", "")
-            Return Cliente.DownloadString(Url)
+        Using Web As New WebClient With {.Proxy = Nothing}
+            If Borrar Then Return Web.UploadString(Url & "/all", "DELETE", "")
+            Return Web.DownloadString(Url)
         End Using
     End Function
 
