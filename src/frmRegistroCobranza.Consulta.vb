@@ -67,21 +67,21 @@ Partial Public Class frmRegistroCobranza
                                Trim(Dr.Item("UUID_RelCANC"))
                                )
 
-                If Trim(Dr.Item("Estatus")).ToString.ToUpper = "ACTUALIZAD" Then
+                If Trim(Dr.Item("Estatus")).ToUpper = "ACTUALIZAD" Then
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.White
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.DarkBlue
                     Grid.Rows(Grid.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.LightGreen
 
-                ElseIf Trim(Dr.Item("Estatus")).ToString.ToUpper = "CAPTURA" Then
+                ElseIf Trim(Dr.Item("Estatus")).ToUpper = "CAPTURA" Then
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.LightGray
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.DarkRed
                     Grid.Rows(Grid.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.Gray
-                ElseIf Trim(Dr.Item("Estatus")).ToString.ToUpper = "CANCELADO" Then
+                ElseIf Trim(Dr.Item("Estatus")).ToUpper = "CANCELADO" Then
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.DarkRed
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.White
                     Grid.Rows(Grid.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.White
 
-                ElseIf Trim(Dr.Item("Estatus")).ToString.ToUpper = "ELIMINADO" Then
+                ElseIf Trim(Dr.Item("Estatus")).ToUpper = "ELIMINADO" Then
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.BackColor = Color.Black
                     Grid.Rows(Grid.Rows.Count - 1).DefaultCellStyle.ForeColor = Color.White
                     Grid.Rows(Grid.Rows.Count - 1).Cells("ColEstatus").Style.BackColor = Color.Red
@@ -139,7 +139,7 @@ FalloGrid:
 
     Private Sub cmdNuevo_Click(sender As System.Object, e As System.EventArgs) Handles cmdNuevo.Click
         ' The modes are 1 new, 2 modify, 3 consult, 4 delete and 10 CFDI correction.
-        AccionMovimientoCob = 1    ' Nuevo Documento 
+        AccionMovimientoCob = Accion.Agregar    ' Nuevo Documento 
         DesActivaAcciones()
         ActivaOpciones()
         ActivaControles()
@@ -155,7 +155,7 @@ FalloGrid:
             Exit Sub
         End If
 
-        AccionMovimientoCob = 2   ' Modifica Registro
+        AccionMovimientoCob = Accion.Actualizar   ' Modifica Registro
         Reset()
         ' The status is fetched again by DameEstatusDeposito rather than read from the ColEstatus
         ' cell, so a change since the last refresh is seen.
@@ -194,7 +194,7 @@ FalloGrid:
             Exit Sub
         End If
 
-        AccionMovimientoCob = 3   ' Consulta Registro
+        AccionMovimientoCob = Accion.Consultar   ' Consulta Registro
         MovimientoCob = Grid.Rows(Grid.CurrentCell.RowIndex).Cells("ColMovimiento").Value.ToString()
 
         If TraerDatosMovimientoCobranza(MovimientoCob) Then
@@ -209,7 +209,7 @@ FalloGrid:
     End Sub
     Private Sub cmdEliminar_Click(sender As System.Object, e As System.EventArgs) Handles cmdEliminar.Click
 
-        AccionMovimientoCob = 4 ' Eliminar Registro
+        AccionMovimientoCob = Accion.Borrar ' Eliminar Registro
         On Error GoTo FalloEliminar
 
         ' If there is no current row, CurrentRow is Nothing and the error goes to FalloEliminar.
@@ -259,8 +259,7 @@ FalloGrid:
         ElseIf EstatusMovimientoCob = "ACTUALIZAD" Then
             ' ver si ya se ha enviado una solicitud 
             If ExisteCliSolicitudAutorizacion(MovimientoCob, "CLI_EdoCta", "CANCELAR") = True Then
-                Dim msgres As MsgBoxResult = MsgBox("Ya existe una Solicitud de Cancelacion previa pendiente de revisar. ¿Deseeas enviar otra nuevamente? ", vbQuestion + vbYesNo, "Solicitud de Autorizacion ")
-                If msgres = MsgBoxResult.No Then Exit Sub
+                If MsgBox("Ya existe una Solicitud de Cancelacion previa pendiente de revisar. ¿Deseeas enviar otra nuevamente? ", vbQuestion + vbYesNo, "Solicitud de Autorizacion ") = MsgBoxResult.No Then Exit Sub
             End If
             With FrmCliSolicitaAutorizacion
                 .txtTipoAutorizacion.Text = "CANCELAR"
@@ -298,7 +297,6 @@ FalloEliminar:
         iOpcEx1 = 0
 
         Dim Sql As String = ""
-        Dim Cuenta As String
         Sql = ""
 
         Sql = " Select C.id_cliente, C.nombre, "
@@ -321,7 +319,7 @@ FalloEliminar:
         Sql = Sql & " And s.Cve_Documento =@Movimiento"
 
         Dim Cmd As New SqlClient.SqlCommand(Sql, Glb_cnnServer)
-        Cmd.Parameters.AddWithValue("@Id_Empresa", Glb_Id_Empresa.ToString.Trim)
+        Cmd.Parameters.AddWithValue("@Id_Empresa", Glb_Id_Empresa.Trim)
         Cmd.Parameters.AddWithValue("@Movimiento", If(MovimientoCob, ""))
         Dim Dr As SqlClient.SqlDataReader
         Dr = Cmd.ExecuteReader
@@ -339,8 +337,7 @@ FalloEliminar:
                 ' Only the date part is kept; the time of day is dropped.
                 DpFecha.Value = CDate(Dr.Item("Fecha")).Date
                 dpFContable.Value = CDate(Dr.Item("FechaPoliza")).Date
-                Cuenta = Trim(Dr.Item("id_sucursal"))
-                cboSucursal.Text = Cuenta
+                cboSucursal.Text = Trim(Dr.Item("id_sucursal"))
                 txtMovimiento.Text = Trim(Dr.Item("Movimiento"))
 
                 CboCuentas.SelectedValue = Dr.Item("Id_CuentaBancos")

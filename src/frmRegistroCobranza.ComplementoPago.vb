@@ -13,7 +13,6 @@ Partial Public Class frmRegistroCobranza
     Private Sub BtnPDF_Click(sender As System.Object, e As System.EventArgs) Handles BtnPDF.Click
         On Error GoTo Err_
         Dim fila As Integer
-        Dim SER As String
         Dim FOL As String
         Dim movimientoClienteCob As String = ""
         Dim strMovimiento As String = ""
@@ -27,9 +26,9 @@ Partial Public Class frmRegistroCobranza
             Exit Sub
         End If
 
-        SER = Grid.Rows(fila).Cells("ColMovimiento").Value  ' movimiento
+        strMovimiento = Grid.Rows(fila).Cells("ColMovimiento").Value  ' movimiento
         strCliente = Grid.Rows(fila).Cells("ColId_Cliente").Value
-        arrEstatus = DameEstatusCLI_EdoCta(SER)
+        arrEstatus = DameEstatusCLI_EdoCta(strMovimiento)
         ' Index 1 of the status array is the CFDI status and index 2 is the document type.
         xStatusMovto_CFDi = arrEstatus(1)
         xTipoDoc = arrEstatus(2)
@@ -39,7 +38,7 @@ Partial Public Class frmRegistroCobranza
             ' This comparison is exact, while the email path trims and uppercases the status
             ' first. A value with other casing or padding passes there but is refused here.
             If xStatusMovto_CFDi = "ACTUALIZAD" Then
-                LecturaPago = SP_ReporteCFDI_33_C(SER)  'Consulta Stored Procedure para mostrar el reporte CFDI tanto Clientes como Proveedores
+                LecturaPago = SP_ReporteCFDI_33_C(strMovimiento)  'Consulta Stored Procedure para mostrar el reporte CFDI tanto Clientes como Proveedores
                 ' dtRptCFDI_PAGO is shared with DameReportePago, so it is emptied first to keep
                 ' rows from an earlier print or email out of this report.
                 dtRptCFDI_PAGO.Rows.Clear()
@@ -78,7 +77,7 @@ Partial Public Class frmRegistroCobranza
                     drRptCfdi.Item("folio") = LecturaPago("folio").ToString
                     ' "HH" is the 24-hour clock, so 14:05:09 prints as 14:05:09.
                     drRptCfdi.Item("fecha") = Format(LecturaPago("fecha"), "dd/MM/yyyy HH:mm:ss")
-                    drRptCfdi.Item("movimiento") = SER
+                    drRptCfdi.Item("movimiento") = strMovimiento
                     ''Datos del Cliente CFDi
                     drRptCfdi.Item("id_cliente") = LecturaPago("id_cliente").ToString
                     drRptCfdi.Item("nombre") = LecturaPago("nombre").ToString
@@ -129,17 +128,13 @@ Partial Public Class frmRegistroCobranza
                     drRptCfdi.Item("Cfdi_TipoRelacion") = LecturaPago("Cfdi_TipoRelacion").ToString
                     drRptCfdi.Item("CFDI_Rel") = LecturaPago("CFDI_Relacionados").ToString
 
-                    Dim sSello As String = ""
-                    Dim sImporteconLetra As String = ""
                     ' The amount in words uses the c_Moneda code column, not the "moneda" text
                     ' column stored above.
-                    sImporteconLetra = Conexiones.NumeroaPesos(LecturaPago("total"), LecturaPago("c_Moneda").ToString)
-                    drRptCfdi.Item("ImporteconLetra") = sImporteconLetra.Trim
+                    drRptCfdi.Item("ImporteconLetra") = Conexiones.NumeroaPesos(LecturaPago("total"), LecturaPago("c_Moneda").ToString).Trim
 
-                    sSello = LecturaPago("cbb").ToString
                     ' imgQR is only a holder for the generated image, which is then turned into
                     ' bytes. After the loop it shows the QR of the last row.
-                    imgQR.Image = GeneraQR(sSello)
+                    imgQR.Image = GeneraQR(LecturaPago("cbb").ToString)
 
                     drRptCfdi.Item("qr") = Conexiones.ImageToByteArray(imgQR.Image)
                     drRptCfdi.Item("logo") = Conexiones.ImageToByteArray(MdiPrincipal.PicLogo.Image)
@@ -205,10 +200,9 @@ Err_:
 
     Private Sub btnDel_Click(sender As Object, e As EventArgs) Handles btnDel.Click
         If listCfdiRelacionados.Items.Count > 0 Then
-            Dim sID = listCfdiRelacionados.SelectedIndex
             ' The list is bound to dtRelCfdi in row order, so the selected index is also the table
             ' row index.
-            dtRelCfdi.Rows.RemoveAt(sID)
+            dtRelCfdi.Rows.RemoveAt(listCfdiRelacionados.SelectedIndex)
             listCfdiRelacionados.DataSource = dtRelCfdi
         End If
     End Sub
@@ -247,7 +241,7 @@ Err_:
             Exit Sub
         End If
         With FrmSelContactos
-            .txtCodigoCliProv.Text = strCliente.ToString.Trim
+            .txtCodigoCliProv.Text = strCliente.Trim
             .chkTipo.Checked = True
             .ShowDialog()
         End With
@@ -270,7 +264,7 @@ Err_:
         Dim iEnvioMails As Integer = 0
         EmailDe = Glb_MailUsuario
         ' The user's own address is required because it is both the sender and the CC copy.
-        If EmailDe.ToString.Trim.Length <= 0 Then
+        If EmailDe.Trim.Length <= 0 Then
             MsgBox("El usuario actual no tiene una cuenta de correo asignada, no es posible enviar el Complemento y el XML por correo", MsgBoxStyle.Critical, "Imposible Continuar")
             Exit Sub
         End If
@@ -435,13 +429,9 @@ Err_:
             drRptCfdi.Item("Cfdi_TipoRelacion") = LecturaPago("Cfdi_TipoRelacion").ToString
             drRptCfdi.Item("CFDI_Rel") = LecturaPago("CFDI_Relacionados").ToString
 
-            Dim sSello As String = ""
-            Dim sImporteconLetra As String = ""
-            sImporteconLetra = Conexiones.NumeroaPesos(LecturaPago("total"), LecturaPago("c_Moneda").ToString)
-            drRptCfdi.Item("ImporteconLetra") = sImporteconLetra.Trim
+            drRptCfdi.Item("ImporteconLetra") = Conexiones.NumeroaPesos(LecturaPago("total"), LecturaPago("c_Moneda").ToString).Trim
 
-            sSello = LecturaPago("cbb").ToString
-            imgQR.Image = GeneraQR(sSello)
+            imgQR.Image = GeneraQR(LecturaPago("cbb").ToString)
 
             drRptCfdi.Item("qr") = Conexiones.ImageToByteArray(imgQR.Image)
             drRptCfdi.Item("logo") = Conexiones.ImageToByteArray(MdiPrincipal.PicLogo.Image)
