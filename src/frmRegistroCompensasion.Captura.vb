@@ -311,7 +311,7 @@ ErrorConsulta:
     ''' defaults apply only in those two modes.
     ''' </summary>
     Private Sub CmdAceptar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdAceptar.Click
-        If AccionMovimientoCob = 1 Or AccionMovimientoCob = 2 Then
+        If AccionMovimientoCob = Accion.Agregar Or AccionMovimientoCob = Accion.Actualizar Then
             If TxtCliente.Text.Trim.Length <= 0 Then
                 MsgBox("No es posible registrar una compensacion sin haber especificado el cliente, Verifica Codigo de Cliente Para Continuar", vbCritical, "Cliente Incorrecto para Cotizacion")
                 TxtCliente.Focus()
@@ -377,7 +377,7 @@ ErrorConsulta:
         Dim Respuesta() As String
 
         Select Case AccionMovimientoCob
-            Case 1
+            Case Accion.Agregar
 
 
                 ' Slot 10 carries the bank account, which the list of compensations joins on.
@@ -407,7 +407,7 @@ ErrorConsulta:
                     FrameArticulos.Enabled = True
                     ' Switching to mode 2 means the next Aceptar modifies the record just created
                     ' instead of inserting a duplicate. Exit Sub skips the reset below.
-                    AccionMovimientoCob = 2
+                    AccionMovimientoCob = Accion.Actualizar
                     ' Nothing has been applied yet, so the whole total in the movement's own currency
                     ' is still pending.
                     TxtImporteXaplicar.Text = Total
@@ -418,7 +418,7 @@ ErrorConsulta:
                     Exit Sub
                 End If
 
-            Case 2
+            Case Accion.Actualizar
 
 
                 ReDim Respuesta(2)
@@ -451,7 +451,7 @@ ErrorConsulta:
 
                     Me.Cursor = Cursors.Default
                     FrameArticulos.Enabled = True
-                    AccionMovimientoCob = 2
+                    AccionMovimientoCob = Accion.Actualizar
                     ' The pending amount resets to the total in the movement's own currency.
                     TxtImporteXaplicar.Text = Total
                     ActivaControles()
@@ -476,7 +476,7 @@ ErrorConsulta:
     ''' </summary>
     Private Sub txtCliente_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TxtCliente.LostFocus
         If TxtCliente.Text.Trim.Length > 0 Then
-            If AccionMovimientoCob = 1 Or AccionMovimientoCob = 2 Then
+            If AccionMovimientoCob = Accion.Agregar Or AccionMovimientoCob = Accion.Actualizar Then
                 CargaDatosCliente()
             End If
         End If
@@ -532,7 +532,7 @@ OcurrioError:
     ''' </summary>
     Private Sub BtnBuscarCliente_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnBuscarCliente.Click
         On Error Resume Next
-        If AccionMovimientoCob = 1 Or AccionMovimientoCob = 2 Then
+        If AccionMovimientoCob = Accion.Agregar Or AccionMovimientoCob = Accion.Actualizar Then
             frmSelCliente.ShowDialog()
             TxtCliente.Text = Glb_IdCliente
             CargaDatosCliente()

@@ -123,14 +123,14 @@ Partial Public Class frmRegistroCompensasion
 
         ' AccionMovimientoCob is 1 for new, 2 for modify, 3 for consult and 4 for cancel. Only 1
         ' and 2 change field states here.
-        If AccionMovimientoCob = 1 Then
+        If AccionMovimientoCob = Accion.Agregar Then
 
             FrameArticulos.Enabled = False
             cboSucursal.Enabled = True
             'dec2023
             BtnBuscarCliente.Enabled = True
 
-        ElseIf AccionMovimientoCob = 2 Then
+        ElseIf AccionMovimientoCob = Accion.Actualizar Then
             DpFecha.Enabled = True
             TxtConcepto.Enabled = True
             CboBancos.Enabled = True
@@ -357,7 +357,7 @@ L0:
     End Sub
     Private Sub cmdNuevo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdNuevo.Click
         'Formulario en Modo Captura
-        AccionMovimientoCob = 1
+        AccionMovimientoCob = Accion.Agregar
         DesActivaAcciones()
         ActivaOpciones()
         ' ActivaControles runs before Reset. In mode 1 it doesn't depend on the applications grid,
@@ -374,7 +374,7 @@ L0:
             MsgBox("Selecciona Una Celda Valida e Intenta de Nuevo La Funcion", MsgBoxStyle.Information, "Celda Invalida")
             Exit Sub
         End If
-        AccionMovimientoCob = 2
+        AccionMovimientoCob = Accion.Actualizar
         ' Reset runs before the status check. A document that is refused still leaves the capture
         ' form cleared.
         Reset()
@@ -406,7 +406,7 @@ L0:
             MsgBox("Selecciona Una Celda Valida e Intenta de Nuevo La Funcion", MsgBoxStyle.Information, "Celda Invalida")
             Exit Sub
         End If
-        AccionMovimientoCob = 3 'Consulta
+        AccionMovimientoCob = Accion.Consultar 'Consulta
         MovimientoCob = Grid.Rows(Grid.CurrentCell.RowIndex).Cells("ColMovimiento").Value.ToString
         If TraerDatosMovimientoCobranza(MovimientoCob) Then
             ' Consult disables the header frame but still enables Aceptar and Cancela.
@@ -421,7 +421,7 @@ L0:
     End Sub
     Private Sub cmdEliminar_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdEliminar.Click
         'Verificar si el Deposito presenta un estatus diferente de CAPTURA
-        AccionMovimientoCob = 4
+        AccionMovimientoCob = Accion.Borrar
         Dim FilaActual As Integer
         Dim SerieDoc As String
 

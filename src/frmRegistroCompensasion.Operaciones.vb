@@ -101,7 +101,7 @@ falla_Local:
     ''' other case the tab stays put and the flag is left unchanged.
     ''' </summary>
     Public Sub ResetTABS()
-        If AccionMovimientoCob = 1 Or AccionMovimientoCob = 2 Or AccionMovimientoCob = 3 Or AccionMovimientoCob = 4 Then
+        If AccionMovimientoCob = Accion.Agregar Or AccionMovimientoCob = Accion.Actualizar Or AccionMovimientoCob = Accion.Consultar Or AccionMovimientoCob = Accion.Borrar Then
             ' The flag must be set before SelectTab, because Selecting fires during that call and
             ' would otherwise cancel the switch.
             iSelectTab = 1
