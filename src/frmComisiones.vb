@@ -241,7 +241,6 @@ Public Class frmComisiones
         ' When the dialog is cancelled FileName is empty, so no workbook is opened.
         If archivo.FileName <> "" Then
             BackgroundWorker1.RunWorkerAsync()
-            Dim path As String = archivo.FileName
             Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
             Dim lecturasVacias As Integer = 0
             Dim fila As Integer = 2
@@ -250,7 +249,7 @@ Public Class frmComisiones
             dgv_ObjetivosVendedor.Rows.Clear()
             ' The workbook is opened without updating links and as read-only. The sheet must be
             ' named "Hoja1".
-            oBook = oExcel.Workbooks.Open(path, False, True)
+            oBook = oExcel.Workbooks.Open(archivo.FileName, False, True)
             oExcel.ScreenUpdating = False
             oSheet = oBook.Worksheets.Item("Hoja1")
             oSheet.Select()
@@ -420,14 +419,13 @@ errores:
         End With
         If archivo.FileName <> "" Then
             BackgroundWorker1.RunWorkerAsync()
-            Dim path As String = archivo.FileName
             Dim oSheet As Microsoft.Office.Interop.Excel.Worksheet
             Dim lecturasVacias As Integer = 0
             Dim fila As Integer = 2
 
             oExcel = New Microsoft.Office.Interop.Excel.Application
             dgv_Factores.Rows.Clear()
-            oBook = oExcel.Workbooks.Open(path, False, True)
+            oBook = oExcel.Workbooks.Open(archivo.FileName, False, True)
             oExcel.ScreenUpdating = False
             oSheet = oBook.Worksheets.Item("Hoja1")
             oSheet.Select()
