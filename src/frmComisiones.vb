@@ -467,7 +467,6 @@ errores:
         On Error GoTo errores
         If dgv_Factores.Rows.Count > 0 Then
 
-            Dim vReturn As Integer
             Dim dt As New DataTable
             dt.Columns.Add(New DataColumn("col1_TT", GetType(String)))
             dt.Columns.Add(New DataColumn("col2_TT", GetType(String)))
@@ -484,11 +483,10 @@ errores:
                     dt.Rows.Add(row.Cells(0).Value.ToString, row.Cells(1).Value.ToString, row.Cells(2).Value.ToString)
                 End If
             Next
-            vReturn = _consComisiones.Agregar_Factores(dt, opc)
 
             ' A return value of 1 suppresses the success message. Any other value is reported as
             ' success.
-            If vReturn <> 1 Then
+            If _consComisiones.Agregar_Factores(dt, opc) <> 1 Then
                 MsgBox("Factores agregados con éxito.")
             End If
 
