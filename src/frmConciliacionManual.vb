@@ -352,7 +352,6 @@ L0:     MsgBox(Err.Description, MsgBoxStyle.Critical, "Error (Quita Movimiento)"
     Private Sub Cmd_Conciliar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cmd_Conciliar.Click
         Dim strConfirmacion As String
         Dim diferencia As Decimal
-        Dim Ln_MsgDescuadre As String
 
         ' Returns quietly only if these boxes are empty; MostrarTotales normally fills all of
         ' them.
@@ -385,9 +384,7 @@ L0:     MsgBox(Err.Description, MsgBoxStyle.Critical, "Error (Quita Movimiento)"
             End If
 
             If diferencia <> 0 Then
-                Ln_MsgDescuadre = ""
-                Ln_MsgDescuadre = Ln_MsgDescuadre & "No se puede conciliar ésta partida, el neto entre cargos y abonos de Tesorería no coincide contra el neto en Bancos."
-                MsgBox(Ln_MsgDescuadre, MsgBoxStyle.Critical, Me.Text)
+                MsgBox("No se puede conciliar ésta partida, el neto entre cargos y abonos de Tesorería no coincide contra el neto en Bancos.", MsgBoxStyle.Critical, Me.Text)
                 Exit Sub
             End If
         Else
