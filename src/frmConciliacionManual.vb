@@ -521,12 +521,10 @@ L0:     Me.Cursor = Cursors.Default
         On Error GoTo L0
 
         Dim Sql As String
-        Dim Moneda As String
+        Dim NumCuenta As String
         Dim rsTemp As SqlDataReader
         Dim cmdTemp As SqlCommand
         Dim Cuenta As String = Mid(Trim(CboCuentaConsulta.Text), 1, 4)
-
-        Dim nueva_fecha As String
 
         Id_Cuenta = Val(Cuenta)
 
@@ -561,16 +559,14 @@ L0:     Me.Cursor = Cursors.Default
         rsTemp.Read()
 
         Sql = rsTemp!id_banco
-        Moneda = rsTemp!cuenta
+        NumCuenta = rsTemp!cuenta
         Cuenta = rsTemp!Nombre
 
         rsTemp.Close()
         rsTemp = Nothing
         cmdTemp = Nothing
 
-        nueva_fecha = PubParametroAuto("FECHA_CONC", Format(Id_Cuenta, "0000"), "", "", "TESORERIA", "Fecha Actual de Conciliación", Format(DateAdd(DateInterval.Day, -1, Date.Today), "yyyy/MM/dd"))
-
-        DpFechaFin.Value = Format(CDate(nueva_fecha), "yyyy/MM/dd")
+        DpFechaFin.Value = Format(CDate(PubParametroAuto("FECHA_CONC", Format(Id_Cuenta, "0000"), "", "", "TESORERIA", "Fecha Actual de Conciliación", Format(DateAdd(DateInterval.Day, -1, Date.Today), "yyyy/MM/dd"))), "yyyy/MM/dd")
 
         GoTo salida
 L0:
