@@ -379,15 +379,15 @@ L0:
         End If
 
         Dim Sql As String
-        Dim rsAux As SqlCommand
+        Dim cmdAux As SqlCommand
         Dim rs As SqlDataReader
 
         Sql = ""
         Sql = Sql & " Select * From CtaBancos Where Id_cuenta = @id_cuenta"
 
-        rsAux = New SqlCommand(Sql, Glb_cnnServer)
-        rsAux.Parameters.AddWithValue("@id_cuenta", Trim(id_Cuenta))
-        rs = rsAux.ExecuteReader
+        cmdAux = New SqlCommand(Sql, Glb_cnnServer)
+        cmdAux.Parameters.AddWithValue("@id_cuenta", Trim(id_Cuenta))
+        rs = cmdAux.ExecuteReader
 
         If Not (rs.HasRows) Then
             rs.Close()
@@ -406,7 +406,7 @@ L0:
             CboCuentaConsulta.Text = sCuenta
             rs.Close()
             rs = Nothing
-            rsAux = Nothing
+            cmdAux = Nothing
 
             Sql = ""
             Sql = Sql & " Select Id_Cuenta  "
@@ -414,10 +414,10 @@ L0:
             Sql = Sql & " Where Id_cuenta = @id_cuenta "
             Sql = Sql & " And id_usuario  = @usuario"
 
-            rsAux = New SqlCommand(Sql, Glb_cnnServer)
-            rsAux.Parameters.AddWithValue("@id_cuenta", Trim(id_Cuenta))
-            rsAux.Parameters.AddWithValue("@usuario", Trim(Glb_Usuario))
-            rs = rsAux.ExecuteReader
+            cmdAux = New SqlCommand(Sql, Glb_cnnServer)
+            cmdAux.Parameters.AddWithValue("@id_cuenta", Trim(id_Cuenta))
+            cmdAux.Parameters.AddWithValue("@usuario", Trim(Glb_Usuario))
+            rs = cmdAux.ExecuteReader
 
             If Not (rs.HasRows) Then
                 rs.Close()
@@ -427,7 +427,7 @@ L0:
             Else
                 rs.Close()
                 rs = Nothing
-                rsAux = Nothing
+                cmdAux = Nothing
                 Dim xFechConciliacion As String
                 xFechConciliacion = pubParametroAuto("FECHA_CONC", Format(id_Cuenta, "{0:0000}"), "", "", "TESORERIA", "Fecha Actual de Conciliación",
                 Format(DateAdd(DateInterval.Day, -1, Date.Today), "yyyy/MM/dd"))
