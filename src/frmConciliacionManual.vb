@@ -352,7 +352,6 @@ L0:     MsgBox(Err.Description, MsgBoxStyle.Critical, "Error (Quita Movimiento)"
     Private Sub Cmd_Conciliar_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cmd_Conciliar.Click
         Dim strConfirmacion As String
         Dim diferencia As Decimal
-        Dim Ln_MsgDescuadre As String
 
         ' Returns quietly only if these boxes are empty; MostrarTotales normally fills all of
         ' them.
@@ -385,9 +384,7 @@ L0:     MsgBox(Err.Description, MsgBoxStyle.Critical, "Error (Quita Movimiento)"
             End If
 
             If diferencia <> 0 Then
-                Ln_MsgDescuadre = ""
-                Ln_MsgDescuadre = Ln_MsgDescuadre & "No se puede conciliar ésta partida, el neto entre cargos y abonos de Tesorería no coincide contra el neto en Bancos."
-                MsgBox(Ln_MsgDescuadre, MsgBoxStyle.Critical, Me.Text)
+                MsgBox("No se puede conciliar ésta partida, el neto entre cargos y abonos de Tesorería no coincide contra el neto en Bancos.", MsgBoxStyle.Critical, Me.Text)
                 Exit Sub
             End If
         Else
@@ -524,12 +521,10 @@ L0:     Me.Cursor = Cursors.Default
         On Error GoTo L0
 
         Dim Sql As String
-        Dim Moneda As String
+        Dim NumCuenta As String
         Dim rsTemp As SqlDataReader
         Dim cmdTemp As SqlCommand
         Dim Cuenta As String = Mid(Trim(CboCuentaConsulta.Text), 1, 4)
-
-        Dim nueva_fecha As String
 
         Id_Cuenta = Val(Cuenta)
 
@@ -564,16 +559,14 @@ L0:     Me.Cursor = Cursors.Default
         rsTemp.Read()
 
         Sql = rsTemp!id_banco
-        Moneda = rsTemp!cuenta
+        NumCuenta = rsTemp!cuenta
         Cuenta = rsTemp!Nombre
 
         rsTemp.Close()
         rsTemp = Nothing
         cmdTemp = Nothing
 
-        nueva_fecha = PubParametroAuto("FECHA_CONC", Format(Id_Cuenta, "0000"), "", "", "TESORERIA", "Fecha Actual de Conciliación", Format(DateAdd(DateInterval.Day, -1, Date.Today), "yyyy/MM/dd"))
-
-        DpFechaFin.Value = Format(CDate(nueva_fecha), "yyyy/MM/dd")
+        DpFechaFin.Value = Format(CDate(PubParametroAuto("FECHA_CONC", Format(Id_Cuenta, "0000"), "", "", "TESORERIA", "Fecha Actual de Conciliación", Format(DateAdd(DateInterval.Day, -1, Date.Today), "yyyy/MM/dd"))), "yyyy/MM/dd")
 
         GoTo salida
 L0:
