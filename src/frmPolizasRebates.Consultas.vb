@@ -338,24 +338,24 @@ ErrRellenaAplicaRebate:
     ''' </summary>
     Public Sub ConsultarRebateParaCobrar()
         Dim detalle As DataSet
-        Dim dtTempReclamo As Double
-        Dim dtTempIva As Double
-        Dim dtTempTotal As Double
+        Dim dReclamo As Double
+        Dim dIva As Double
+        Dim dTotal As Double
         detalle = Conexiones.RBT_VerDetalle(NumeroContrato)
 
-        dtTempReclamo = 0
-        dtTempIva = 0
-        dtTempTotal = 0
+        dReclamo = 0
+        dIva = 0
+        dTotal = 0
 
         ' The value goes through ToString and is converted back to Double, so parsing follows the
         ' current culture.
-        dtTempReclamo = detalle.Tables(0).Rows(0).Item("Importe").ToString
-        dtTempIva = detalle.Tables(0).Rows(0).Item("Iva").ToString
-        dtTempTotal = detalle.Tables(0).Rows(0).Item("Total").ToString
+        dReclamo = detalle.Tables(0).Rows(0).Item("Importe").ToString
+        dIva = detalle.Tables(0).Rows(0).Item("Iva").ToString
+        dTotal = detalle.Tables(0).Rows(0).Item("Total").ToString
 
-        lblTotImporteRebate.Text = "$ " & dtTempReclamo.ToString("N2")
-        lblTotIvaRebate.Text = "$ " & dtTempIva.ToString("N2")
-        lblTotTotalRebate.Text = "$ " & dtTempTotal.ToString("N2")
+        lblTotImporteRebate.Text = "$ " & dReclamo.ToString("N2")
+        lblTotIvaRebate.Text = "$ " & dIva.ToString("N2")
+        lblTotTotalRebate.Text = "$ " & dTotal.ToString("N2")
 
         dtRebatesReclamoResumen = detalle.Tables(1)
         dgvResumenRebate.DataSource = dtRebatesReclamoResumen
