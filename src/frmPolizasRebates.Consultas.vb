@@ -502,9 +502,7 @@ ErrDescargarXML_NCR:
             Exit Sub
         End If
         AsignarDatosRebate()
-        Dim res As Integer
-        res = MsgBox("Deseas Generar la Poliza de Cancelación de Provision para el Rebate con Numero de contrato " + NumeroContrato + "?", MsgBoxStyle.YesNo + MsgBoxStyle.Question)
-        If res = vbYes Then
+        If MsgBox("Deseas Generar la Poliza de Cancelación de Provision para el Rebate con Numero de contrato " + NumeroContrato + "?", MsgBoxStyle.YesNo + MsgBoxStyle.Question) = vbYes Then
             RBT_Genera_Nota_Provision(NumeroContrato, 2)
             ' Reloaded so the list shows whatever the generation changed for this contract.
             RellenadgvRebates()
