@@ -27,8 +27,8 @@ Partial Public Class frmAbcRebates
         Dim cantInt As Double = 0
         Dim rebateDetalle As Decimal = 0
         Dim Valida As Boolean = True
-        Dim Configuracion As Boolean = False
-        Dim contador As Boolean = False
+        Dim LeyendoArticulos As Boolean = False
+        Dim LeyendoSucursales As Boolean = False
         Dim TemSucursal As String
         Dim TemIdCliente As String
         Dim TemNombreCliente As String
@@ -60,14 +60,14 @@ Partial Public Class frmAbcRebates
                     FechaInicio = Trim(xlWorkSheet.Cells(index, 3).Value.ToString())
                     FechaFin = Trim(xlWorkSheet.Cells(index, 4).Value.ToString())
                     TipoRebate = Trim(xlWorkSheet.Cells(index, 5).Value.ToString())
-                    Configuracion = True
+                    LeyendoArticulos = True
                     Valida = False
 
                 End If
 
                 ' Item rows are recognized only by a numeric column 4, and only before the
                 ' "Sucursal" header has been seen.
-                If IsNumeric(xlWorkSheet.Cells(index, 4).Value) And Configuracion = True Then
+                If IsNumeric(xlWorkSheet.Cells(index, 4).Value) And LeyendoArticulos = True Then
 
                     ArticuloProv = Trim(xlWorkSheet.Cells(index, 1).Value.ToString())
                     ArticuloInt = Trim(xlWorkSheet.Cells(index, 2).Value.ToString())
@@ -92,15 +92,15 @@ Partial Public Class frmAbcRebates
                 End If
 
                 If c = "Sucursal" Then
-                    Configuracion = False
-                    contador = True
+                    LeyendoArticulos = False
+                    LeyendoSucursales = True
                     ' Moves past the header so the first branch row is read in this same pass.
                     index = index + 1
                 End If
 
                 ' From here on, every non-blank row becomes a branch and customer row, and no more
                 ' item rows are taken.
-                If contador = True Then
+                If LeyendoSucursales = True Then
                     TemSucursal = Trim(xlWorkSheet.Cells(index, 1).Value.ToString())
                     TemIdCliente = Trim(xlWorkSheet.Cells(index, 2).Value.ToString())
                     TemNombreCliente = Trim(xlWorkSheet.Cells(index, 3).Value.ToString())
