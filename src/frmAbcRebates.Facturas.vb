@@ -330,7 +330,7 @@ COPIAR:
 
 
     Public Function ValidarFirmas() As Boolean
-        On Error GoTo ErrorRellenadgvRebates
+        On Error GoTo ErrorValidarFirmas
         ' Per contract and period, this counts distinct claimed invoices and those with at least
         ' one evidence row with a non-empty path. An invoice with two such files counts once.
         Dim sqlSTR As String = " Select  Count(distinct(r.Factura)) FacturasTotales,  "
@@ -383,7 +383,7 @@ COPIAR:
         cmdTmp = Nothing
 
         Exit Function
-ErrorRellenadgvRebates:
+ErrorValidarFirmas:
         Cursor = Cursors.Default
         cmdTmp = Nothing
         If Not drSetTmp Is Nothing Then drSetTmp.Close()
@@ -481,7 +481,7 @@ ErrorRellenadgvRebates:
         AjustaEtiquetasTotal()
     End Sub
 
-    Private Sub GroupBox1_Enter(sender As Object, e As EventArgs) Handles gpPeriodo.Enter
+    Private Sub gpPeriodo_Enter(sender As Object, e As EventArgs) Handles gpPeriodo.Enter
 
     End Sub
 
