@@ -115,11 +115,8 @@ Partial Public Class frmAbcRebates
         ' Validar si está ocupado
         If Me.iOcupado = 1 Then Exit Sub
 
-        ' Obtener el índice de la fila actual
-        Dim iRowFact As Integer = e.RowIndex
-
         ' Validar si el índice de la fila es negativo
-        If iRowFact < 0 Then Exit Sub
+        If e.RowIndex < 0 Then Exit Sub
 
         cmdRefrescar.Enabled = False
 
