@@ -10,14 +10,10 @@ Partial Public Class frmRegistroCobranza
     Public Sub RellenaGrid()
         On Error GoTo FalloGrid
 
-        Dim Sql As String = ""
         Dim Total As Decimal = 0.0
         Dim I As Integer
-        Sql = ""
 
-        Sql = EstableceSql()
-
-        Dim Cmd As New SqlClient.SqlCommand(Sql, Glb_cnnServer)
+        Dim Cmd As New SqlClient.SqlCommand(EstableceSql(), Glb_cnnServer)
         Dim Dr As SqlClient.SqlDataReader
         Dr = Cmd.ExecuteReader
         I = 0
