@@ -232,11 +232,8 @@ Err_:
             Exit Sub
         End If
 
-        Dim sCFDI As String = ""
-        sCFDI = Grid.Rows(Grid.CurrentCell.RowIndex).Cells("ColUUID").Value.ToString
-
         ' An empty UUID means the payment was never stamped, so there is no XML to send.
-        If sCFDI = "" Then
+        If Grid.Rows(Grid.CurrentCell.RowIndex).Cells("ColUUID").Value.ToString = "" Then
             MsgBox("Solo se pueden enviar Complementos timbrados.", MsgBoxStyle.Information, "Error")
             Exit Sub
         End If
