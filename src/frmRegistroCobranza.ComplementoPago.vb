@@ -305,14 +305,9 @@ Err_:
         End If
         'Agregar Archivos Adjuntos al Email
         Dim sTXT As String = CfdiTimbrar.DescargarXML(MovimientoCob.Trim)
-        Dim BinaryData() As Byte
-        Dim FileStream As System.IO.MemoryStream
         ' Encoding.UTF8.GetBytes writes no byte order mark, so the attachment holds only the XML
         ' text bytes.
-        BinaryData = System.Text.Encoding.UTF8.GetBytes(sTXT)
-        FileStream = New System.IO.MemoryStream(BinaryData)
-
-        email.Attachments.Add(New Net.Mail.Attachment(FileStream, MovimientoCob & ".XML"))
+        email.Attachments.Add(New Net.Mail.Attachment(New System.IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(sTXT)), MovimientoCob & ".XML"))
 
         '//GENERAMOS EL REPORTE
         If Not DameReportePago() Then Exit Sub
