@@ -225,16 +225,16 @@ Err1:
 
         Dim cveMovimientoApl As String
         Dim Numero As Integer
-        Dim cancelado As String
+        Dim sEstatus As String
 
         On Error GoTo Err1
 
         cveMovimientoApl = Me.GridAplicaciones.CurrentRow.Cells("ColMovimientoApl").Value.ToString.Trim
         Numero = Me.GridAplicaciones.CurrentRow.Cells("ColNumero").Value
-        cancelado = Me.GridAplicaciones.CurrentRow.Cells("Estatus").Value
+        sEstatus = Me.GridAplicaciones.CurrentRow.Cells("Estatus").Value
 
 
-        If cancelado.Trim.ToUpper = "CANCELADO" Then
+        If sEstatus.Trim.ToUpper = "CANCELADO" Then
             MsgBox("El movimiento de aplicacion ya tiene un estatus de cancelado", vbExclamation, "Cancelar Movimiento de Aplicacion")
             Exit Sub
         End If
