@@ -239,8 +239,8 @@ Partial Public Class frmRegistroCompensasion
 
         Cursor = Cursors.WaitCursor
         Grid.Rows.Clear()
-        Dim Estatus As String = ""
-        Dim sEstatus As String = ""
+        Dim Accion As String = ""
+        Dim Autorizado As String = ""
 
 
         Barra.Value = 0
@@ -251,18 +251,18 @@ Partial Public Class frmRegistroCompensasion
                 ' statuses show the stored TempAccion and TempAutorizado, or blanks when those are
                 ' null.
                 If Trim(myReader.Item("Estatus")) = "CAPTURA" Then
-                    Estatus = "ACTUALIZAR"
-                    sEstatus = ""
+                    Accion = "ACTUALIZAR"
+                    Autorizado = ""
                 Else
 
-                    sEstatus = Trim(myReader.Item("Autorizado"))
-                    Estatus = Trim(myReader.Item("Accion"))
+                    Autorizado = Trim(myReader.Item("Autorizado"))
+                    Accion = Trim(myReader.Item("Accion"))
 
                 End If
 
                 ' Fum is shown on a 24-hour clock, so 15:30 is written 15:30.
-                Grid.Rows.Add(Estatus,
-                              sEstatus,
+                Grid.Rows.Add(Accion,
+                              Autorizado,
                               myReader.Item("id_cuenta"),
                               Trim(myReader.Item("cuenta")),
                               Trim(myReader.Item("nombre")),
