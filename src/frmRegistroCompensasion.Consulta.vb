@@ -223,14 +223,10 @@ Partial Public Class frmRegistroCompensasion
     Public Sub RellenaGrid()
         Dim myCommand As SqlCommand
         Dim myReader As SqlDataReader
-        Dim Sql As String
         On Error GoTo L0
         Dim Total As Decimal = 0.0
 
-        Sql = ""
-        Sql = EstableceSql()
-
-        myCommand = New SqlClient.SqlCommand(Sql, Glb_cnnServer)
+        myCommand = New SqlClient.SqlCommand(EstableceSql(), Glb_cnnServer)
 
         myReader = myCommand.ExecuteReader()
 

@@ -305,7 +305,6 @@ L0:
     Private Function GeneraReportePolizaCob() As Boolean
         Dim cmd As SqlClient.SqlCommand
         Dim dr As SqlClient.SqlDataReader
-        Dim sSql As String
         Dim iRenglon As Integer
         On Error GoTo L0
 
@@ -313,11 +312,10 @@ L0:
         GeneraReportePolizaCob = False
         Cursor = Cursors.WaitCursor
 
-        sSql = EstableceSqlPolizaCob()
         Barra.Value = 0
         iRenglon = 0
 
-        cmd = New SqlClient.SqlCommand(sSql, Glb_cnnServer())
+        cmd = New SqlClient.SqlCommand(EstableceSqlPolizaCob(), Glb_cnnServer())
         cmd.Parameters.AddWithValue("@id_empresa", Trim(Glb_Id_Empresa))
         cmd.Parameters.AddWithValue("@poliza", Trim(sPoliza))
         dr = cmd.ExecuteReader()
