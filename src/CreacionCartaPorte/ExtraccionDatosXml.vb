@@ -56,17 +56,15 @@ Public Class ExtraccionDatosXml
         noCertificadoSat = Regex.Match(Regex.Match(cadenaBrutaXml, regExpNoCertificadoSat).ToString, regExpExtraccion).ToString().Replace("""", "")
 
         'aqui agregamos el port completo en la fuente
-        Dim cadenaQr As String, imagenQr As Image
+        Dim imagenQr As Image
 
         ' The qr column is a composite format template. {0} is the uuid, {1} the issuer RFC, {2}
         ' the receiver RFC, {3} the total and {4} the last 8 characters of the CFDI seal. A seal
         ' ending in "xYz12345678" gives "12345678", and a seal shorter than 8 characters is used
         ' whole. A placeholder above {4} throws FormatException.
-        cadenaQr = String.Format(filaTraslado.Item("qr").ToString(), uuid, filaTraslado.Item("RfcEmisor").ToString(),
+        imagenQr = Conexiones.GeneraQR(String.Format(filaTraslado.Item("qr").ToString(), uuid, filaTraslado.Item("RfcEmisor").ToString(),
                                  filaTraslado.Item("rfcReceptor").ToString(), filaTraslado.Item("total").ToString(),
-                                 Right(selloCfd, 8))
-
-        imagenQr = Conexiones.GeneraQR(cadenaQr)
+                                 Right(selloCfd, 8)))
 
         'ahora ya tenemos las cadenas extraidas y podemos utilizar la fuente
         Dim etdRow As DataRow
