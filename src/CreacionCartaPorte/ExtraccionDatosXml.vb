@@ -167,20 +167,20 @@ Public Class ExtraccionDatosXml
     ''' DBNull becomes an empty string.
     ''' </summary>
     Private Sub extraeDatosMercancia()
-        Dim tblMercancia As DataTable, dtMercancia As DataRow
+        Dim tblMercancia As DataTable, filaMercancia As DataRow
         tblMercancia = _fuenteDatos.Tables(1)
 
         For Each dRow In tblMercancia.Rows
-            dtMercancia = _mercanciaData.NewRow
-            dtMercancia("claveArticuloInterna") = dRow("claveArticuloInterna").ToString
-            dtMercancia("descripcionInterna") = dRow("descripcionInterna").ToString
-            dtMercancia("claveUnidad") = dRow("claveUnidad").ToString
-            dtMercancia("unidad") = dRow("unidad").ToString
-            dtMercancia("unidades") = dRow("unidades").ToString
-            dtMercancia("precio") = dRow("precio").ToString
-            dtMercancia("importe") = dRow("importe").ToString
-            dtMercancia("claveFamiliaSAT") = dRow("claveFamiliaSAT").ToString
-            _mercanciaData.Rows.Add(dtMercancia)
+            filaMercancia = _mercanciaData.NewRow
+            filaMercancia("claveArticuloInterna") = dRow("claveArticuloInterna").ToString
+            filaMercancia("descripcionInterna") = dRow("descripcionInterna").ToString
+            filaMercancia("claveUnidad") = dRow("claveUnidad").ToString
+            filaMercancia("unidad") = dRow("unidad").ToString
+            filaMercancia("unidades") = dRow("unidades").ToString
+            filaMercancia("precio") = dRow("precio").ToString
+            filaMercancia("importe") = dRow("importe").ToString
+            filaMercancia("claveFamiliaSAT") = dRow("claveFamiliaSAT").ToString
+            _mercanciaData.Rows.Add(filaMercancia)
         Next
     End Sub
     ''' <summary>
