@@ -167,10 +167,9 @@ Public Class ExtraccionDatosXml
     ''' DBNull becomes an empty string.
     ''' </summary>
     Private Sub extraeDatosMercancia()
-        Dim tblMercancia As DataTable, filaMercancia As DataRow
-        tblMercancia = _fuenteDatos.Tables(1)
+        Dim filaMercancia As DataRow
 
-        For Each dRow In tblMercancia.Rows
+        For Each dRow In _fuenteDatos.Tables(1).Rows
             filaMercancia = _mercanciaData.NewRow
             filaMercancia("claveArticuloInterna") = dRow("claveArticuloInterna").ToString
             filaMercancia("descripcionInterna") = dRow("descripcionInterna").ToString
