@@ -199,7 +199,7 @@ Public Class OperacionesConexiones
                          New XAttribute("RFCRemitenteDestinatario", rfc), New XAttribute("FechaHoraSalidaLlegada", fecha),
                          New XElement(nsCartaPorte + "Domicilio", New XAttribute("Pais", "MEX"), New XAttribute("CodigoPostal", cp)))
 
-        Dim comprobante As New XElement(nsCfdi + "Comprobante",
+        ArmaXml = New XElement(nsCfdi + "Comprobante",
             New XAttribute(XNamespace.Xmlns + "cfdi", nsCfdi.NamespaceName),
             New XAttribute(XNamespace.Xmlns + "cartaporte31", nsCartaPorte.NamespaceName),
             New XAttribute("Version", "4.0"), New XAttribute("Serie", "CP"), New XAttribute("Folio", enc("Folio")),
@@ -218,8 +218,7 @@ Public Class OperacionesConexiones
                              New XElement(nsCartaPorte + "Ubicaciones",
                                           ubicacion("Origen", "OR000001", enc("RfcEmisor"), enc("CpEmisor")),
                                           ubicacion("Destino", "DE000001", enc("RfcReceptor"), enc("CpReceptor"))),
-                             bienes)))
-        ArmaXml = comprobante.ToString(SaveOptions.DisableFormatting)
+                             bienes))).ToString(SaveOptions.DisableFormatting)
     End Function
 
     ''' <summary>Table 0: the key, company, issuer RFC and the XML to stamp (Xml).</summary>
