@@ -13,7 +13,10 @@ correr() {
   timeout -k 10 900 xvfb-run -a -s "-screen 0 1600x1000x24" mono "$RUNNER" tests/torreVio.Tests/bin/Debug/net48/torreVio.Tests.dll \
     -parallel none -appdomains denied -noshadow -nologo -xml "$xml" "$@"
 }
+rm -f "$VAR/resultados.xml"
 correr "$VAR/resultados.xml" ${PRUEBAS:+-method "$PRUEBAS"}
+# Mono now and then dies in native code (libgdiplus, malloc) before it writes any result: the run goes once more.
+[ -s "$VAR/resultados.xml" ] || correr "$VAR/resultados.xml" ${PRUEBAS:+-method "$PRUEBAS"}
 # A test that failed runs once more on its own (screens under Mono and Xvfb now and then miss a
 # dialog's timing); the count takes that second result and names the tests that needed it.
 rm -f "$VAR/repeticion.xml"
